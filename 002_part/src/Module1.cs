@@ -1,0 +1,1283 @@
+using System.Runtime.InteropServices;
+
+internal unsafe partial class Module1
+{
+    /// <summary>
+    /// An object id is handled as one 64-bit word, and zero is the null id tested by
+    /// IsNullObjectId.
+    /// </summary>
+    internal static unsafe AcDbObjectId* ClearObjectId(AcDbObjectId* param0)
+    {
+        *(long*)param0 = 0L;
+        return param0;
+    }
+    internal static unsafe AcDbObjectId* CopyObjectId(AcDbObjectId* param0, AcDbObjectId* param1)
+    {
+        *(long*)param0 = *(long*)param1;
+        return param0;
+    }
+    internal static unsafe MapReal* AssignReal(MapReal* param0, MapReal* other)
+    {
+        *(double*)param0 = *(double*)other;
+        return param0;
+    }
+    internal static unsafe MapReal* AssignRealValue(MapReal* param0, double val)
+    {
+        *(double*)param0 = val;
+        return param0;
+    }
+    /// <summary>
+    /// Widens the int buffer length to the ulong that acedGetKword expects. A negative bufLen would
+    /// become a very large length.
+    /// </summary>
+    internal static unsafe int MapacedGetKword(char* prompt, char* result, int bufLen)
+    {
+        return acedGetKword(prompt, result, (ulong)bufLen);
+    }
+    /// <summary>
+    /// crOnly and the buffer length are passed straight through, with the length widened to ulong.
+    /// </summary>
+    internal static unsafe int MapacedGetString(int crOnly, char* prompt, char* result, int bufLen)
+    {
+        return acedGetString(crOnly, prompt, result, (ulong)bufLen);
+    }
+    internal static unsafe int MapacedGetPoint(double* pt, char* prompt, double* result)
+    {
+        return acedGetPoint(pt, prompt, result);
+    }
+    internal static unsafe int MapacedGetInt(char* prompt, int* result)
+    {
+        return acedGetInt(prompt, result);
+    }
+    internal static unsafe int MapacedGetReal(char* prompt, double* result)
+    {
+        return acedGetReal(prompt, result);
+    }
+    internal static unsafe int MapacedInitGet(int val, char* keyWordList)
+    {
+        return acedInitGet(val, keyWordList);
+    }
+    internal static void DoNothing()
+    {
+    }
+    internal static unsafe AppEntry* GetAppVar()
+    {
+        return (AppEntry*)GetAppInterface();
+    }
+    /// <summary>
+    /// Defaults to 1 when no service object is available, so a missing service is treated as
+    /// archive mode.
+    /// </summary>
+    internal static unsafe int IsArchive()
+    {
+        int bOut = 1;
+        CadductService* cadductServiceObject = GetCadductService();
+        if (cadductServiceObject != null)
+        {
+            bOut = IsHostRunningAsArchive(cadductServiceObject);
+        }
+        return bOut;
+    }
+    /// <summary>
+    /// Afiller() is called twice, once for the null check and once for the destroy call, so both
+    /// calls must return the same pointer.
+    /// </summary>
+    internal static unsafe void ArxDbArchiveDeconstructor()
+    {
+        if (Afiller() != null)
+        {
+            DestroyFiller(Afiller(), 0L);
+        }
+    }
+    internal static unsafe void ClearItems(ItemArray* param0)
+    {
+        DestroyItemArray(param0, 0);
+    }
+    internal static unsafe void ResetItems(ItemArray* param0)
+    {
+        ResetItemArray(param0, 0);
+    }
+    internal static unsafe void RefreshTitleBar(AsdkDataManager* param0, AcApDocument* pActivatedDoc)
+    {
+        UpdateTitleBarText(1);
+    }
+    internal static unsafe void ClearBuffer(CharBuffer* param0)
+    {
+        DestroyCharBuffer(param0, 0);
+    }
+    internal static unsafe void NoOpDocReactor(AcApDocManagerReactor* param0)
+    {
+    }
+    internal static unsafe void NoOpObject(AcRxObject* param0)
+    {
+    }
+    /// <summary>
+    /// Returns 1 exactly when IsFillerActive reports 0, and 0 for any nonzero report.
+    /// </summary>
+    internal static unsafe int IsFillerIdle(BaseFiller* param0)
+    {
+        int result;
+        if (IsFillerActive(param0) == 0)
+        {
+            result = 1;
+        }
+        else
+        {
+            result = 0;
+        }
+        return result;
+    }
+    internal static unsafe void NoOpPointFilter(AcEdInputPointFilter* param0)
+    {
+    }
+    internal static unsafe void ClearIu(NativeListOne* param0)
+    {
+        DestroyNativeListOne(param0, 0);
+    }
+    internal static unsafe void ClearIt(NativeListTwo* param0)
+    {
+        DestroyNativeListTwo(param0, 0);
+    }
+    internal static unsafe void ClearIz(NativeListThree* param0)
+    {
+        DestroyNativeListThree(param0, 0);
+    }
+    internal static unsafe void ClearIx(NativeListFour* param0)
+    {
+        DestroyNativeListFour(param0, 0);
+    }
+    internal static unsafe void ClearIv(NativeListFive* param0)
+    {
+        DestroyNativeListFive(param0, 0);
+    }
+    internal static unsafe void ClearIr(NativeListSix* param0)
+    {
+        DestroyNativeListSix(param0, 0);
+    }
+    internal static unsafe void DisposeIw(NativeListSeven* param0)
+    {
+        DestroyNativeListSeven(param0);
+    }
+    internal static unsafe MapReal* GetRealAt(RealArray* param0, int which)
+    {
+        return GetRealSlot(param0, which);
+    }
+    /// <summary>
+    /// Only the two pointers are exchanged, and the arrays they point to are left untouched.
+    /// </summary>
+    internal static unsafe void SwapDbPointers(RealArray** Swap1, RealArray** Swap2)
+    {
+        RealArray* temp = *Swap1;
+        *Swap1 = *Swap2;
+        *Swap2 = temp;
+    }
+    internal static unsafe void SwapInts(int* Swap1, int* Swap2)
+    {
+        int temp = *Swap1;
+        *Swap1 = *Swap2;
+        *Swap2 = temp;
+    }
+    /// <summary>
+    /// On a tie the first argument is returned, the same value either way.
+    /// </summary>
+    internal static int MaxInt(int first, int second)
+    {
+        int result;
+        if (first < second)
+        {
+            result = second;
+        }
+        else
+        {
+            result = first;
+        }
+        return result;
+    }
+    /// <summary>
+    /// Negative zero is not below 0.0, so it is returned unchanged as -0.0.
+    /// </summary>
+    internal static double AbsDouble(double val)
+    {
+        double result;
+        if (val < 0.0)
+        {
+            result = -val;
+        }
+        else
+        {
+            result = val;
+        }
+        return result;
+    }
+    internal static unsafe MapReal* MaxReal(MapReal* result, MapReal* first, MapReal* second)
+    {
+        double firstValue = *(double*)first;
+        double secondValue = *(double*)second;
+        MapReal* chosen;
+        // Ties and values within 1e-9 below the second both keep the first operand, so the first
+        // argument is returned whenever the two are indistinguishable under the tolerance.
+        // Example: first 2.0 and second 2.0000000005 gives 2.0.
+        if (firstValue == secondValue || firstValue > secondValue - 0.000000001)
+        {
+            chosen = first;
+        }
+        else
+        {
+            chosen = second;
+        }
+        *(double*)result = *(double*)chosen;
+        return result;
+    }
+    internal static unsafe MapReal* MinReal(MapReal* result, MapReal* first, MapReal* second)
+    {
+        double firstValue = *(double*)first;
+        double secondValue = *(double*)second;
+        MapReal* chosen;
+        // Mirrors MaxReal. The first operand wins when it is no more than 1e-9 above the second,
+        // so near-equal pairs keep the first value rather than the strictly smaller one.
+        if (firstValue == secondValue || firstValue < secondValue + 0.000000001)
+        {
+            chosen = first;
+        }
+        else
+        {
+            chosen = second;
+        }
+        *(double*)result = *(double*)chosen;
+        return result;
+    }
+    internal static unsafe void SwapContainers(MapsContainer** Swap1, MapsContainer** Swap2)
+    {
+        MapsContainer* temp = *Swap1;
+        *Swap1 = *Swap2;
+        *Swap2 = temp;
+    }
+    internal static unsafe AcEdInputPointFilter* FilterIdentity(AcEdInputPointFilter* param0, AcEdInputPointFilter* param1)
+    {
+        return param0;
+    }
+    internal static unsafe Acad.ErrorStatus PointFilterStub(AcEdInputPointFilter* param0, bool* param1, AcGePoint3d* param2, bool* param3, bool* param4, char** param5, bool* param6, AcGiViewportDraw* param7, AcApDocument* param8, [MarshalAs(UnmanagedType.U1)] bool param9, int param10, AcGePoint3d* param11, AcGePoint3d* param12, AcGePoint3d* param13, AcGePoint3d* param14, AcGePoint3d* param15, AcDb.OsnapMask param16, HostRecordTwo* param17, AcDb.OsnapMask param18, HostRecordTwo* param19, ObjectIdArray* param20, HostRecordOne* param21, HostRecordNine* param22, ObjectIdArray* param23, HostRecordOne* param24, HostRecordNine* param25, HostRecordFour* param26, AcGePoint3d* param27, char* param28)
+    {
+        return Acad.ErrorStatus.eOk;
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealGreaterOrEqual(MapReal* param0, MapReal* other)
+    {
+        double value = *(double*)param0;
+        double otherValue = *(double*)other;
+        // The exact-equality test comes first so that equal infinities, where the subtraction
+        // would not help, still compare as greater-or-equal. Otherwise the first value may sit up
+        // to 1e-9 below the other.
+        return value == otherValue || value > otherValue - 0.000000001;
+    }
+    internal static unsafe void ClearBs(EntityArray* param0)
+    {
+        DestroyEntityArray(param0, 0);
+    }
+    internal static unsafe void ResetBs(EntityArray* param0)
+    {
+        ResetEntityArray(param0, 0);
+    }
+    internal static unsafe MapReal* AddScalarInto(MapReal* result, double scalar, MapReal* value)
+    {
+        *(double*)result = *(double*)value + scalar;
+        return result;
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealEqualValue(MapReal* param0, double other)
+    {
+        double value = *(double*)param0;
+        return value != other && (value > other + 0.000000001 || value < other - 0.000000001);
+    }
+    /// <summary>
+    /// Adds in place and returns the same pointer so calls can be chained.
+    /// </summary>
+    internal static unsafe MapReal* AddScalarToReal(MapReal* param0, double val)
+    {
+        *(double*)param0 = *(double*)param0 + val;
+        return param0;
+    }
+    internal static unsafe void ClearBp(Point3DArray* param0)
+    {
+        DestroyPoint3DArray(param0);
+    }
+    internal static unsafe MapReal* MultiplyScalarInto(MapReal* result, double scalar, MapReal* value)
+    {
+        *(double*)result = *(double*)value * scalar;
+        return result;
+    }
+    internal static unsafe MapReal* MultiplyRealInPlace(MapReal* param0, MapReal* other)
+    {
+        *(double*)param0 = *(double*)other * *(double*)param0;
+        return param0;
+    }
+    internal static unsafe MapReal* MultiplyRealInto(MapReal* param0, MapReal* result, MapReal* value)
+    {
+        *(double*)result = *(double*)value * *(double*)param0;
+        return result;
+    }
+    /// <summary>
+    /// The operand order is scalar minus value. For example, scalar 10 and value 3 give 7.
+    /// </summary>
+    internal static unsafe MapReal* SubtractFromScalar(MapReal* result, double scalar, MapReal* value)
+    {
+        *(double*)result = scalar - *(double*)value;
+        return result;
+    }
+    /// <summary>
+    /// Does no check on the divisor, so IEEE rules apply. A zero divisor gives an infinity or NaN
+    /// rather than an exception.
+    /// </summary>
+    internal static unsafe MapReal* DivideRealInto(MapReal* param0, MapReal* result, MapReal* divisor)
+    {
+        *(double*)result = *(double*)param0 / *(double*)divisor;
+        return result;
+    }
+    internal static unsafe Point3D* GetPoint3DAt(Point3DArray* param0, int which)
+    {
+        return GetPoint3DSlot(param0, which);
+    }
+    internal static unsafe MapReal* AddRealToReal(MapReal* param0, MapReal* other)
+    {
+        *(double*)param0 = *(double*)other + *(double*)param0;
+        return param0;
+    }
+    internal static unsafe MapReal* AddRealInto(MapReal* param0, MapReal* result, MapReal* value)
+    {
+        *(double*)result = *(double*)value + *(double*)param0;
+        return result;
+    }
+    /// <summary>
+    /// Rounds toward zero after nudging the magnitude by 1e-9, so a value just under a whole number
+    /// lands on it. For example, 2.9999999995 gives 3 and -2.9999999995 gives -3, while 2.5 gives 2
+    /// and -2.5 gives -2.
+    /// </summary>
+    internal static unsafe int RoundToInt(MapReal* param0)
+    {
+        double value = *(double*)param0;
+        long result;
+        // The value 2147483647.0 is truncated without the nudge and so maps to int.MaxValue.
+        if (value == 2147483647.0)
+        {
+            result = (long)value;
+        }
+        else if (value < 0.0)
+        {
+            result = (long)(value - 0.000000001);
+        }
+        else
+        {
+            result = (long)(value + 0.000000001);
+        }
+        // Values beyond the int range are narrowed from long by plain truncation of the upper bits
+        // under the default unchecked context.
+        return (int)result;
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealLessOrEqual(MapReal* param0, MapReal* other)
+    {
+        double value = *(double*)param0;
+        double otherValue = *(double*)other;
+        // Same shape as IsRealGreaterOrEqual with the band on the other side. For example,
+        // 5.0000000005 counts as less-or-equal to 5.0.
+        return value == otherValue || value < otherValue + 0.000000001;
+    }
+    internal static unsafe double ReadReal(MapReal* param0)
+    {
+        return *(double*)param0;
+    }
+    internal static unsafe MapReal* SubtractRealInPlace(MapReal* param0, MapReal* other)
+    {
+        *(double*)param0 = *(double*)param0 - *(double*)other;
+        return param0;
+    }
+    internal static unsafe MapReal* SubtractRealInto(MapReal* param0, MapReal* result, MapReal* value)
+    {
+        *(double*)result = *(double*)param0 - *(double*)value;
+        return result;
+    }
+    internal static unsafe MapReal* SetReal(MapReal* param0, double val)
+    {
+        *(double*)param0 = val;
+        return param0;
+    }
+    /// <summary>
+    /// Negates a value in place and returns the same pointer for chaining.
+    /// </summary>
+    internal static unsafe MapReal* NegateReal(MapReal* param0)
+    {
+        double value = *(double*)param0;
+        // The value 2147483647.0 skips the zero band and is negated directly.
+        if (value == 2147483647.0)
+        {
+            *(double*)param0 = -value;
+            return param0;
+        }
+        // Values within 1e-9 of zero become exactly +0.0, so negating never produces -0.0 or a
+        // tiny residue of the opposite sign.
+        if (value > -0.000000001 && value < 0.000000001)
+        {
+            *(double*)param0 = 0.0;
+        }
+        else
+        {
+            *(double*)param0 = -value;
+        }
+        return param0;
+    }
+    /// <summary>
+    /// The arguments are passed to ComputeAbsolute in source-then-result order, the reverse of this
+    /// method's own parameter order.
+    /// </summary>
+    internal static unsafe MapReal* Abs(MapReal* result, MapReal* value)
+    {
+        ComputeAbsolute(value, result);
+        return result;
+    }
+    internal static unsafe void ClearBq(NativeListTwentyThree* param0)
+    {
+        DestroyNativeListTwentyThree(param0);
+    }
+    internal static unsafe void ClearDb(RealArray* param0)
+    {
+        DestroyRealArray(param0);
+    }
+    internal static unsafe void ClearBo(NativeListTwentyFour* param0)
+    {
+        DestroyNativeListTwentyFour(param0);
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealEqual(MapReal* param0, MapReal* other)
+    {
+        double value = *(double*)param0;
+        double otherValue = *(double*)other;
+        // Equal means either exactly equal or strictly inside the open band of ±1e-9. A difference
+        // of exactly 1e-9 is not equal.
+        return value == otherValue || (value > otherValue - 0.000000001 && value < otherValue + 0.000000001);
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealLess(MapReal* param0, MapReal* other)
+    {
+        double value = *(double*)param0;
+        double otherValue = *(double*)other;
+        // Strict less needs a gap of more than 1e-9. For example, 4.9999999995 is not less than
+        // 5.0, while 4.99999999 is.
+        return value != otherValue && value < otherValue - 0.000000001;
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealGreater(MapReal* param0, MapReal* other)
+    {
+        double value = *(double*)param0;
+        double otherValue = *(double*)other;
+        // Strict greater needs a gap of more than 1e-9, so it is never true when IsRealEqual is
+        // true for the same pair.
+        return value != otherValue && value > otherValue + 0.000000001;
+    }
+    internal static unsafe int BendFillFlag(BendFillObject* param0)
+    {
+        return 1;
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealNonZero(MapReal* param0)
+    {
+        double value = *(double*)param0;
+        // Anything within ±1e-9 of zero, including the bounds themselves, counts as zero.
+        return value > 0.000000001 || value < -0.000000001;
+    }
+    /// <summary>
+    /// Only capabilities 1 and 2 report 1, and every other value reports 0. The design interface is
+    /// not consulted.
+    /// </summary>
+    internal static unsafe int IsBasicCapability(CadDesignInterface* param0, int capability)
+    {
+        int num = 0;
+        if (capability == 1 || capability == 2)
+        {
+            num = 1;
+        }
+        return num;
+    }
+    internal static unsafe void ClearCutRun(CutRunParams* param0)
+    {
+        DestroyMapText((MapText*)param0);
+    }
+    /// <summary>
+    /// Notifies listeners that a design object is changing while it is held open. The object is
+    /// looked up only inside an UpdateLabelIDWithVerify / UpdateLabelIDDone pair.
+    /// </summary>
+    internal static unsafe void RemoveDesignObject(CadDesignInterface* param0, UniqueId* id)
+    {
+        if (UpdateLabelIDWithVerify(param0, 1) != 0)
+        {
+            MapDesignObj* mapDesignObj = MapDesignObject(param0, id, 1, 1);
+            if (mapDesignObj != null)
+            {
+                DesignObj* designObjectFromId = MapDesignObjectToDesignObject(mapDesignObj);
+                // The changing notification is raised before Close, while the mapped object is
+                // still open.
+                InvokeOnDesignChanging1((DesignInterface*)param0, designObjectFromId);
+                Close((AcDbObject*)mapDesignObj);
+            }
+            // Done is called whether or not the lookup found an object, so the bracket opened by a
+            // successful verify is always closed.
+            UpdateLabelIDDone(param0);
+        }
+    }
+    /// <summary>
+    /// Returns 1 on every path, including when verification fails or the id is not found, so
+    /// callers cannot tell from the result whether anything was updated.
+    /// </summary>
+    internal static unsafe int ReplaceDesignObject(CadDesignInterface* param0, UniqueId* id)
+    {
+        int result;
+        if (UpdateLabelIDWithVerify(param0, 1) == 0)
+        {
+            result = 1;
+        }
+        else
+        {
+            MapDesignObj* mapDesignObj = MapDesignObject(param0, id, 1, 1);
+            if (mapDesignObj != null)
+            {
+                // The object is closed before UpdateLabel runs, and the design object is derived
+                // afterwards from the same pointer.
+                Close((AcDbObject*)mapDesignObj);
+                UpdateLabel(param0);
+                DesignObj* designInterface = MapDesignObjectToDesignObject(mapDesignObj);
+                if (designInterface != null)
+                {
+                    // Listeners hear about the change only for a design object that is present and
+                    // not flagged invalid.
+                    if (IsInvalid(designInterface) == 0)
+                    {
+                        InvokeOnDesignChanged1((DesignInterface*)param0, designInterface);
+                    }
+                }
+                // The inner label bracket closes only when an object was found, and the outer ID
+                // bracket closes in every verified case. Done runs in reverse order of Begin.
+                UpdateLabelDone(param0);
+            }
+            UpdateLabelIDDone(param0);
+            result = 1;
+        }
+        return result;
+    }
+    /// <summary>
+    /// Falls back to GetCurrentPMJob only when this design interface has no job of its own, so the
+    /// result may still be null if neither exists.
+    /// </summary>
+    internal static unsafe FabricationJob* GetJobOrCurrent(CadDesignInterface* param0)
+    {
+        FabricationJob* fabricationJob = GetFabricationJobFromDesignInterface((DesignInterface*)param0);
+        if (fabricationJob == null)
+        {
+            fabricationJob = GetCurrentPMJob();
+        }
+        return fabricationJob;
+    }
+    /// <summary>
+    /// Looks up a design object by id with the access flag 0 passed to both the verify call and the
+    /// lookup. Returns null when verification fails or no object maps to the id.
+    /// </summary>
+    internal static unsafe DesignObj* FindDesignObject(CadDesignInterface* param0, UniqueId* id)
+    {
+        DesignObj* designObj = null;
+        if (UpdateLabelIDWithVerify(param0, 0) == 0)
+        {
+            designObj = null;
+        }
+        else
+        {
+            MapDesignObj* mapDesignObj = MapDesignObject(param0, id, 0, 1);
+            if (mapDesignObj != null)
+            {
+                designObj = MapDesignObjectToDesignObject(mapDesignObj);
+                // The design object pointer is taken before the mapped object is closed, and that
+                // pointer is what gets returned.
+                Close((AcDbObject*)mapDesignObj);
+            }
+            UpdateLabelIDDone(param0);
+        }
+        return designObj;
+    }
+    /// <summary>
+    /// A null item is rejected with 0 before reaching AddItemToDesign.
+    /// </summary>
+    internal static unsafe int AddItem(CadDesignInterface* param0, ItemStruct* pItem)
+    {
+        int result;
+        if (pItem == null)
+        {
+            result = 0;
+        }
+        else
+        {
+            result = AddItemToDesign(param0, pItem);
+        }
+        return result;
+    }
+    /// <summary>
+    /// Resolves an item by id, preferring the fabrication job attached to this design interface. If
+    /// there is none, it builds a copy from the container in the database.
+    /// </summary>
+    internal static unsafe ItemStruct* FindItem(CadDesignInterface* param0, UniqueId* id)
+    {
+        ItemStruct* item = null;
+        // A null UID returns null without touching the job or the database.
+        if (IsNullUID(id) != 0)
+        {
+            item = null;
+        }
+        else
+        {
+            FabricationJob* currentPMJob = GetFabricationJobFromDesignInterface((DesignInterface*)param0);
+            if (currentPMJob != null)
+            {
+                // The -1 argument is passed through to GetItemFromJob unchanged.
+                item = GetItemFromJob(currentPMJob, id, -1);
+            }
+            else
+            {
+                MapsContainer* cont = GetContainerFromId(id, 0, 0);
+                if (cont != null)
+                {
+                    // The container is filled from the database before the copy is made, so the
+                    // copy reflects stored data. The container is closed after copying, and the
+                    // returned item is the copy.
+                    MapsContainerFillItemFromDB(cont);
+                    item = CreateItemCopy(cont, 1);
+                    Close((AcDbObject*)cont);
+                }
+            }
+        }
+        return item;
+    }
+    /// <summary>
+    /// Does nothing while AFill is null.
+    /// </summary>
+    internal static unsafe void RemoveService(CadDesignInterface* param0, int serviceId)
+    {
+        if (AFill != null)
+        {
+            // The 1 and the null are passed to CADFillAddService as given, so this removal goes
+            // through the add-service entry point.
+            CADFillAddService(AFill, serviceId, 1, null);
+        }
+    }
+    /// <summary>
+    /// Returns 0 without prompting while AFill is null. Otherwise the result of CADFillPickId is
+    /// returned as is.
+    /// </summary>
+    internal static unsafe int PromptForIds(CadDesignInterface* param0, UniqueIdArray* idList, char* pPromptText)
+    {
+        int num = 0;
+        if (AFill != null)
+        {
+            num = CADFillPickId(AFill, idList, pPromptText);
+        }
+        return num;
+    }
+
+    /// <summary>
+    /// Translates the bits of camSnaps into a separate flag set. Only bits 1, 2, 16, 64 and 4096
+    /// are read, and all other input bits are dropped. For example, camSnaps = 1 | 64 gives 1 | 8 =
+    /// 9, and camSnaps = 2 gives 512.
+    /// </summary>
+    internal static unsafe int ConvertSnapFlags(CadDesignInterface* param0, int camSnaps)
+    {
+        int flags = 0;
+        // An input of zero yields zero without testing any bit.
+        if (camSnaps != 0)
+        {
+            if ((camSnaps & 1) != 0)
+            {
+                flags |= 1;
+            }
+            if ((camSnaps & 2) != 0)
+            {
+                flags |= 512;
+            }
+            if ((camSnaps & 16) != 0)
+            {
+                flags |= 2;
+            }
+            if ((camSnaps & 64) != 0)
+            {
+                flags |= 8;
+            }
+            if ((camSnaps & 4096) != 0)
+            {
+                flags |= 32;
+            }
+        }
+        return flags;
+    }
+    /// <summary>
+    /// Forces an update on the mapped object and closes it. The result is always 0, found or not.
+    /// </summary>
+    internal static unsafe int ClearObjectFlag(CadDesignInterface* param0, UniqueId* id)
+    {
+        MapDesignObj* mapDesignObj = MapDesignObject(param0, id, 1, 1);
+        if (mapDesignObj != null)
+        {
+            ForceUpdate((AcDbObject*)mapDesignObj, true);
+            Close((AcDbObject*)mapDesignObj);
+        }
+        return 0;
+    }
+    /// <summary>
+    /// Returns 1 only when verification succeeded and an object was found and passed to Erase. In
+    /// every other case it returns 0.
+    /// </summary>
+    internal static unsafe int EraseDesignObject(CadDesignInterface* param0, UniqueId* objectId)
+    {
+        int num = 0;
+        if (UpdateLabelIDWithVerify(param0, 1) == 0)
+        {
+            num = 0;
+        }
+        else
+        {
+            // The final lookup argument here is 0, where the other hooks pass 1.
+            MapDesignObj* mapDesignObj = MapDesignObject(param0, objectId, 1, 0);
+            if (mapDesignObj != null)
+            {
+                num = 1;
+                Erase((AcDbObject*)mapDesignObj, true, true);
+                Close((AcDbObject*)mapDesignObj);
+            }
+            // The ID bracket is closed whenever verification succeeded, including when nothing was
+            // found.
+            UpdateLabelIDDone(param0);
+        }
+        return num;
+    }
+    internal static unsafe void NoOpMslId(CadMSLInterface* param0, UniqueId* id)
+    {
+    }
+    internal static unsafe void NoOpMslObject(CadMSLInterface* param0, MultipleServiceLineObj* obj)
+    {
+    }
+    internal static unsafe int ReturnZeroMsl(CadMSLInterface* param0, UniqueId* id, MapReal* elev, MapReal* angle)
+    {
+        return 0;
+    }
+    internal static unsafe void ClearJh(NativeListEight* param0)
+    {
+        DestroyNativeListEight(param0, 0);
+    }
+    internal static unsafe void ClearJi(NativeListNine* param0)
+    {
+        DestroyNativeListNine(param0, 0);
+    }
+    internal static unsafe void ReleaseJj(TimerRecord* param0)
+    {
+        DestroyTimerRecord(param0);
+    }
+    internal static unsafe void ClearHn(NativeListTen* param0)
+    {
+        DestroyNativeListTen(param0, 0);
+    }
+
+    internal static unsafe UniqueId* GetIdAt(UniqueIdArray* param0, int which)
+    {
+        return GetIdSlot(param0, which);
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool ObjectIdEquals(AcDbObjectId* param0, AcDbObjectId* param1)
+    {
+        // Ids compare equal only when their 64-bit words are identical.
+        return *(long*)param0 == *(long*)param1;
+    }
+    internal static unsafe void ClearCc(ChannelState* param0)
+    {
+        DestroyPickobjs(param0);
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealEqualToValue(MapReal* param0, double other)
+    {
+        double value = *(double*)param0;
+        // This is the same band test as IsRealEqual, taking a raw double as the second operand.
+        return value == other || (value > other - 0.000000001 && value < other + 0.000000001);
+    }
+
+    /// <summary>
+    /// Null is ignored, so freeing an unset pointer is harmless. Memory passed here should come
+    /// from AllocHeap, since both use acHeapAlloc and acHeapFree with a null heap.
+    /// </summary>
+    internal static unsafe void FreeHeap(void* param0)
+    {
+        if (param0 != null)
+        {
+            acHeapFree(null, param0);
+        }
+    }
+    internal static unsafe void* AllocHeap(ulong size)
+    {
+        return acHeapAlloc(null, size);
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsNullObjectId(AcDbObjectId* param0)
+    {
+        return *(long*)param0 == 0L;
+    }
+    internal static unsafe void ClearCz(UniqueIdArray* param0)
+    {
+        ResetUniqueIdVector(param0);
+    }
+    internal static unsafe void ClearIy(NativeListTwentyTwo* param0)
+    {
+        DestroyNativeListTwentyTwo(param0, 0);
+    }
+    internal static unsafe AnnotMod* GetAnnotModAt(RoutePlan* param0, int param1)
+    {
+        return GetAnnotModSlot(param0, param1);
+    }
+    internal static unsafe AcDbObjectId* GetObjectIdAt(SessionRecord* param0, int param1)
+    {
+        return GetSessionObjectId(param0, param1);
+    }
+    internal static unsafe void ClearBt(SessionRecord* param0)
+    {
+        DestroySessionRecord(param0);
+    }
+    internal static unsafe void ClearJo(NativeListEleven* param0)
+    {
+        DestroyNativeListEleven(param0, 0);
+    }
+    internal static unsafe void ClearJa(NativeListTwelve* param0)
+    {
+        DestroyNativeListTwelve(param0, 0);
+    }
+    /// <summary>
+    /// Appends what only when FindEntity, searching from index 0 up to checkupto, returns a
+    /// negative index. Returns 1 if it appended and 0 if the entity was already present.
+    /// </summary>
+    internal static unsafe int TryRemoveEntity(EntityArray* param0, AcDbEntity* what, int checkupto)
+    {
+        int result = 0;
+        if (FindEntity(param0, what, 0, checkupto) < 0)
+        {
+            AppendEntity(param0, what, -1);
+            result = 1;
+        }
+        return result;
+    }
+    internal static unsafe AcDbEntity* GetEntityAt(EntityArray* param0, int which)
+    {
+        return GetEntitySlot(param0, which, 0);
+    }
+    internal static unsafe void ClearLt(NativeListThirteen* param0)
+    {
+        DestroyNativeListThirteen(param0, 0);
+    }
+    internal static unsafe void ClearCa(NativeListFourteen* param0)
+    {
+        DestroyNativeListFourteen(param0, 0);
+    }
+    internal static unsafe void ClearCb(NativeListFifteen* param0)
+    {
+        DestroyNativeListFifteen(param0, 0);
+    }
+    internal static unsafe void ClearLl(NativeListSixteen* param0)
+    {
+        DestroyNativeListSixteen(param0, 0);
+    }
+    /// <summary>
+    /// Same find-then-append rule as TryRemoveEntity. It returns 1 only when the entry was absent
+    /// and has been appended.
+    /// </summary>
+    internal static unsafe int TryRemoveLayoutInfo(LayoutInfoArray* param0, DisplayableInformationByLayout* what, int checkupto)
+    {
+        int num = 0;
+        if (FindLayoutInfo(param0, what, 0, checkupto) < 0)
+        {
+            AppendLayoutInfo(param0, what, -1);
+            num = 1;
+        }
+        return num;
+    }
+    internal static unsafe void ClearCi(NativeListSeventeen* param0)
+    {
+        DestroyNativeListSeventeen(param0, 0);
+    }
+    internal static unsafe void ClearLi(NativeListEighteen* param0)
+    {
+        DestroyNativeListEighteen(param0, 0);
+    }
+    internal static unsafe Rect3D* GetRectAt(RectArray* param0, int which)
+    {
+        return GetRectSlot(param0, which);
+    }
+    internal static unsafe void ClearLd(RectArray* param0)
+    {
+        DestroyRectArray(param0);
+    }
+    internal static unsafe void ClearLg(NativeListNineteen* param0)
+    {
+        DestroyNativeListNineteen(param0, 0);
+    }
+    internal static unsafe ItemStruct* GetItemAt(ItemArray* param0, int which)
+    {
+        return GetItemSlot(param0, which, 0);
+    }
+    internal static unsafe void ClearMc(NativeListTwenty* param0)
+    {
+        DestroyNativeListTwenty(param0);
+    }
+    /// <summary>
+    /// The array is read as a pointer to its first element, and index is added without any bounds
+    /// check.
+    /// </summary>
+    internal static unsafe AcDbObjectId* GetObjectIdSlot(ObjectIdArray* param0, int index)
+    {
+        return *(AcDbObjectId**)param0 + index;
+    }
+    internal static unsafe AcDbObjectId* GetObjectIdAtIndex(ObjectIdArray* param0, int index)
+    {
+        return *(AcDbObjectId**)param0 + index;
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool ContainsObjectId(ObjectIdArray* param0, AcDbObjectId* value, int start)
+    {
+        // The search starts at start, so matches before that index are not seen. A result of -1
+        // means not found.
+        return IndexOf(param0, value, start) != -1;
+    }
+    internal static unsafe void ClearDm(HostRecordEleven* param0)
+    {
+        DestroyHostRecordEleven(param0, 0);
+    }
+    /// <summary>
+    /// The first field of the record is read as the base of a pointer array, and index is not
+    /// checked.
+    /// </summary>
+    internal static unsafe void** GetPointerSlot(HostRecordEleven* param0, int index)
+    {
+        return *(void***)param0 + index;
+    }
+    internal static unsafe void ClearBm(HostRecordSix* param0)
+    {
+        DestroyHostRecordSix(param0, 0);
+    }
+    internal static unsafe AcGePoint3d* GetPoint3dAt(HostRecordSix* param0, int index)
+    {
+        return *(AcGePoint3d**)param0 + index;
+    }
+    internal static unsafe void ClearHo(HostRecordTen* param0)
+    {
+        DestroyHostRecordTen(param0, 0);
+    }
+    internal static unsafe void ClearLb(HostRecordThree* param0)
+    {
+        DestroyHostRecordThree(param0, 0);
+    }
+    /// <summary>
+    /// Self-assignment is skipped so the copy never reads from a record it is overwriting.
+    /// </summary>
+    internal static unsafe HostRecordThree* AssignLb(HostRecordThree* param0, HostRecordThree* param1)
+    {
+        if (param0 != param1)
+        {
+            CopyHostRecordThree(param0, param1);
+        }
+        return param0;
+    }
+    internal static unsafe AcDbDatabase** GetDatabaseSlot(HostRecordThree* param0, int index)
+    {
+        return *(AcDbDatabase***)param0 + index;
+    }
+    internal static unsafe void ClearLf(HostRecordFive* param0)
+    {
+        DestroyHostRecordFive(param0, 0);
+    }
+    internal static unsafe AcGePoint2d* GetPoint2dAt(HostRecordFive* param0, int index)
+    {
+        return *(AcGePoint2d**)param0 + index;
+    }
+    /// <summary>
+    /// The 80 is the buffer length passed to acedGetInput and must not exceed the capacity of
+    /// InputBuffer.
+    /// </summary>
+    internal static unsafe int ReadInput(NativeBuffers.InputBuffer* buf)
+    {
+        return acedGetInput((char*)buf, 80uL);
+    }
+    /// <summary>
+    /// A zero first field means nothing is open, so Close is skipped. This makes releasing twice on
+    /// a zeroed value harmless.
+    /// </summary>
+    internal static unsafe void ReleaseMk(NativeValueFour* param0)
+    {
+        if (*(long*)param0 != 0L)
+        {
+            CloseNativeValueFour(param0);
+        }
+    }
+    /// <summary>
+    /// Returns the raw first field, which is null when the value has not been opened.
+    /// </summary>
+    internal static unsafe AcDbLayerTableRecord* GetLayerRecord(NativeValueFour* param0)
+    {
+        return *(AcDbLayerTableRecord**)param0;
+    }
+    internal static unsafe void SwapEntities(AcDbEntity** Swap1, AcDbEntity** Swap2)
+    {
+        AcDbEntity* temp = *Swap1;
+        *Swap1 = *Swap2;
+        *Swap2 = temp;
+    }
+    internal static unsafe void ReleaseMl(NativeValueEight* param0)
+    {
+        if (*(long*)param0 != 0L)
+        {
+            CloseNativeValueEight(param0);
+        }
+    }
+    internal static unsafe AcDbViewportTable* GetViewportTable(NativeValueEight* param0)
+    {
+        return *(AcDbViewportTable**)param0;
+    }
+    internal static unsafe void ReleaseMm(NativeValueSeven* param0)
+    {
+        if (*(long*)param0 != 0L)
+        {
+            CloseNativeValueSeven(param0);
+        }
+    }
+    internal static unsafe AcDbTextStyleTableRecord* GetTextStyleRecord(NativeValueSeven* param0)
+    {
+        return *(AcDbTextStyleTableRecord**)param0;
+    }
+    internal static unsafe void ReleaseMn(NativeValueFive* param0)
+    {
+        if (*(long*)param0 != 0L)
+        {
+            CloseNativeValueFive(param0);
+        }
+    }
+    internal static unsafe AcDbLayout* GetLayout(NativeValueFive* param0)
+    {
+        return *(AcDbLayout**)param0;
+    }
+    internal static unsafe void ReleaseMo(NativeValueThree* param0)
+    {
+        if (*(long*)param0 != 0L)
+        {
+            CloseNativeValueThree(param0);
+        }
+    }
+    internal static unsafe AcDbBlockTableRecord* GetBlockTableRecord(NativeValueThree* param0)
+    {
+        return *(AcDbBlockTableRecord**)param0;
+    }
+    /// <summary>
+    /// The 20 is the character capacity given for the handle text and must match the size of
+    /// HandleBuffer.
+    /// </summary>
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool TryGetHandleString(AcDbHandle* param0, NativeBuffers.HandleBuffer* buf)
+    {
+        return GetIntoAsciiBuffer(param0, (char*)buf, 20uL);
+    }
+    /// <summary>
+    /// The byte sizes are element counts times 8, the pointer size on a 64-bit process. For
+    /// example, nCount = 3 copies 24 bytes into a buffer of nBufLen * 8 bytes.
+    /// </summary>
+    internal static unsafe void CopyPointers(void** pDest, ulong nBufLen, void** pSource, ulong nCount, [MarshalAs(UnmanagedType.U1)] bool sameBuffer)
+    {
+        PrepareCopyPointers(sameBuffer, pDest, nBufLen, pSource, nCount);
+        // A zero count skips the copy call entirely, so an empty source needs no valid pointers.
+        if (nCount > 0)
+        {
+            // When source and destination share one buffer, the copy goes through the checked
+            // routine instead of the direct one.
+            if (sameBuffer)
+            {
+                CopyBytesChecked((void*)pDest, nBufLen * 8uL, (void*)pSource, nCount * 8uL);
+            }
+            else
+            {
+                CopyBytesDirect((void*)pDest, nBufLen * 8uL, (void*)pSource, nCount * 8uL);
+            }
+        }
+    }
+    internal static unsafe void ReleaseMs(NativeValueSix* param0)
+    {
+        if (*(long*)param0 != 0L)
+        {
+            CloseNativeValueSix(param0);
+        }
+    }
+    internal static unsafe void PrepareCopyPointers([MarshalAs(UnmanagedType.U1)] bool bSameBuffer, void** pDest, ulong nBufLen, void** pSource, ulong nCount)
+    {
+    }
+    /// <summary>
+    /// Database pointers are copied as 8-byte slots, the same as CopyPointers.
+    /// </summary>
+    internal static unsafe void CopyDatabases(AcDbDatabase** pDest, ulong nBufLen, AcDbDatabase** pSource, ulong nCount, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    {
+        PrepareCopyDatabases(bSameBuffer, pDest, nBufLen, pSource, nCount);
+        if (nCount > 0)
+        {
+            if (bSameBuffer)
+            {
+                CopyBytesChecked((void*)pDest, nBufLen * 8uL, (void*)pSource, nCount * 8uL);
+            }
+            else
+            {
+                CopyBytesDirect((void*)pDest, nBufLen * 8uL, (void*)pSource, nCount * 8uL);
+            }
+        }
+    }
+    /// <summary>
+    /// Ints are 4 bytes each, so nCount = 5 copies 20 bytes.
+    /// </summary>
+    internal static unsafe void CopyInts(int* pDest, ulong nBufLen, int* pSource, ulong nCount, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    {
+        PrepareCopyInts(bSameBuffer, pDest, nBufLen, pSource, nCount);
+        if (nCount > 0)
+        {
+            if (bSameBuffer)
+            {
+                CopyBytesChecked((void*)pDest, nBufLen * 4uL, (void*)pSource, nCount * 4uL);
+            }
+            else
+            {
+                CopyBytesDirect((void*)pDest, nBufLen * 4uL, (void*)pSource, nCount * 4uL);
+            }
+        }
+    }
+    /// <summary>
+    /// A 3D point is three doubles, 24 bytes each, so nCount = 2 copies 48 bytes.
+    /// </summary>
+    internal static unsafe void CopyPoints3d(AcGePoint3d* pDest, ulong nBufLen, AcGePoint3d* pSource, ulong nCount, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    {
+        PrepareCopyPoints3d(bSameBuffer, pDest, nBufLen, pSource, nCount);
+        if (nCount > 0)
+        {
+            if (bSameBuffer)
+            {
+                CopyBytesChecked((void*)pDest, nBufLen * 24uL, (void*)pSource, nCount * 24uL);
+            }
+            else
+            {
+                CopyBytesDirect((void*)pDest, nBufLen * 24uL, (void*)pSource, nCount * 24uL);
+            }
+        }
+    }
+    /// <summary>
+    /// A 2D point is two doubles, 16 bytes each, so nCount = 2 copies 32 bytes.
+    /// </summary>
+    internal static unsafe void CopyPoints2d(AcGePoint2d* pDest, ulong nBufLen, AcGePoint2d* pSource, ulong nCount, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    {
+        PrepareCopyPoints2d(bSameBuffer, pDest, nBufLen, pSource, nCount);
+        if (nCount > 0)
+        {
+            if (bSameBuffer)
+            {
+                CopyBytesChecked((void*)pDest, nBufLen * 16uL, (void*)pSource, nCount * 16uL);
+            }
+            else
+            {
+                CopyBytesDirect((void*)pDest, nBufLen * 16uL, (void*)pSource, nCount * 16uL);
+            }
+        }
+    }
+    internal static unsafe void PrepareCopyDatabases([MarshalAs(UnmanagedType.U1)] bool bSameBuffer, AcDbDatabase** pDest, ulong nBufLen, AcDbDatabase** pSource, ulong nCount)
+    {
+    }
+    internal static unsafe void PrepareCopyInts([MarshalAs(UnmanagedType.U1)] bool bSameBuffer, int* pDest, ulong nBufLen, int* pSource, ulong nCount)
+    {
+    }
+    internal static unsafe void PrepareCopyPoints3d([MarshalAs(UnmanagedType.U1)] bool bSameBuffer, AcGePoint3d* pDest, ulong nBufLen, AcGePoint3d* pSource, ulong nCount)
+    {
+    }
+    internal static unsafe void PrepareCopyPoints2d([MarshalAs(UnmanagedType.U1)] bool bSameBuffer, AcGePoint2d* pDest, ulong nBufLen, AcGePoint2d* pSource, ulong nCount)
+    {
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsNullHandle(AcDbHandle* param0)
+    {
+        return *(long*)param0 == 0L;
+    }
+    /// <summary>
+    /// Stores the stub pointer itself as the id's single word.
+    /// </summary>
+    internal static unsafe AcDbObjectId* SetObjectIdFromStub(AcDbObjectId* param0, AcDbStub* param1)
+    {
+        *(AcDbStub**)param0 = param1;
+        return param0;
+    }
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool IsRealNotEqual(MapReal* param0, MapReal* other)
+    {
+        double value = *(double*)param0;
+        double otherValue = *(double*)other;
+        // This is the exact complement of IsRealEqual. Values differing by 1e-9 or less, or
+        // exactly equal, are not unequal.
+        return value != otherValue && (value > otherValue + 0.000000001 || value < otherValue - 0.000000001);
+    }
+    /// <summary>
+    /// On a tie the first argument is returned.
+    /// </summary>
+    internal static int MinInt(int first, int second)
+    {
+        int result;
+        if (first > second)
+        {
+            result = second;
+        }
+        else
+        {
+            result = first;
+        }
+        return result;
+    }
+    /// <summary>
+    /// A handle is one 64-bit word, and zero means a null handle in IsNullHandle.
+    /// </summary>
+    internal static unsafe AcDbHandle* SetHandleValue(AcDbHandle* param0, ulong param1)
+    {
+        *(ulong*)param0 = param1;
+        return param0;
+    }
+    internal static unsafe Acad.ErrorStatus OpenDatabaseDefault(AcDbDatabase* param0, char* fileName, SecurityParams* pSecParams)
+    {
+        return SaveDatabase(param0, fileName, true, AcDb.AcDbDwgVersion.kDHL_CURRENT, pSecParams);
+    }
+    internal static unsafe void ClearCy(NativeListTwentyOne* param0)
+    {
+        DestroyNativeListTwentyOne(param0, 0);
+    }
+
+    internal static unsafe Acad.ErrorStatus GetDictionaryObject(AcDbDictionaryIterator* param0, AcDbObject** value, AcDb.OpenMode mode)
+    {
+        return GetIteratorObject(param0, value, mode);
+    }
+    internal static unsafe Acad.ErrorStatus OpenTextStyleRecord(AcDbTextStyleTableIterator* param0, AcDbTextStyleTableRecord** entry, AcDb.OpenMode openMode, [MarshalAs(UnmanagedType.U1)] bool openErasedRec)
+    {
+        return GetSymbolTableRecord((AcDbSymbolTableIterator*)param0, entry, openMode, openErasedRec);
+    }
+    internal static unsafe Acad.ErrorStatus OpenTextStyleTable(AcDbDatabase* param0, AcDbTextStyleTable** value, AcDb.OpenMode openMode)
+    {
+        return GetTextStyleTable(param0, value, openMode);
+    }
+    internal static unsafe AcDbHandle* CopyHandle(AcDbHandle* param0, AcDbHandle* param1)
+    {
+        *(long*)param0 = *(long*)param1;
+        return param0;
+    }
+    internal static unsafe AcDbHandle* ClearHandle(AcDbHandle* param0)
+    {
+        *(long*)param0 = 0L;
+        return param0;
+    }
+    internal static unsafe void ClearBn(ObjectIdArray* param0)
+    {
+        DestroyObjectIdArray(param0, 0);
+    }
+    internal static unsafe void delete(void* pointer, void* place)
+    {
+    }
+}

@@ -1,0 +1,277 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.IO;
+using Autodesk.Revit.UI;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.ApplicationServices;
+using Autodesk.Revit.DB.Structure;
+using Autodesk.Revit.DB.Architecture;
+using Autodesk.Revit.DB.Mechanical;
+using Autodesk.Revit.DB.Analysis;
+
+namespace RVTFabExchange.Export
+{
+    /// <summary>
+    /// One exported element with its connectors, written either as a text line or as bXML.
+    /// </summary>
+    class ElementConnectorData
+    {
+        public string type1;
+        public string type2;
+        public string[] service_names;
+        public string[] service_types;
+        public string guid;
+        public double InsulationThickness;
+        public double LiningThickness;
+        public string Level;
+
+        public double[] matrix;
+
+        public int splineControlCount;
+        public double[] splineControls;
+
+        public List<ConnectorData> connectors = new List<ConnectorData>();
+
+        public ElementConnectorData()
+        {
+            // A count of zero means no spline block is written.
+            splineControlCount = 0;
+        }
+
+        public void Write(StreamWriter streamWriter)
+        {
+            // With type1 "Duct", type2 "Elbow" and two connectors this starts
+            // "Duct,Elbow,Standard,2", and each connector then appends its own fields.
+            streamWriter.Write("{0},{1},Standard,{2}", type1, type2, connectors.Count);
+
+            foreach (ConnectorData cData in connectors)
+            {
+                cData.Write(streamWriter);
+            }
+
+            // The newline comes after all connectors, so each element takes exactly one line.
+            streamWriter.Write(streamWriter.NewLine);
+        }
+
+        public unsafe void WriteXml(bXMLManaged.bXMLWrapper bXMLWriter, IntPtr slx_root)
+        {
+            bXMLWriter.SetTextAttribute(slx_root, (int)bXMLManaged.TagAttributes.guid, this.guid);
+
+            IntPtr bxml_categories = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flextag);
+            // A blank type2 leaves type1 alone; otherwise "Duct" and "Elbow" give "Duct_Elbow".
+            string strCombined = type1;
+            if (type2.Trim() != String.Empty)
+                strCombined = strCombined  + "_" + type2;
+            bXMLWriter.SetText(bxml_categories, strCombined);
+
+            //Service combined string
+            IntPtr bxml_problems = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flexconnectors);
+            string strService = string.Empty;
+            // service_names, when set, must have at least as many entries as service_types,
+            // because it is read at the same index.
+            for (int i = 0; this.service_types != null && (i < this.service_types.Count()); i++)
+            {
+                strService = this.service_types[i];
+                if (service_names != null && !string.IsNullOrEmpty(service_names[i]))
+                    strService = strService + "_" + this.service_names[i];
+            }
+            // Missing or empty service types are written as "Not_Set".
+            if (string.IsNullOrEmpty(strService))
+                strService = "Not_Set";
+
+            IntPtr bxml_statuses = bXMLWriter.AddChildElement(bxml_problems, (int)bXMLManaged.XmlTags.guid);
+            bXMLWriter.SetText(bxml_statuses, strService);
+
+            // Insulation takes precedence, so when both thicknesses are positive only the
+            // insulation is written, as "Outside".
+            if (InsulationThickness > 0 || LiningThickness > 0)
+            {
+                string strValue;
+                Double dblValue;
+
+                if (InsulationThickness > 0)
+                {
+                    strValue = "Outside";
+                    dblValue = InsulationThickness;
+                }
+                else
+                {
+                    strValue = "Inside";
+                    dblValue = LiningThickness;
+                }
+
+                IntPtr bxml_sheet_number = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flexhost);
+                IntPtr bxml_sheet_number_string = bXMLWriter.AddChildElement(bxml_sheet_number, (int)bXMLManaged.TagAttributes.type);
+                bXMLWriter.SetText(bxml_sheet_number_string, strValue);
+
+                IntPtr bxml_sheet_name = bXMLWriter.AddChildElement(bxml_sheet_number, (int)bXMLManaged.XmlTags.flexthickness);
+                bXMLWriter.SetReal(bxml_sheet_name, dblValue);
+            }
+
+            if (!string.IsNullOrEmpty(this.Level))
+            {
+                IntPtr bxml_site_address = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flexfunction);
+                IntPtr bxml_site_address_string = bXMLWriter.AddChildElement(bxml_site_address, (int)bXMLManaged.XmlTags.flextag);
+                bXMLWriter.SetText(bxml_site_address_string, this.Level);
+            }
+
+            // matrix must hold at least 16 values, since 16 are read through the pointer.
+            if (matrix != null)
+            {
+                IntPtr bxml_matrix_16 = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flextrans);
+                // fixed pins the array so it cannot move while the writer reads it through the
+                // pointer.
+                fixed (double* pMatrix = matrix)
+                {
+                    double* pMatrix16 = pMatrix;
+                    bXMLWriter.SetRealArray(bxml_matrix_16, pMatrix16, 16);
+                }
+            }
+
+            // splineControls must hold three values per control, one x,y,z triple each; a count of
+            // 4 reads 12 values.
+            if (splineControlCount > 0)
+            {
+                IntPtr bxml_controls_list = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.structure);
+                bXMLWriter.SetAttribute(bxml_controls_list, "key", "Flex spline controls");
+
+                fixed (double* pMatrix = splineControls)
+                {
+                    double* pMatrixControls = pMatrix;
+                    for (int i = 0; i < splineControlCount; i++)
+                    {
+                        IntPtr bxml_control = bXMLWriter.AddChildElement(bxml_controls_list, (int)bXMLManaged.XmlTags.item);
+                        bXMLWriter.SetRealArray(bxml_control, pMatrixControls, 3);
+                        pMatrixControls += 3;
+                    }
+                }
+            }
+
+            // The connector container is always added, even when the list is empty.
+            IntPtr bxml_connectors = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.TagAttributes.version);
+            foreach (ConnectorData cData in connectors)
+            {
+                cData.WriteXml(bXMLWriter, bxml_connectors);
+            }
+
+
+        }
+    }
+
+    /// <summary>
+    /// One connector of an element. Location, NormalVector and WidthVector must be set for both
+    /// writers, and ProjectedOrigin is optional and written only as bXML.
+    /// </summary>
+    class ConnectorData
+    {
+        public string Shape;
+        public double Height;
+        public double Width;
+        public XYZ Location;
+        public XYZ ProjectedOrigin;
+        public XYZ NormalVector;
+        public XYZ WidthVector;
+        public bool Source;
+        public string Service; //System name or Address
+
+        public void Write(StreamWriter streamWriter)
+        {
+            // Numbers here use the current culture's formatting.
+            streamWriter.Write(",{0}", Shape);
+
+            // Width comes first, so a width of 12 and a height of 8 give ",12x8".
+            streamWriter.Write(",{0}x{1}", Width, Height);
+
+            // Source, Service and ProjectedOrigin are not part of the text line.
+            streamWriter.Write(",({0},{1},{2})", Location.X, Location.Y, Location.Z);
+
+            streamWriter.Write(",({0},{1},{2})", NormalVector.X, NormalVector.Y, NormalVector.Z);
+
+            streamWriter.Write(",({0},{1},{2})", WidthVector.X, WidthVector.Y, WidthVector.Z);
+        }
+
+        public unsafe void WriteXml(bXMLManaged.bXMLWrapper bXMLWriter, IntPtr slx_root)
+        {
+            // One three-value buffer is refilled for each point and written out before the next
+            // fill.
+            double[] pts = new double[3];
+            IntPtr bxml_port = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.typicalvertexid);
+
+            IntPtr bxml_service = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.guid);
+            bXMLWriter.SetText(bxml_service, this.Service);
+
+            IntPtr bxml_source = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexsource);
+            bXMLWriter.SetTextAttribute(bxml_source, (int)bXMLManaged.TagAttributes.type, "bool");
+            bXMLWriter.SetBool(bxml_source, this.Source);
+
+            IntPtr bxml_shape = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexshape);
+            bXMLWriter.SetText(bxml_shape, this.Shape);
+
+            IntPtr bxml_height = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexradius);
+            bXMLWriter.SetTextAttribute(bxml_height, (int)bXMLManaged.TagAttributes.type, "real");
+            bXMLWriter.SetReal(bxml_height, this.Height);
+
+            IntPtr bxml_width = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexrotationmatrix);
+            bXMLWriter.SetTextAttribute(bxml_width, (int)bXMLManaged.TagAttributes.type, "real");
+            bXMLWriter.SetReal(bxml_width, this.Width);
+
+            IntPtr bxml_location = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.point);
+            bXMLWriter.SetTextAttribute(bxml_location, (int)bXMLManaged.TagAttributes.type, "real[3]");
+            {
+                pts[0] = Location.X;
+                pts[1] = Location.Y;
+                pts[2] = Location.Z;
+                fixed (double* pMatrix = pts)
+                {
+                    double* pMatrix3 = pMatrix;
+                    bXMLWriter.SetRealArray(bxml_location, pMatrix3, 3);
+                }
+            }
+
+            // The projected origin is emitted only when it has been set.
+            if (ProjectedOrigin != null)
+            {
+                IntPtr bxml_projectedorigin = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexscale);
+                bXMLWriter.SetTextAttribute(bxml_projectedorigin, (int)bXMLManaged.TagAttributes.type, "real[3]");
+                {
+                    pts[0] = ProjectedOrigin.X;
+                    pts[1] = ProjectedOrigin.Y;
+                    pts[2] = ProjectedOrigin.Z;
+                    fixed (double* pMatrix = pts)
+                    {
+                        double* pMatrix3 = pMatrix;
+                        bXMLWriter.SetRealArray(bxml_projectedorigin, pMatrix3, 3);
+                    }
+                }
+            }
+
+
+            IntPtr bxml_normal = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.pointnum);
+            bXMLWriter.SetTextAttribute(bxml_normal, (int)bXMLManaged.TagAttributes.type, "real[3]");
+            {
+                pts[0] = NormalVector.X;
+                pts[1] = NormalVector.Y;
+                pts[2] = NormalVector.Z;
+                fixed (double* pMatrix = pts)
+                {
+                    double* pMatrix3 = pMatrix;
+                    bXMLWriter.SetRealArray(bxml_normal, pMatrix3, 3);
+                }
+            }
+
+            IntPtr bxml_heightvector = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexreferencevector);
+            bXMLWriter.SetTextAttribute(bxml_heightvector, (int)bXMLManaged.TagAttributes.type, "real[3]");
+            {
+                pts[0] = WidthVector.X;
+                pts[1] = WidthVector.Y;
+                pts[2] = WidthVector.Z;
+                fixed (double* pMatrix = pts)
+                {
+                    double* pMatrix3 = pMatrix;
+                    bXMLWriter.SetRealArray(bxml_heightvector, pMatrix3, 3);
+                }
+            }
+        }
+    }
+}

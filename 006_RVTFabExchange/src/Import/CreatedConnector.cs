@@ -1,0 +1,57 @@
+using Autodesk.Revit.DB;
+
+namespace RVTFabExchange.Import
+{
+    /// <summary>
+    /// Contains a connector and the authority about it
+    /// </summary>
+    class CreatedConnector
+    {
+        /// <summary>
+        /// Status of created connector
+        /// </summary>
+        public enum State { NotRquiredYet, RequieredByFitting, SecondTimeRequiered }
+        /// <summary>
+        /// Which type of family created and owns this created connector
+        /// </summary>
+        public enum ModelType { MEPCurve, Fitting, Family }
+
+        /// <summary>
+        /// Created connector
+        /// </summary>
+        public Connector Connector { get; set; }
+        /// <summary>
+        /// Status of created connector
+        /// </summary>
+        public State Status { get; set; }
+        /// <summary>
+        /// Which type of family created and owns this created connector
+        /// </summary>
+        public ModelType Type { get; set; }
+
+        /// <summary>
+        /// Constructor
+        /// </summary>
+        /// <param name="connector">Created connector</param>
+        /// <param name="type">Which type of family created and owns this created connector</param>
+        public CreatedConnector(Connector connector, ModelType type)
+        {
+            // Status starts at NotRquiredYet regardless of the connector's state in the model.
+            Connector = connector;
+            Status = State.NotRquiredYet;
+            Type = type;
+        }
+
+        /// <summary>
+        /// Require this connector and set Status to RequieredByFitting
+        /// </summary>
+        /// <returns>Connector</returns>
+        public Connector RequireConnector()
+        {
+            // Sets RequieredByFitting even when the status was already SecondTimeRequiered.
+            // Nothing here moves a connector to SecondTimeRequiered; only the Status setter can.
+            Status = State.RequieredByFitting;
+            return Connector;
+        }
+    }
+}
