@@ -61,11 +61,11 @@ namespace FabCloudAccess
         /// are appended to them; without it, HttpClient would replace the last path segment
         /// instead.
         /// </summary>
-        private const string ProductionLandingPage = "https://landing-prod.example/";
-        private const string ProductionElb = @"https://elb-prod.example/";
+        private static string ProductionLandingPage => Properties.Settings.Default.ProductionLandingPage;
+        private static string ProductionElb => Properties.Settings.Default.ProductionElb;
 
-        private const string StagingLandingPage = "https://landing-staging.example/";
-        private const string StagingElb = "https://elb-staging.example/";
+        private static string StagingLandingPage => Properties.Settings.Default.StagingLandingPage;
+        private static string StagingElb => Properties.Settings.Default.StagingElb;
 
         /// <summary>
         /// Finds the Glue add-in for versionYear, signs the user in, and hands the add-in a signed

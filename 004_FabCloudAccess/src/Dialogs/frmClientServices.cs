@@ -50,7 +50,7 @@ namespace FabCloudAccess.Dialogs
             //Set the Job Name and Id
             if (!String.IsNullOrEmpty(jobId) && !String.IsNullOrEmpty(jobName))
             {
-                string strUri = frmClientServices.ProductionLandingPage;
+                string strUri = Properties.Settings.Default.ProductionLandingPage;
                 Dictionary<string, string> postData = new Dictionary<string, string>();
                 postData.Add("ads-fab-token", WebServicesManager.Instance.AccessToken);
                 postData.Add("userGUID", WebServicesManager.Instance.UserId);

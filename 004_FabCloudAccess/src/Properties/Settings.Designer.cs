@@ -12,5 +12,41 @@ namespace FabCloudAccess.Properties {
                 return defaultInstance;
             }
         }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("https://landing-prod.example/")]
+        public string ProductionLandingPage {
+            get {
+                return ((string)(this["ProductionLandingPage"]));
+            }
+        }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("https://elb-prod.example/")]
+        public string ProductionElb {
+            get {
+                return ((string)(this["ProductionElb"]));
+            }
+        }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("https://landing-staging.example/")]
+        public string StagingLandingPage {
+            get {
+                return ((string)(this["StagingLandingPage"]));
+            }
+        }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("https://elb-staging.example/")]
+        public string StagingElb {
+            get {
+                return ((string)(this["StagingElb"]));
+            }
+        }
     }
 }
