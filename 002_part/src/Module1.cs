@@ -171,12 +171,6 @@ internal unsafe partial class Module1
         *Swap1 = *Swap2;
         *Swap2 = temp;
     }
-    internal static unsafe void SwapInts(int* Swap1, int* Swap2)
-    {
-        int temp = *Swap1;
-        *Swap1 = *Swap2;
-        *Swap2 = temp;
-    }
     /// <summary>
     /// On a tie the first argument is returned, the same value either way.
     /// </summary>

@@ -327,9 +327,6 @@ internal partial class Module1 {
     internal static unsafe MapsDbArchive* IdentityMapsDbArchive(MapsDbArchive* self) {
         return self;
     }
-    internal static unsafe uint GetViewportDrawFlags(AcGiDrawable* self, AcGiViewportDraw* viewportDraw) {
-        return 0u;
-    }
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     internal static unsafe bool IsDrawableExtentsEmpty(AcGiDrawable* self, AcDbExtents* extents) {
         return false;
@@ -337,9 +334,6 @@ internal partial class Module1 {
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     internal static unsafe bool IsDrawableRangeValid(AcGiDrawable* self, ulong subentId, ulong mouseFlags, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool reset) {
         return false;
-    }
-    internal static unsafe AcGiDrawable.DrawableType GetDrawableType(AcGiDrawable* self) {
-        return AcGiDrawable.DrawableType.kGeometry;
     }
     internal static unsafe void ResetSlotT(OpaqueRecord41* self) {
         FreeOpaqueRecord41(self, 0);
@@ -371,14 +365,6 @@ internal partial class Module1 {
         if (*(long*)self != 0L) {
             DeleteBlockE((ReleaseBlockE*)self);
         }
-    }
-    /// <summary>
-    /// Swaps only the two pointers. The objects they point to are not touched.
-    /// </summary>
-    internal static unsafe void SwapDuctEndInfo(DuctEndInfo** Swap1, DuctEndInfo** Swap2) {
-        DuctEndInfo* temp = *Swap1;
-        *Swap1 = *Swap2;
-        *Swap2 = temp;
     }
     internal static unsafe int GetDimensionTag(Dimension* self) {
         return -1987766892;
@@ -511,9 +497,6 @@ internal partial class Module1 {
         if (*(long*)self != 0L) {
             DeleteBlockL(self);
         }
-    }
-    internal static unsafe AppEntry* GetAppVar() {
-        return (AppEntry*)GetAppInterface();
     }
     internal static int GetFromStretchReactor() {
         return fromStretchReactor;
