@@ -164,7 +164,7 @@ namespace RVTFabExchange
                     string exportedFileType = Path.GetExtension(fileName).ToUpper();
                     // Units are imperial only when the document's display unit system is IMPERIAL;
                     // anything else is treated as metric.
-                    ElementConnectorDataExtractor extractor = new ElementConnectorDataExtractor(commandData, Application.DesignLineElements, Application.GraphicsElements, dlg.FileName, ActiveDocument.DisplayUnitSystem == DisplayUnit.IMPERIAL, exportedFileType);
+                    ElementConnectorDataExtractor extractor = new ElementConnectorDataExtractor(commandData, Application.DesignLineElements, Application.GraphicsElements, dlg.FileName, ActiveDocument.DisplayUnitSystem != DisplayUnit.IMPERIAL, exportedFileType);
                     extractor.ExtractData(useSharedCoords);
 
                     res = Autodesk.Revit.UI.Result.Succeeded;

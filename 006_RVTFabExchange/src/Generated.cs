@@ -11,6 +11,7 @@ namespace RVTFabExchange
       Dimension,
       Constant,
       Calculation,
+      NoMatch,
    };
 
    /// <summary>

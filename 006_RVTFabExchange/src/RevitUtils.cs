@@ -11,7 +11,6 @@ using Autodesk.Revit.DB.Mechanical;
 using Autodesk.Revit.DB.Plumbing;
 using Autodesk.Revit.UI;
 using RVTFabExchange.Import;
-using Utils;
 
 namespace RVTFabExchange
 {

@@ -56,9 +56,9 @@ namespace RVTFabExchange.Export
 
         public unsafe void WriteXml(bXMLManaged.bXMLWrapper bXMLWriter, IntPtr slx_root)
         {
-            bXMLWriter.SetTextAttribute(slx_root, (int)bXMLManaged.TagAttributes.guid, this.guid);
+            bXMLWriter.SetTextAttribute(slx_root, (int)XmlTags.SLX_GUID, this.guid);
 
-            IntPtr bxml_categories = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flextag);
+            IntPtr bxml_categories = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_NAME);
             // A blank type2 leaves type1 alone; otherwise "Duct" and "Elbow" give "Duct_Elbow".
             string strCombined = type1;
             if (type2.Trim() != String.Empty)
@@ -66,7 +66,7 @@ namespace RVTFabExchange.Export
             bXMLWriter.SetText(bxml_categories, strCombined);
 
             //Service combined string
-            IntPtr bxml_problems = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flexconnectors);
+            IntPtr bxml_problems = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SERVICES);
             string strService = string.Empty;
             // service_names, when set, must have at least as many entries as service_types,
             // because it is read at the same index.
@@ -80,7 +80,7 @@ namespace RVTFabExchange.Export
             if (string.IsNullOrEmpty(strService))
                 strService = "Not_Set";
 
-            IntPtr bxml_statuses = bXMLWriter.AddChildElement(bxml_problems, (int)bXMLManaged.XmlTags.guid);
+            IntPtr bxml_statuses = bXMLWriter.AddChildElement(bxml_problems, (int)XmlTags.SLX_SERVICE);
             bXMLWriter.SetText(bxml_statuses, strService);
 
             // Insulation takes precedence, so when both thicknesses are positive only the
@@ -101,25 +101,25 @@ namespace RVTFabExchange.Export
                     dblValue = LiningThickness;
                 }
 
-                IntPtr bxml_sheet_number = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flexhost);
-                IntPtr bxml_sheet_number_string = bXMLWriter.AddChildElement(bxml_sheet_number, (int)bXMLManaged.TagAttributes.type);
+                IntPtr bxml_sheet_number = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_INSULATION);
+                IntPtr bxml_sheet_number_string = bXMLWriter.AddChildElement(bxml_sheet_number, (int)XmlTags.SLX_TYPE);
                 bXMLWriter.SetText(bxml_sheet_number_string, strValue);
 
-                IntPtr bxml_sheet_name = bXMLWriter.AddChildElement(bxml_sheet_number, (int)bXMLManaged.XmlTags.flexthickness);
+                IntPtr bxml_sheet_name = bXMLWriter.AddChildElement(bxml_sheet_number, (int)XmlTags.SLX_GAUGE);
                 bXMLWriter.SetReal(bxml_sheet_name, dblValue);
             }
 
             if (!string.IsNullOrEmpty(this.Level))
             {
-                IntPtr bxml_site_address = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flexfunction);
-                IntPtr bxml_site_address_string = bXMLWriter.AddChildElement(bxml_site_address, (int)bXMLManaged.XmlTags.flextag);
+                IntPtr bxml_site_address = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SECTION);
+                IntPtr bxml_site_address_string = bXMLWriter.AddChildElement(bxml_site_address, (int)XmlTags.SLX_NAME);
                 bXMLWriter.SetText(bxml_site_address_string, this.Level);
             }
 
             // matrix must hold at least 16 values, since 16 are read through the pointer.
             if (matrix != null)
             {
-                IntPtr bxml_matrix_16 = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.flextrans);
+                IntPtr bxml_matrix_16 = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_MATRIX);
                 // fixed pins the array so it cannot move while the writer reads it through the
                 // pointer.
                 fixed (double* pMatrix = matrix)
@@ -133,7 +133,7 @@ namespace RVTFabExchange.Export
             // 4 reads 12 values.
             if (splineControlCount > 0)
             {
-                IntPtr bxml_controls_list = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.structure);
+                IntPtr bxml_controls_list = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_VERTICES);
                 bXMLWriter.SetAttribute(bxml_controls_list, "key", "Flex spline controls");
 
                 fixed (double* pMatrix = splineControls)
@@ -141,7 +141,7 @@ namespace RVTFabExchange.Export
                     double* pMatrixControls = pMatrix;
                     for (int i = 0; i < splineControlCount; i++)
                     {
-                        IntPtr bxml_control = bXMLWriter.AddChildElement(bxml_controls_list, (int)bXMLManaged.XmlTags.item);
+                        IntPtr bxml_control = bXMLWriter.AddChildElement(bxml_controls_list, (int)XmlTags.SLX_XYZ);
                         bXMLWriter.SetRealArray(bxml_control, pMatrixControls, 3);
                         pMatrixControls += 3;
                     }
@@ -149,7 +149,7 @@ namespace RVTFabExchange.Export
             }
 
             // The connector container is always added, even when the list is empty.
-            IntPtr bxml_connectors = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.TagAttributes.version);
+            IntPtr bxml_connectors = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_CONNECTORS);
             foreach (ConnectorData cData in connectors)
             {
                 cData.WriteXml(bXMLWriter, bxml_connectors);
@@ -196,28 +196,28 @@ namespace RVTFabExchange.Export
             // One three-value buffer is refilled for each point and written out before the next
             // fill.
             double[] pts = new double[3];
-            IntPtr bxml_port = bXMLWriter.AddChildElement(slx_root, (int)bXMLManaged.XmlTags.typicalvertexid);
+            IntPtr bxml_port = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_CONNECTOR);
 
-            IntPtr bxml_service = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.guid);
+            IntPtr bxml_service = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_SERVICE);
             bXMLWriter.SetText(bxml_service, this.Service);
 
-            IntPtr bxml_source = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexsource);
-            bXMLWriter.SetTextAttribute(bxml_source, (int)bXMLManaged.TagAttributes.type, "bool");
+            IntPtr bxml_source = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_SOURCE);
+            bXMLWriter.SetTextAttribute(bxml_source, (int)XmlTags.SLX_TYPE, "bool");
             bXMLWriter.SetBool(bxml_source, this.Source);
 
-            IntPtr bxml_shape = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexshape);
+            IntPtr bxml_shape = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_SHAPE);
             bXMLWriter.SetText(bxml_shape, this.Shape);
 
-            IntPtr bxml_height = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexradius);
-            bXMLWriter.SetTextAttribute(bxml_height, (int)bXMLManaged.TagAttributes.type, "real");
+            IntPtr bxml_height = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_HEIGHT);
+            bXMLWriter.SetTextAttribute(bxml_height, (int)XmlTags.SLX_TYPE, "real");
             bXMLWriter.SetReal(bxml_height, this.Height);
 
-            IntPtr bxml_width = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexrotationmatrix);
-            bXMLWriter.SetTextAttribute(bxml_width, (int)bXMLManaged.TagAttributes.type, "real");
+            IntPtr bxml_width = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_WIDTH);
+            bXMLWriter.SetTextAttribute(bxml_width, (int)XmlTags.SLX_TYPE, "real");
             bXMLWriter.SetReal(bxml_width, this.Width);
 
-            IntPtr bxml_location = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.point);
-            bXMLWriter.SetTextAttribute(bxml_location, (int)bXMLManaged.TagAttributes.type, "real[3]");
+            IntPtr bxml_location = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_ORIGIN);
+            bXMLWriter.SetTextAttribute(bxml_location, (int)XmlTags.SLX_TYPE, "real[3]");
             {
                 pts[0] = Location.X;
                 pts[1] = Location.Y;
@@ -232,8 +232,8 @@ namespace RVTFabExchange.Export
             // The projected origin is emitted only when it has been set.
             if (ProjectedOrigin != null)
             {
-                IntPtr bxml_projectedorigin = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexscale);
-                bXMLWriter.SetTextAttribute(bxml_projectedorigin, (int)bXMLManaged.TagAttributes.type, "real[3]");
+                IntPtr bxml_projectedorigin = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_PORIGIN);
+                bXMLWriter.SetTextAttribute(bxml_projectedorigin, (int)XmlTags.SLX_TYPE, "real[3]");
                 {
                     pts[0] = ProjectedOrigin.X;
                     pts[1] = ProjectedOrigin.Y;
@@ -247,8 +247,8 @@ namespace RVTFabExchange.Export
             }
 
 
-            IntPtr bxml_normal = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.pointnum);
-            bXMLWriter.SetTextAttribute(bxml_normal, (int)bXMLManaged.TagAttributes.type, "real[3]");
+            IntPtr bxml_normal = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_NORM);
+            bXMLWriter.SetTextAttribute(bxml_normal, (int)XmlTags.SLX_TYPE, "real[3]");
             {
                 pts[0] = NormalVector.X;
                 pts[1] = NormalVector.Y;
@@ -260,8 +260,8 @@ namespace RVTFabExchange.Export
                 }
             }
 
-            IntPtr bxml_heightvector = bXMLWriter.AddChildElement(bxml_port, (int)bXMLManaged.XmlTags.flexreferencevector);
-            bXMLWriter.SetTextAttribute(bxml_heightvector, (int)bXMLManaged.TagAttributes.type, "real[3]");
+            IntPtr bxml_heightvector = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_RIGHT);
+            bXMLWriter.SetTextAttribute(bxml_heightvector, (int)XmlTags.SLX_TYPE, "real[3]");
             {
                 pts[0] = WidthVector.X;
                 pts[1] = WidthVector.Y;

@@ -533,8 +533,8 @@ namespace RVTFabExchange.Export
                 if (xml)
                 {
                     bXmlUtils.InitTagArray(bXMLWriter);
-                    IntPtr slx_root_graph = bXMLWriter.AddRootElement((uint)bXmlXmlTag.SLXgraph);
-                    slx_root = bXMLWriter.AddChildElement(slx_root_graph, (uint)bXmlXmlTag.SLXcomponent);
+                    IntPtr slx_root_graph = bXMLWriter.AddRootElement((int)XmlTags.SLX_DOC);
+                    slx_root = bXMLWriter.AddChildElement(slx_root_graph, (int)XmlTags.SLX_OBJECTS);
 
                     bool isMetric = cmdData.Application.ActiveUIDocument.Document.DisplayUnitSystem == DisplayUnit.METRIC;
                     graphicsExtractor = new ElementGraphicsExtractor(cmdData, ViewDetailLevel.Fine, bXMLWriter, isMetric);
@@ -556,7 +556,7 @@ namespace RVTFabExchange.Export
 
                 progressForm = new ProgressForm();
                 progressForm.progressBar.Maximum = elements.Count();
-                progressForm.Show(new WindowHandle(Application.Revit_hWnd));
+                progressForm.Show(Application.Revit_hWnd == IntPtr.Zero ? null : new WindowHandle(Application.Revit_hWnd));
 
                 foreach (Element element in elements)
                 {
@@ -685,11 +685,10 @@ namespace RVTFabExchange.Export
 
                                     if (useSharedCoords)
                                     {
-                                        // On the shared-coordinates path the origin is still the
-                                        // identity origin (0,0,0), not the connector position,
-                                        // before it is transformed.
+                                        // On the shared-coordinates path the connector position
+                                        // is moved to the shared co-ordinates.
                                         transform.Origin = projectPositionTransform.OfPoint(
-                                            transform.Origin * conversionFactor);
+                                            connector.CoordinateSystem.Origin * conversionFactor);
                                         transform.BasisX = projectPositionTransform.OfVector(
                                             transform.BasisX);
                                         transform.BasisY = projectPositionTransform.OfVector(
@@ -740,7 +739,7 @@ namespace RVTFabExchange.Export
                             data.LiningThickness = Math.Round(RevitUtils.GetLiningThickness(element) *
                                                 conversionFactor, 2);
 
-                            IntPtr slx_component = bXMLWriter.AddChildElement(slx_root, (uint)bXmlXmlTag.SLXchild);
+                            IntPtr slx_component = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_OBJECT);
                             data.WriteXml(bXMLWriter, slx_component);
                             dataExtractor.Write(element, slx_component);
 

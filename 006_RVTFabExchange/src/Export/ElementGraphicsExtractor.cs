@@ -97,7 +97,7 @@ namespace RVTFabExchange.Export
             GeometryElement gElement = element.get_Geometry(options);
             if (gElement != null)
             {
-                IntPtr slx_component = bXMLWriter.AddChildElement(slx_root, (uint)bXmlXmlTag.SLXcomponent);
+                IntPtr slx_component = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_GEOMETRY);
 
                 GeometryElement transformed = gElement.GetTransformed(Transform.Identity);
                 WriteObjects(transformed, Transform.Identity,

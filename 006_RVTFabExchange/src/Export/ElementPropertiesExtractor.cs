@@ -55,10 +55,10 @@ namespace RVTFabExchange.Export
                         double fValue = (parameter.AsDouble() * GetConversionFactor(definition.ParameterType));
                         string mname = parameter.Definition.Name;
 
-                        IntPtr slx_metadata = bXMLWriter.AddChildElement(slx_root, (uint)bXmlXmlTag.SLXaccaux);
+                        IntPtr slx_metadata = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_PROPERTY);
 
-                        bXMLWriter.SetTextAttribute(slx_metadata, (uint)bXmlXmlTag.SLXtype, mname);
-                        bXMLWriter.SetTextAttribute(slx_metadata, (uint)bXmlXmlTag.SLXitemtagsys, "real");
+                        bXMLWriter.SetTextAttribute(slx_metadata, (int)XmlTags.SLX_NAME, mname);
+                        bXMLWriter.SetTextAttribute(slx_metadata, (int)XmlTags.SLX_TYPE, "real");
                         bXMLWriter.SetReal(slx_metadata, fValue);
                     }
                 }
@@ -72,8 +72,8 @@ namespace RVTFabExchange.Export
         public bool Write(Element element, IntPtr slx_root)
         {
             ParameterSet instanceParameters = element.Parameters;
-            IntPtr slx_metadata_prop = bXMLWriter.AddChildElement(slx_root, (uint)bXmlXmlTag.SLXaugment);
-            bXMLWriter.SetTextAttribute(slx_metadata_prop, (uint)bXmlXmlTag.SLXname, "Dimensions");
+            IntPtr slx_metadata_prop = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_PROPERTIES);
+            bXMLWriter.SetTextAttribute(slx_metadata_prop, (int)XmlTags.SLX_GROUP, "Dimensions");
 
             if (!instanceParameters.IsEmpty)
             {

@@ -19,7 +19,7 @@ namespace RVTFabExchange.Export
         {
             // FileName is resolved against the folder of the host process's main executable, not
             // the current directory.
-            fileName = Process.GetCurrentProcess().MainModule.FileName;
+            fileName = AppDomain.CurrentDomain.BaseDirectory;
             fileName = Path.GetDirectoryName(fileName);
             fileName = Path.Combine(fileName, FileName);
         }

@@ -14,7 +14,7 @@ namespace RVTFabExchange.Import
         /// <summary>
         /// Which type of family created and owns this created connector
         /// </summary>
-        public enum ModelType { MEPCurve, Fitting, Family }
+        public enum ModelType { MEPCurve, FittingFamilyInstance, SimpleFamilyInstance }
 
         /// <summary>
         /// Created connector

@@ -48,7 +48,7 @@ namespace RVTFabExchange.Import
                 GenerateInMemory = true,
                 GenerateExecutable = false
             };
-            compilerParams.ReferencedAssemblies.Add("system.dll");
+            compilerParams.ReferencedAssemblies.Add("System.dll");
 
             // The formula becomes the return expression verbatim, so C# integer rules apply: "1/2"
             // yields 0 and "1.0/2" yields 0.5.

@@ -5,6 +5,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Windows.Forms;
 using System.Xml.Serialization;
+using RVTFabExchange.Export;
 
 namespace RVTFabExchange.Import
 {

@@ -6,6 +6,7 @@ using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
+using RVTFabExchange.Export;
 
 
 namespace RVTFabExchange.Import
@@ -56,7 +57,7 @@ namespace RVTFabExchange.Import
             Text = "MAP Import";
             toolStripStatusBIXFile.Text = BIXfamilyMappingFile;
             importedFamilyItemList.DataSource = RIFFile.ImpFamilyItemMapping;
-            importedFamilyItemList.DisplayMember = "Item";
+            importedFamilyItemList.DisplayMember = "Name";
             importedFamilyItemList.ValueMember = "Name";
             // Expects at least one imported item, since index 0 is read here and below.
             importedFamilyItemList.SelectedItem = RIFFile.ImpFamilyItemMapping[0];
@@ -65,7 +66,7 @@ namespace RVTFabExchange.Import
 
             checkFamilyControlEnablings(RIFFile.ImpFamilyItemMapping[0]);
 
-            importInchValueCheckBox.Checked = ImportCmd.ActiveDocument.DisplayUnitSystem == DisplayUnit.METRIC;
+            importInchValueCheckBox.Checked = ImportCmd.ActiveDocument.DisplayUnitSystem == DisplayUnit.IMPERIAL;
 
             textBoxTempY.Text = Application.TempY.ToString();
             textBoxTempX.Text = Application.TempX.ToString();
@@ -903,7 +904,7 @@ namespace RVTFabExchange.Import
             // resets hosting and empties the dimension list, so UpdateDimensions rebuilds it from
             // the new family's parameters.
             importItem.Family = family.Name;
-            importItem.FamilySymbol = symbol.Name;
+            importItem.FamilySymbol = symbol;
             importItem.HostFaceType = HostFaceType.None;
 
             MappingDimensions mappingDimensions = RIFFile.MappingFamilyDictionary.DimensionMappings(importItem.Name, family.Name, symbol.Name);

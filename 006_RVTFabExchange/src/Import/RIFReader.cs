@@ -47,10 +47,10 @@ namespace RVTFabExchange.Import
             {
                 System.IntPtr object_xml = bXMLReader.GetChildByIndex(objects_xml, i);
                 bXMLReader.Lock(object_xml);
-                string guid = bXMLReader.GetTextAttribute(object_xml, (int)UFB.Tag.IDN);
+                string guid = bXMLReader.GetTextAttribute(object_xml, (int)XmlTags.SLX_GUID);
                 if (!handledItems.ContainsKey(guid))
                 {
-                    System.IntPtr idName_xml = bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.IDNAME);
+                    System.IntPtr idName_xml = bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                     string idName = bXMLReader.GetTextData(idName_xml);
                     alreadyThrown.Add(idName);
                     ImportCmd.Reports.AddNewItem(string.Format("'{0}' not imported.", idName));
@@ -344,7 +344,7 @@ namespace RVTFabExchange.Import
 
         /// <summary>
         /// Opens and reads the whole binary file right away, then registers the tag table. Every
-        /// UFB.Tag lookup in this class depends on InitTagArray having run.
+        /// XmlTags lookup in this class depends on InitTagArray having run.
         /// </summary>
         public RIFReader(string fileName)
         {
@@ -366,16 +366,16 @@ namespace RVTFabExchange.Import
             {
                 System.IntPtr object_xml = this.bXMLReader.GetChildByIndex(objects_xml, i);
                 this.bXMLReader.Lock(object_xml);
-                string guid = this.bXMLReader.GetTextAttribute(object_xml, (int)UFB.Tag.IDN);
+                string guid = this.bXMLReader.GetTextAttribute(object_xml, (int)XmlTags.SLX_GUID);
                 // AddError's first argument is the condition that must hold; the message is
                 // reported when it is false. The same convention is used by the Add and AddWarning
                 // calls throughout.
                 ImportCmd.Reports.AddError(guid != null, "Invalid GUID");
                 if (!this.handledItems.ContainsKey(guid))
                 {
-                    System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.IDNAME);
+                    System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                     string idName = this.bXMLReader.GetTextData(idName_xml);
-                    System.IntPtr matrix_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.MATRIX);
+                    System.IntPtr matrix_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
                     System.IntPtr matrixData_xml = this.bXMLReader.GetChildByIndex(matrix_xml, 0);
                     string matrixInts = this.bXMLReader.GetTextData(matrixData_xml);
 
@@ -628,21 +628,21 @@ namespace RVTFabExchange.Import
         /// </summary>
         public bool ReadFamilyItems(System.IntPtr objects_xml, bool includeFittings, bool includeTakeOffsAndCaps)
         {
-            // Reset on every call, so only the last pass's candidates survive to
-            // CheckMEPSystemCandidates. ReadItems calls this method three times.
-            this.impSystemCandidates = new List<ImpSystemCandidate>();
+            // Made on the first call and kept, so the candidates of all three passes that ReadItems
+            // runs reach CheckMEPSystemCandidates.
+            this.impSystemCandidates = this.impSystemCandidates ?? new List<ImpSystemCandidate>();
 
             int manyObjects = this.bXMLReader.ChildCount(objects_xml);
             for (int i = 0; i < manyObjects; i++)
             {
                 System.IntPtr object_xml = this.bXMLReader.GetChildByIndex(objects_xml, i);
                 this.bXMLReader.Lock(object_xml);
-                string guid = this.bXMLReader.GetTextAttribute(object_xml, (int)UFB.Tag.IDN);
+                string guid = this.bXMLReader.GetTextAttribute(object_xml, (int)XmlTags.SLX_GUID);
                 if (!this.handledItems.ContainsKey(guid))
                 {
-                    System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.IDNAME);
+                    System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                     string idName = this.bXMLReader.GetTextData(idName_xml);
-                    System.IntPtr matrix_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.MATRIX);
+                    System.IntPtr matrix_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
                     System.IntPtr matrixData_xml = this.bXMLReader.GetChildByIndex(matrix_xml, 0);
                     string matrixInts = this.bXMLReader.GetTextData(matrixData_xml);
                     // Stays null when the object has no transform. Face-hosted placement then
@@ -650,7 +650,7 @@ namespace RVTFabExchange.Import
                     // is caught and reported there.
                     XYZ origin = null;
                     Transform impTranform = null;
-                    System.IntPtr transform_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.TRANSFORM);
+                    System.IntPtr transform_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_MATRIX);
                     if (transform_xml != IntPtr.Zero)
                     {
                         impTranform = GetXmlMatrixData(transform_xml);
@@ -659,10 +659,10 @@ namespace RVTFabExchange.Import
 
                     // read level for imported item
                     string imp_level_name = "Level 2";
-                    System.IntPtr level_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.LEVEL);
+                    System.IntPtr level_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SECTION);
                     if (level_xml != IntPtr.Zero)
                     {
-                        imp_level_name = this.bXMLReader.GetTextData(level_xml);
+                        imp_level_name = this.bXMLReader.GetTextData(this.bXMLReader.GetChildByTag(level_xml, (int)XmlTags.SLX_NAME));
                     }
 
                     foreach (ImpItem item in this.ImpFamilyItemMapping)
@@ -707,7 +707,7 @@ namespace RVTFabExchange.Import
                                 // Only air terminals get a fallback to a ceiling host with world
                                 // axes. Other hosted families without a face type are skipped with
                                 // a warning.
-                                if (hostFaceType == HostFaceType.HostFaceTypeNotDefined)
+                                if (hostFaceType == HostFaceType.None)
                                 {
                                   if (familySymbol.Category.Name.ToLower().Equals("air terminals"))
                                   {
@@ -1101,12 +1101,12 @@ namespace RVTFabExchange.Import
             {
                 System.IntPtr object_xml = this.bXMLReader.GetChildByIndex(objects_xml, i);
                 this.bXMLReader.Lock(object_xml);
-                string guid = this.bXMLReader.GetTextAttribute(object_xml, (int)UFB.Tag.IDN);
+                string guid = this.bXMLReader.GetTextAttribute(object_xml, (int)XmlTags.SLX_GUID);
                 if (!this.handledItems.ContainsKey(guid))
                 {
-                    System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.IDNAME);
+                    System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                     string idName = this.bXMLReader.GetTextData(idName_xml);
-                    System.IntPtr transform_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.TRANSFORM);
+                    System.IntPtr transform_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_MATRIX);
                     if (transform_xml != IntPtr.Zero)
                     {
                         GetXmlMatrixData(transform_xml);
@@ -1260,7 +1260,7 @@ namespace RVTFabExchange.Import
                 if (rootEl_xml != System.IntPtr.Zero)
                 {
                     this.bXMLReader.Lock(rootEl_xml);
-                    System.IntPtr objects_xml = this.bXMLReader.GetChildByTag(rootEl_xml, (int)UFB.Tag.OBJECTS);
+                    System.IntPtr objects_xml = this.bXMLReader.GetChildByTag(rootEl_xml, (int)XmlTags.SLX_OBJECTS);
                     if (objects_xml != System.IntPtr.Zero)
                     {
                         this.bXMLReader.Lock(objects_xml);
@@ -1269,7 +1269,7 @@ namespace RVTFabExchange.Import
                         // ReadMappings must run before this method, or the progress bar has a
                         // maximum of zero.
                         progressForm.progressBar.Maximum = this.manyImpObjs;
-                        progressForm.Show(new WindowHandle(Application.Revit_hWnd));
+                        progressForm.Show(Application.Revit_hWnd == IntPtr.Zero ? null : new WindowHandle(Application.Revit_hWnd));
 
                         if (!progressForm.Canceled)
                         {
@@ -1359,17 +1359,17 @@ namespace RVTFabExchange.Import
                     param.Set(0.0);
                 }
 
-                System.IntPtr insulation_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.INSULS);
+                System.IntPtr insulation_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_INSULATION);
                 if (insulation_xml != System.IntPtr.Zero)
                 {
                     string type = string.Empty;
                     double value = 0.0;
-                    System.IntPtr type_xml = this.bXMLReader.GetChildByTag(insulation_xml, (int)UFB.Tag.TYPE);
+                    System.IntPtr type_xml = this.bXMLReader.GetChildByTag(insulation_xml, (int)XmlTags.SLX_TYPE);
                     if (type_xml != System.IntPtr.Zero)
                     {
                         type = this.bXMLReader.GetTextData(type_xml);
                     }
-                    System.IntPtr thick_xml = this.bXMLReader.GetChildByTag(insulation_xml, (int)UFB.Tag.THICK);
+                    System.IntPtr thick_xml = this.bXMLReader.GetChildByTag(insulation_xml, (int)XmlTags.SLX_GAUGE);
                     if (thick_xml != System.IntPtr.Zero)
                     {
                         value = this.bXMLReader.GetRealData(thick_xml);
@@ -1378,11 +1378,11 @@ namespace RVTFabExchange.Import
                     // Example: with a factor of 1/304.8, a thickness of 25 becomes about 0.082 ft.
                     value *= ImportCmd.DrawingFeetFactor;
                     if (type.Equals("Outside")) RevitUtils.SetInsulationThickness(element, value);
-                    else if (type.Equals("Outside")) RevitUtils.SetLiningThickness(element, value);
+                    else if (type.Equals("Inside")) RevitUtils.SetLiningThickness(element, value);
                 }
 
                 impItem.ItemDimensions.Clear();
-                System.IntPtr dimensions_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.DIMS);
+                System.IntPtr dimensions_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_PROPERTIES);
                 if (dimensions_xml != System.IntPtr.Zero)
                 {
                     this.bXMLReader.Lock(dimensions_xml);
@@ -1391,7 +1391,7 @@ namespace RVTFabExchange.Import
                     {
                         System.IntPtr dim_xml = this.bXMLReader.GetChildByIndex(dimensions_xml, i);
                         this.bXMLReader.Lock(dim_xml);
-                        string dimName = this.bXMLReader.GetTextAttribute(dim_xml, (int)UFB.Tag.IDNAME);
+                        string dimName = this.bXMLReader.GetTextAttribute(dim_xml, (int)XmlTags.SLX_NAME);
                         double dimValue = this.bXMLReader.GetRealData(dim_xml);
                         impItem.ItemDimensions.Add(new ImpDimension(dimName, dimValue));
                         this.bXMLReader.Unlock(dim_xml, false);
@@ -1422,7 +1422,7 @@ namespace RVTFabExchange.Import
         /// </summary>
         public bool ReadConnectors(System.IntPtr object_xml, out List<ImpConnector> impConnectors)
         {
-            System.IntPtr connectors_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.CONS);
+            System.IntPtr connectors_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_CONNECTORS);
             int manyCons = this.bXMLReader.ChildCount(connectors_xml);
             impConnectors = new List<ImpConnector>(manyCons);
             for (int i = 0; i < manyCons; i++)
@@ -1432,7 +1432,7 @@ namespace RVTFabExchange.Import
                 ImpConnector impConnector = new ImpConnector();
 
                 impConnector.Index = -1;
-                string strIndex = this.bXMLReader.GetTextAttribute(connector_xml, (int)UFB.Tag.INDEX);
+                string strIndex = this.bXMLReader.GetTextAttribute(connector_xml, (int)XmlTags.SLX_INDEX);
                 // Index stays -1 when the attribute is missing or not an integer.
                 // checkImportedNeighbour only matches exact indices, so -1 only pairs with another
                 // -1 target.
@@ -1441,59 +1441,59 @@ namespace RVTFabExchange.Import
                     impConnector.Index = -1;
                 }
 
-                System.IntPtr org_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.ORG);
+                System.IntPtr org_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_ORIGIN);
                 impConnector.Origin = this.GetXmlPointData(org_xml);
                 impConnector.Origin = impConnector.Origin.Multiply(ImportCmd.DrawingFeetFactor);
 
-                System.IntPtr porg_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.POG);
+                System.IntPtr porg_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_PORIGIN);
                 if (porg_xml != System.IntPtr.Zero)
                 {
                     impConnector.POrigin = this.GetXmlPointData(porg_xml);
                     impConnector.POrigin = impConnector.POrigin.Multiply(ImportCmd.DrawingFeetFactor);
                 }
 
-                System.IntPtr normfl_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.NORMFL);
+                System.IntPtr normfl_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_NORM);
                 impConnector.OutVec = this.GetXmlPointData(normfl_xml);
 
-                System.IntPtr normfu_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.NORMFU);
+                System.IntPtr normfu_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_RIGHT);
                 impConnector.WidthVec = this.GetXmlPointData(normfu_xml);
                 // HeightVec = OutVec x WidthVec, which completes a right-handed frame. Example:
                 // out (0,0,1) and width (1,0,0) give height (0,1,0).
                 impConnector.HeightVec = impConnector.OutVec.CrossProduct(impConnector.WidthVec);
 
-                System.IntPtr width_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.WIDTH);
+                System.IntPtr width_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_WIDTH);
                 impConnector.Width = this.bXMLReader.GetRealData(width_xml) * ImportCmd.DrawingFeetFactor;
-                System.IntPtr height_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.HEIGHT);
+                System.IntPtr height_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_HEIGHT);
                 impConnector.Height = this.bXMLReader.GetRealData(height_xml) * ImportCmd.DrawingFeetFactor;
 
-                System.IntPtr profile_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.PROF);
+                System.IntPtr profile_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_SHAPE);
                 string shape = this.bXMLReader.GetTextData(profile_xml);
                 impConnector.Shape = RevitUtils.GetShape(shape);
                 // The profile can be stored either as text or as an attribute on the same tag. An
                 // unknown shape is reported but still kept as Invalid.
                 if (impConnector.Shape == ConnectorProfileType.Invalid)
                 {
-                    shape = this.bXMLReader.GetTextAttribute(profile_xml, (int)UFB.Tag.PROF);
+                    shape = this.bXMLReader.GetTextAttribute(profile_xml, (int)XmlTags.SLX_SHAPE);
                     impConnector.Shape = RevitUtils.GetShape(shape);
                     if (impConnector.Shape == ConnectorProfileType.Invalid)
                     {
                         ImportCmd.Reports.Add(false, "Unknown profile type (shape).");
                     }
                 }
-                System.IntPtr sys_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.SYS);
+                System.IntPtr sys_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_SERVICE);
                 if (sys_xml != System.IntPtr.Zero)
                 {
                     impConnector.MEPSytemName = this.bXMLReader.GetTextData(sys_xml);
                 }
 
-                System.IntPtr conn_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)UFB.Tag.CONN_TO);
+                System.IntPtr conn_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_CONNECTION);
                 if (conn_xml != System.IntPtr.Zero)
                 {
-                    string guidOfConnectedElement = this.bXMLReader.GetTextAttribute(conn_xml, (int)UFB.Tag.IDN);
+                    string guidOfConnectedElement = this.bXMLReader.GetTextAttribute(conn_xml, (int)XmlTags.SLX_GUID);
                     if (!string.IsNullOrEmpty(guidOfConnectedElement))
                     {
                         int connectorIndexOfConnectedElement = -1;
-                        string strIndex2 = this.bXMLReader.GetTextAttribute(conn_xml, (int)UFB.Tag.INDEX);
+                        string strIndex2 = this.bXMLReader.GetTextAttribute(conn_xml, (int)XmlTags.SLX_INDEX);
                         // A connection is recorded only when both the target GUID and a parseable
                         // index are present.
                         if (!string.IsNullOrEmpty(strIndex2) && int.TryParse(strIndex2, out connectorIndexOfConnectedElement))
@@ -2040,7 +2040,7 @@ namespace RVTFabExchange.Import
         /// </summary>
         private void alignToFamilyHandOrientation(FamilyInstance familyInstance, Connector connector, Transform impTransform)
         {
-            double angle = Geom.AngleFromTo(familyInstance.HandOrientation, impTransform.BasisZ, impTransform.BasisX);
+            double angle = Geom.AngleFromTo(familyInstance.HandOrientation, impTransform.BasisX, impTransform.BasisZ);
             if (!Geom.IsZero(angle))
             {
                 Autodesk.Revit.DB.Line axis = Autodesk.Revit.DB.Line.CreateUnbound(
@@ -2292,7 +2292,7 @@ namespace RVTFabExchange.Import
         public bool GetFlexPoints(System.IntPtr object_xml, out List<XYZ> points, List<ImpConnector> impConnectors)
         {
             points = null;
-            System.IntPtr ctrl_points_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.CTRL);
+            System.IntPtr ctrl_points_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_VERTICES);
             if (ctrl_points_xml != System.IntPtr.Zero)
             {
                 points = new List<XYZ>();
@@ -3190,7 +3190,7 @@ namespace RVTFabExchange.Import
                 retValue = true;
 
                 this.bXMLReader.Lock(rootEl_xml);
-                System.IntPtr objects_xml = this.bXMLReader.GetChildByTag(rootEl_xml, (int)UFB.Tag.OBJECTS);
+                System.IntPtr objects_xml = this.bXMLReader.GetChildByTag(rootEl_xml, (int)XmlTags.SLX_OBJECTS);
                 if (objects_xml != System.IntPtr.Zero)
                 {
                     this.bXMLReader.Lock(objects_xml);
@@ -3205,10 +3205,10 @@ namespace RVTFabExchange.Import
                     {
                         IntPtr object_xml = this.bXMLReader.GetChildByIndex(objects_xml, i);
                         bXMLReader.Lock(object_xml);
-                        IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.IDNAME);
+                        IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                         string idName = this.bXMLReader.GetTextData(idName_xml);
 
-                        System.IntPtr model_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.MATRIX);
+                        System.IntPtr model_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
                         System.IntPtr modelData_xml = this.bXMLReader.GetChildByIndex(model_xml, 0);
                         string fabName = this.bXMLReader.GetTextData(modelData_xml);
                         ImportCmd.ImpServiceSystem.addFABentry(fabName);
@@ -3224,7 +3224,7 @@ namespace RVTFabExchange.Import
                               impItem.Shape = impConnectors[0].Shape;
                             }
 
-                            System.IntPtr dimensions_xml = this.bXMLReader.GetChildByTag(object_xml, (int)UFB.Tag.DIMS);
+                            System.IntPtr dimensions_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_PROPERTIES);
                             if (dimensions_xml != System.IntPtr.Zero)
                             {
                                 this.bXMLReader.Lock(dimensions_xml);
@@ -3233,7 +3233,7 @@ namespace RVTFabExchange.Import
                                 {
                                     System.IntPtr dim_xml = this.bXMLReader.GetChildByIndex(dimensions_xml, j);
                                     this.bXMLReader.Lock(dim_xml);
-                                    string dimName = this.bXMLReader.GetTextAttribute(dim_xml, (int)UFB.Tag.IDNAME);
+                                    string dimName = this.bXMLReader.GetTextAttribute(dim_xml, (int)XmlTags.SLX_NAME);
                                     // Dimension values are stored as 0.0 here because only the
                                     // names are needed for mapping. ReadParameters later fills in
                                     // the real values for each object.
