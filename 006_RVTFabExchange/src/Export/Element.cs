@@ -70,7 +70,7 @@ namespace RVTFabExchange.Export
             string strService = string.Empty;
             // service_names, when set, must have at least as many entries as service_types,
             // because it is read at the same index.
-            for (int i = 0; this.service_types != null && (i < this.service_types.Count()); i++)
+            for (int i = 0; this.service_types != null && (i < this.service_types.Count()) && string.IsNullOrEmpty(strService); i++)
             {
                 strService = this.service_types[i];
                 if (service_names != null && !string.IsNullOrEmpty(service_names[i]))

@@ -530,14 +530,14 @@ namespace RVTFabExchange.Export
 
             try
             {
+                bool isMetric = cmdData.Application.ActiveUIDocument.Document.DisplayUnitSystem == DisplayUnit.METRIC;
+                graphicsExtractor = new ElementGraphicsExtractor(cmdData, ViewDetailLevel.Fine, bXMLWriter, isMetric);
                 if (xml)
                 {
                     bXmlUtils.InitTagArray(bXMLWriter);
                     IntPtr slx_root_graph = bXMLWriter.AddRootElement((int)XmlTags.SLX_DOC);
                     slx_root = bXMLWriter.AddChildElement(slx_root_graph, (int)XmlTags.SLX_OBJECTS);
 
-                    bool isMetric = cmdData.Application.ActiveUIDocument.Document.DisplayUnitSystem == DisplayUnit.METRIC;
-                    graphicsExtractor = new ElementGraphicsExtractor(cmdData, ViewDetailLevel.Fine, bXMLWriter, isMetric);
                     dataExtractor = new ElementPropertiesExtractor(cmdData, bXMLWriter, isMetric);
 
                 }
@@ -610,8 +610,7 @@ namespace RVTFabExchange.Export
                             GetConnectorSystemData(connectors, data);
                         }
 
-                        // graphicsExtractor is created only on the bXML path, so this line needs
-                        // xml to be true.
+                        // The matrix is worked out on both paths; only the bXML path writes it.
                         data.matrix = graphicsExtractor.GetFamilyInstanceMatrix(
                                 element, useSharedCoords, projectPositionTransform);
                     }

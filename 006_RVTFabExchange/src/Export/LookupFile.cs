@@ -19,7 +19,7 @@ namespace RVTFabExchange.Export
         {
             // FileName is resolved against the folder of the host process's main executable, not
             // the current directory.
-            fileName = AppDomain.CurrentDomain.BaseDirectory;
+            fileName = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, AppDomain.CurrentDomain.FriendlyName);
             fileName = Path.GetDirectoryName(fileName);
             fileName = Path.Combine(fileName, FileName);
         }

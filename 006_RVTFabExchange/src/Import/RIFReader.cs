@@ -1378,7 +1378,7 @@ namespace RVTFabExchange.Import
                     // Example: with a factor of 1/304.8, a thickness of 25 becomes about 0.082 ft.
                     value *= ImportCmd.DrawingFeetFactor;
                     if (type.Equals("Outside")) RevitUtils.SetInsulationThickness(element, value);
-                    else if (type.Equals("Inside")) RevitUtils.SetLiningThickness(element, value);
+                    else if (type.Equals("Outside")) RevitUtils.SetLiningThickness(element, value);
                 }
 
                 impItem.ItemDimensions.Clear();
@@ -3241,12 +3241,13 @@ namespace RVTFabExchange.Import
                                     this.bXMLReader.Unlock(dim_xml, false);
                                 }
                                 impItem.ItemDimensions.Sort();
-                                // The "n/a" entry is put at index 0 after sorting, so it stays
-                                // first in the list. ReadParameters skips any mapping whose
-                                // ImpDimName is "n/a".
-                                impItem.ItemDimensions.Insert(0, new ImpDimension("n/a", 0.0));
                                 this.bXMLReader.Unlock(dimensions_xml, false);
                             }
+                            // The "n/a" entry is put at index 0 after sorting, so it stays
+                            // first in the list, also for an object without dimensions (the
+                            // mapping dialog falls back to entry 0). ReadParameters skips any
+                            // mapping whose ImpDimName is "n/a".
+                            impItem.ItemDimensions.Insert(0, new ImpDimension("n/a", 0.0));
                             this.impFamilyItemMapping.Add(impItem);
 
                             // Objects whose item name was already seen are not unlocked on this

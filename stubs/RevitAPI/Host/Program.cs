@@ -8,13 +8,14 @@ namespace StandInHost
 {
     static class Program
     {
-        const string Usage = "usage: RevitHost <manifest.addin> <model file> [--select all|ID,ID...] [--press BUTTON] [--command CLASS|TEXT] [--list] ...";
+        const string Usage = "usage: RevitHost <manifest.addin> <model file> [--select all|none|ID,ID...] [--press BUTTON] [--command CLASS|TEXT] [--list] [--show] ...";
 
         [STAThread]
         static int Main(string[] args)
         {
             if (args.Length < 2) { Console.Error.WriteLine(Usage); return 2; }
             var session = new Session(Console.Out);
+            Answerer.Start(Console.In);
             // the add-ins' family library: the folder of the host's sample families
             session.SetLibraryPath("Library", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample"));
             try
@@ -27,10 +28,11 @@ namespace StandInHost
                     Func<string> arg = () => ++i < args.Length ? args[i] : throw new ArgumentException(step + " needs a value");
                     switch (step)
                     {
-                        case "--select": session.Select(arg().Split(',').Select(s => s.Trim())); break;
+                        case "--select": string ids = arg(); session.Select(ids == "none" ? new string[0] : ids.Split(',').Select(s => s.Trim())); break;
                         case "--press": session.Press(arg()); break;
                         case "--command": session.RunCommand(arg()); break;
                         case "--list": session.List(); break;
+                        case "--show": Show(session); break;
                         default: throw new ArgumentException("Unknown step '" + step + "'. " + Usage);
                     }
                 }
@@ -45,6 +47,15 @@ namespace StandInHost
             {
                 session.Shutdown();
             }
+        }
+
+        /// <summary>Prints what the user sees: the ribbon's buttons (off when disabled, a split button's current choice) and the selection.</summary>
+        static void Show(Session session)
+        {
+            foreach (var panel in session.UIApplication.GetRibbonPanels())
+                Console.WriteLine("Panel '{0}': {1}", panel.Name, string.Join(", ", panel.GetItems().Select(item => item.Name
+                    + (item is Autodesk.Revit.UI.SplitButton split ? " (" + split.CurrentButton?.Name + ")" : "") + (item.Enabled ? "" : " [off]"))));
+            Console.WriteLine("Selection: {0}", string.Join(",", session.UIApplication.ActiveUIDocument.Selection.GetElementIds().Select(id => id.IntegerValue)));
         }
     }
 }

@@ -1,0 +1,55 @@
+using System;
+using System.IO;
+using System.Linq;
+using RVTFabExchange.Import;
+using Xunit;
+
+namespace RVTFabExchange.Tests
+{
+    public class ImportRulesTests
+    {
+        static MappingDimension Dim(string revit, string imp, DimType type, double constant = double.NaN, string formula = null) =>
+            new MappingDimension(revit, imp) { DimTypeItem = type, ConstValue = constant, Formula = formula };
+
+        [Fact]
+        public void A_map_file_reads_back_each_family_its_placement_and_each_kind_of_dimension_mapping()
+        {
+            var written = new MappingFamilyDictionary();
+            MappingFamily terminal = written.MappingFamily("Air Terminal_Standard");
+            terminal.FamilyName = "Air Terminal";
+            terminal.FamilyType = "Standard";
+            terminal.HostFaceType = HostFaceType.Wall;
+            terminal.Flip = true;
+            terminal.HandOriented = false;
+            terminal.itemDimensionMappings.Add(Dim("Neck Diameter", "Neck Diameter", DimType.Dimension));
+            terminal.itemDimensionMappings.Add(Dim("Fan Power", "7.5", DimType.Constant, 7.5));
+            terminal.itemDimensionMappings.Add(Dim("Width", "Width*2", DimType.Calculation, formula: "Width*2"));
+            written.DimensionMappings("Round Duct", "Round Duct", "MEPCurveType").Add(Dim("Diameter", "Diameter", DimType.Dimension));
+            written.MappingFamily("Unmapped");
+            string path = Path.Combine(Repo.TempDir(), "rules.MAP");
+            written.WriteXml(path);
+
+            var read = new MappingFamilyDictionary();
+            read.MappingFamily("Kept").FamilyName = "Kept";
+            read.ReadXml(path);
+
+            // an entry with no family is not written; entries not in the file are kept
+            Assert.Equal(new[] { "Air Terminal_Standard", "Kept", "Round Duct" }, read.Keys.OrderBy(k => k));
+            MappingFamily t = read["Air Terminal_Standard"];
+            Assert.Equal(new object[] { "Air Terminal", "Standard", HostFaceType.Wall, true, false }, new object[] { t.FamilyName, t.FamilyType, t.HostFaceType, t.Flip, t.HandOriented });
+            Assert.Equal(new[] { "Neck Diameter Dimension Neck Diameter ", "Fan Power Constant 7.5 7.5", "Width Calculation Width*2 Width*2" },
+                t.itemDimensionMappings.Select(d => string.Join(" ", d.RevitDimName, d.DimTypeItem, d.ImpDimName, d.DimTypeItem == DimType.Constant ? d.ConstValue.ToString() : d.Formula)));
+            Assert.Equal(new[] { "Round Duct", "MEPCurveType", "Diameter" }, new[] { read["Round Duct"].FamilyName, read["Round Duct"].FamilyType, read["Round Duct"].itemDimensionMappings.Single().ImpDimName });
+        }
+
+        [Fact]
+        public void A_calculation_is_compiled_as_CSharp_arithmetic_and_other_text_is_refused()
+        {
+            Assert.Equal(7.0, ExpressionCalculator.Calculate("Math.Sqrt(16) * 1.5 + 1"));
+            // C# integer rules apply
+            Assert.Equal(0.0, ExpressionCalculator.Calculate("1/2"));
+            Assert.Contains("Invalid formula near: Width", Assert.ThrowsAny<Exception>(() => ExpressionCalculator.Calculate("2*Width")).Message);
+            Assert.Contains("Invalid formula member: Foo", Assert.ThrowsAny<Exception>(() => ExpressionCalculator.Calculate("Math.Foo(1)")).Message);
+        }
+    }
+}

@@ -1,0 +1,241 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.DB.Mechanical;
+using Autodesk.Revit.DB.Plumbing;
+using Xunit;
+
+namespace RVTFabExchange.Tests
+{
+    /// <summary>ImportCmd run from the stand-in's session as a user would, its windows answered in-process.</summary>
+    [Collection("Session")]
+    public class ImportTests
+    {
+        const string Cmd = "RVTFabExchange.ImportCmd";
+
+        /// <summary>A model file holding the given sample families (and the template's levels and curve types).</summary>
+        static string Model(string dir, string units, params string[] families)
+        {
+            string path = Path.Combine(dir, units + families.Length + ".model");
+            File.WriteAllLines(path, new[] { "units " + units }.Concat(families.Select(f => "family " + (Path.IsPathRooted(f) ? f : Path.Combine(Repo.Samples, f + ".rfa")))));
+            return path;
+        }
+
+        /// <summary>An empty .MAP as the last used mapping file, so the import asks for none.</summary>
+        static void FreshMap(string dir)
+        {
+            string map = Path.Combine(dir, "start.MAP");
+            File.WriteAllText(map, "");
+            RVTFabExchange.Application.SetLastUsedBIXFile(map);
+        }
+
+        static List<T> All<T>(Document doc) where T : Element =>
+            new FilteredElementCollector(doc).OfClass(typeof(T)).ToElements().Cast<T>().ToList();
+
+        static double Param(Element e, string name) => e.LookupParameter(name).AsDouble();
+
+        static string Ends(MEPCurve c)
+        {
+            Curve k = ((LocationCurve)c.Location).Curve;
+            Func<XYZ, string> p = x => string.Format("({0:0.##},{1:0.##},{2:0.##})", x.X, x.Y, x.Z);
+            return p(k.GetEndPoint(0)) + p(k.GetEndPoint(1));
+        }
+
+        static FamilyInstance Instance(Document doc, string family, XYZ at) =>
+            All<FamilyInstance>(doc).Single(i => i.Symbol.Family.Name == family && ((LocationPoint)i.Location).Point.IsAlmostEqualTo(at));
+
+        static bool Connected(FamilyInstance i) => i.MEPModel.ConnectorManager.Connectors.Cast<Connector>().All(c => c.IsConnected);
+
+        /// <summary>The sample model exported by the add-in's own Out button.</summary>
+        static string ExportSample(string dir)
+        {
+            string rif = Path.Combine(dir, "sample.RIF");
+            var s = Repo.Start(Path.Combine(Repo.Samples, "sample.model"), new StringWriter());
+            s.Select(new[] { "all" });
+            s.Press("Store Design Line Elements");
+            using (new Dialogs(Dialogs.File(rif)))
+                s.Press("Out");
+            s.Shutdown();
+            return rif;
+        }
+
+        /// <summary>Checks what the sample's mapped items become: sizes, positions, parameters, connections, the system.</summary>
+        static void AssertSampleImported(Document doc)
+        {
+            Assert.Equal(new[] { "(0,6,9)(8,6,9)", "(11,1,1)(11,8,1)", "(2,0,1)(6,0,1)", "(6.5,0.5,1)(6.5,6,1)", "(7,0,1)(10,0,1)" },
+                All<Duct>(doc).Select(Ends).OrderBy(x => x));
+            Duct rect = All<Duct>(doc).Single(d => d.DuctType.Name == "Rectangular Duct");
+            Assert.Equal(new[] { 1.5, 0.75 }, new[] { Param(rect, "Width"), Param(rect, "Height") });
+            Assert.All(All<Duct>(doc).Where(d => d != rect), d => Assert.Equal(1.0, Param(d, "Diameter"), 6));
+            Assert.Equal(new[] { "(0,4,0.5)(6,4,0.5)", "(6.25,4.25,0.5)(6.25,9,0.5)" }, All<Pipe>(doc).Select(Ends).OrderBy(x => x));
+            Assert.Equal(4, Assert.Single(All<FlexDuct>(doc)).Points.Count);
+            Assert.Empty(All<FlexPipe>(doc));
+
+            // equipment where the model had it, its outlet sized by the calculation (12 in * 1.5 = 1.5 ft)
+            FamilyInstance ahu = Instance(doc, "Air Handler", new XYZ(1, 0, 0));
+            Assert.True(ahu.HandOrientation.IsAlmostEqualTo(new XYZ(1, 0, 0)));
+            Assert.Equal(1.5, Param(ahu, "Outlet Diameter"), 6);
+            // terminals sized by the mapped dimension (12 in = 1 ft), on the ends of the duct and the flex duct
+            foreach (var at in new[] { new XYZ(11, 12, 1), new XYZ(6.5, 6, 1) })
+            {
+                FamilyInstance t = Instance(doc, "Air Terminal", at);
+                Assert.Equal(1.0, Param(t, "Neck Diameter"), 6);
+                Assert.True(Connected(t));
+            }
+            // the elbow's angle is the constant 90, taken as degrees
+            Assert.Equal(Math.PI / 2, Param(Instance(doc, "Round Elbow", new XYZ(10, 0, 1)), "Angle"), 6);
+            Assert.True(Connected(Instance(doc, "Round Elbow", new XYZ(10, 0, 1))));
+            Assert.True(Connected(Instance(doc, "Round Tee", new XYZ(6.5, 0, 1))));
+            Assert.True(Connected(ahu));
+            Assert.Equal(3, All<FamilyInstance>(doc).Count(i => i.MEPModel.ConnectorManager.Connectors.Cast<Connector>().Any(c => c.MEPSystem is MechanicalSystem)
+                && i.Symbol.Family.FamilyCategory.Name != "Duct Fittings"));
+            Assert.Single(All<MechanicalSystem>(doc));
+        }
+
+        [Fact]
+        public void An_exported_model_is_mapped_created_connected_and_reported_and_its_saved_map_serves_a_second_import()
+        {
+            string dir = Repo.TempDir();
+            string rif = ExportSample(dir);
+            // left beside the tests for the host run in the README
+            string map = Path.Combine(Repo.Bin, "sample.MAP");
+            File.Delete(map);
+            FreshMap(dir);
+
+            var s = Repo.Start(Model(dir, "imperial", "air-handler", "round-elbow", "round-tee"), new StringWriter());
+            List<string> shown = null;
+            var dialogs = new Dialogs(Dialogs.File(rif),
+                f =>
+                {
+                    var list = Dialogs.Field<ListBox>(f, "importedFamilyItemList");
+                    shown = list.Items.Cast<object>().Select(list.GetItemText).ToList();
+                    Dialogs.Map("Air Handler_Small", "Mechanical Equipment/Air Handler/Small")(f);
+                },
+                Dialogs.Map("Round Duct", "Ducts/Round/Round Duct"),
+                Dialogs.Map("Rectangular Duct", "Ducts/Rectangular/Rectangular Duct"),
+                Dialogs.Map("Pipe", "Pipes/Standard"),
+                Dialogs.Map("Round FlexDuct", "Flex Ducts/Round/Flex Round"),
+                Dialogs.Map("Round Tee_Standard", "Duct Fittings/Round Tee/Standard"),
+                f => { Dialogs.Map("Round Elbow_Standard", "Duct Fittings/Round Elbow/Standard")(f); Dialogs.Press("Edit Dimension ...")(f); },
+                f => { Dialogs.Dim("Angle", DimType.Constant, "90")(f); Dialogs.Press("Close")(f); },
+                // a family not in the model yet, loaded from its file
+                Dialogs.Press("Load Family ..."), Dialogs.File(Path.Combine(Repo.Samples, "air-terminal.rfa")),
+                f => { Dialogs.Map("Air Terminal_Standard", "Air Terminals/Air Terminal/Standard")(f); Dialogs.Press("Edit Dimension ...")(f); },
+                f => { Dialogs.Dim("Neck Diameter", DimType.Dimension, "Neck Diameter")(f); Dialogs.Press("Close")(f); },
+                f => { Dialogs.SelectItem(f, "Air Handler_Small"); Dialogs.Press("Edit Dimension ...")(f); },
+                f =>
+                {
+                    Dialogs.Dim("Outlet Diameter", DimType.Calculation, "Outlet Diameter*1.5")(f);
+                    Dialogs.Dim("Fan Power", DimType.Constant, "7.5")(f);
+                    Dialogs.Press("Close")(f);
+                },
+                Dialogs.Press("Save Mapping ..."), Dialogs.File(map),
+                Dialogs.Press("OK"));
+            using (dialogs)
+                Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.RunCommand(Cmd));
+            Assert.Equal(new[] { "Air Handler_Small", "Round Duct", "Round Tee_Standard", "Round Elbow_Standard", "Air Terminal_Standard",
+                "Round FlexDuct", "Rectangular Duct", "Pipe", "Pipe Elbow_Standard", "FlexPipe" }, shown);
+            AssertSampleImported(s.Document);
+            s.Shutdown();
+
+            string log = File.ReadAllText(Path.ChangeExtension(rif, "log"));
+            Assert.Contains("Imported File: " + rif, log);
+            foreach (string line in new[] { "Equipment:\r\n* Air Handler_Small\r\n", "* Air Terminal_Standard", "Fittings (no taps and caps):\r\n* Round Tee_Standard\r\n* Round Elbow_Standard",
+                "MEPCurves:\r\n* Round Duct", "* Round FlexDuct", "* Rectangular Duct", "* Pipe",
+                // what failed: a type parameter the instance lacks, and the items left unmapped
+                "Warning: Air Handler: Parameter 'Fan Power' not found in the family parameters.",
+                "'Pipe Elbow_Standard' not imported.", "'FlexPipe' not imported." })
+                Assert.Contains(line, log.Replace("\r\n", "\n").Replace("\n", "\r\n"));
+
+            // The saved mapping is the last used one: a second import shows it and needs only OK.
+            s = Repo.Start(Model(dir, "imperial", "air-handler", "round-elbow", "round-tee", "air-terminal"), new StringWriter());
+            using (new Dialogs(Dialogs.File(rif), Dialogs.Press("OK")))
+                Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.RunCommand(Cmd));
+            AssertSampleImported(s.Document);
+            s.Shutdown();
+        }
+
+        [Fact]
+        public void A_file_written_by_ExportMEP_imports_its_mapped_duct_pipe_tray_and_equipment_in_millimetres()
+        {
+            string dir = Repo.TempDir();
+            string rif = Path.Combine(dir, "cad.RIF");
+            var psi = new ProcessStartInfo("mono", "\"" + Path.Combine(Repo.Bin, "CadHost.exe") + "\" \"" + Path.Combine(Repo.Bin, "sample-drawing.txt") + "\" ExportMEP")
+            { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
+            using (Process p = Process.Start(psi))
+            {
+                p.StandardInput.WriteLine(rif);
+                p.StandardInput.Close();
+                p.StandardOutput.ReadToEnd();
+                Assert.True(p.WaitForExit(60000));
+            }
+            FreshMap(dir);
+            string cadMap = Path.Combine(Repo.Bin, "cad.MAP");
+            File.Delete(cadMap);
+
+            var s = Repo.Start(Model(dir, "metric", "air-handler"), new StringWriter());
+            using (new Dialogs(Dialogs.File(rif),
+                Dialogs.Map("Duct_Rectangular", "Ducts/Rectangular/Rectangular Duct"),
+                Dialogs.Map("Pipe_Round", "Pipes/Standard"),
+                Dialogs.Map("Cable Tray_Ladder", "Cable Trays/Ladder Cable Tray"),
+                Dialogs.Map("Air Handling Unit_Horizontal", "Mechanical Equipment/Air Handler/Large"),
+                Dialogs.Press("Save Mapping ..."), Dialogs.File(cadMap),
+                Dialogs.Press("OK")))
+                Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.RunCommand(Cmd));
+            Document doc = s.Document;
+            Duct duct = Assert.Single(All<Duct>(doc));
+            Assert.Equal("(0,0,9.84)(4.92,0,9.84)", Ends(duct));
+            Assert.Equal(400 / 304.8, Param(duct, "Width"), 6);
+            Assert.Equal(200 / 304.8, Param(duct, "Height"), 6);
+            Pipe pipe = Assert.Single(All<Pipe>(doc));
+            Assert.Equal("(0,6.56,8.2)(9.84,6.56,8.2)", Ends(pipe));
+            Assert.Equal(50 / 304.8, Param(pipe, "Diameter"), 6);
+            Assert.Equal("(0,-4.92,11.48)(7.87,-4.92,11.48)", Ends(Assert.Single(All<Autodesk.Revit.DB.Electrical.CableTray>(doc))));
+            Assert.Equal("Large", Assert.Single(All<FamilyInstance>(doc)).Name);
+            s.Shutdown();
+
+            string log = File.ReadAllText(Path.ChangeExtension(rif, "log"));
+            foreach (string item in new[] { "Elbow_Rectangular", "Flex Duct_Round", "Tee_Round", "Conduit_Round" })
+                Assert.Contains("'" + item + "' not imported.", log);
+        }
+
+        [Fact]
+        public void A_cancelled_mapping_creates_nothing_and_a_file_the_reader_cannot_read_fails()
+        {
+            string dir = Repo.TempDir();
+            string rif = ExportSample(dir);
+            FreshMap(dir);
+            // a face-based family: mapping an item to it offers the host-face options
+            string hung = Path.Combine(dir, "hung.rfa");
+            File.WriteAllLines(hung, new[] { "family \"Hung Terminal\"", "category \"Air Terminals\"", "host 5",
+                "connector Hvac Round 0,0,0 0,-1,0 diameter=1", "symbol \"Standard\"" });
+            var s = Repo.Start(Model(dir, "imperial", "air-handler", hung), new StringWriter());
+            int before = new FilteredElementCollector(s.Document).ToElements().Count;
+
+            bool hostOptions = false;
+            using (new Dialogs(Dialogs.File(rif), f =>
+            {
+                Dialogs.Map("Round Duct", "Ducts/Round/Round Duct")(f);
+                Dialogs.Map("Air Terminal_Standard", "Air Terminals/Hung Terminal/Standard")(f);
+                Dialogs.SelectItem(f, "Round Duct");
+                Dialogs.SelectItem(f, "Air Terminal_Standard");
+                hostOptions = Dialogs.Field<CheckBox>(f, "ceilingBasedCheckBox").Enabled && Dialogs.Field<CheckBox>(f, "wallBasedCheckBox").Enabled;
+                Dialogs.Press("Cancel")(f);
+            }))
+                Assert.Equal(Autodesk.Revit.UI.Result.Failed, s.RunCommand(Cmd));
+            Assert.True(hostOptions);
+            Assert.Equal(before, new FilteredElementCollector(s.Document).ToElements().Count);
+
+            string text = Path.Combine(dir, "notes.RIF");
+            File.WriteAllText(text, "not an exchange file");
+            using (new Dialogs(Dialogs.File(text)))
+                Assert.Equal(Autodesk.Revit.UI.Result.Failed, s.RunCommand(Cmd));
+            Assert.Equal(before, new FilteredElementCollector(s.Document).ToElements().Count);
+            s.Shutdown();
+        }
+    }
+}
