@@ -37,20 +37,16 @@ namespace CadHost
             }
 
             Console.Out.WriteLine("Command: " + args[1]);
-            using (Timer answerer = new Timer { Interval = 100 })
+            StandInHost.Answerer.Start(Console.In);
+            try
             {
-                answerer.Tick += (s, e) => AnswerWindows();
-                answerer.Start();
-                try
-                {
-                    object target = command.IsStatic ? null : Activator.CreateInstance(command.DeclaringType);
-                    command.Invoke(target, null);
-                }
-                catch (TargetInvocationException ex)
-                {
-                    Console.Error.WriteLine(ex.InnerException);
-                    return 1;
-                }
+                object target = command.IsStatic ? null : Activator.CreateInstance(command.DeclaringType);
+                command.Invoke(target, null);
+            }
+            catch (TargetInvocationException ex)
+            {
+                Console.Error.WriteLine(ex.InnerException);
+                return 1;
             }
             Console.Out.WriteLine();
             return 0;
@@ -79,75 +75,6 @@ namespace CadHost
                             return method;
             }
             return null;
-        }
-
-        /// <summary>
-        /// Answers the topmost modal window; a window that is still open after its answer is
-        /// asked again.
-        /// </summary>
-        private static void AnswerWindows()
-        {
-            Form form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Modal && f.Visible);
-            if (pressing || form == null)
-                return;
-            List<Control> controls = All(form).ToList();
-            List<Button> buttons = controls.OfType<Button>().Where(b => b.Visible).ToList();
-            ComboBox fileName = controls.OfType<ComboBox>().FirstOrDefault(c => c.DropDownStyle != ComboBoxStyle.DropDownList);
-            Button accept = buttons.FirstOrDefault(b => Plain(b.Text) == "Save" || Plain(b.Text) == "Open");
-
-            if (fileName != null && accept != null)
-            {
-                Console.Out.Write(form.Text + " [" + fileName.Text + "]: ");
-                Console.Out.Flush();
-                string answer = Console.In.ReadLine();
-                if (string.IsNullOrEmpty(answer))
-                {
-                    Console.Out.WriteLine("*Cancel*");
-                    Press(form, buttons.First(b => Plain(b.Text) == "Cancel"));
-                    return;
-                }
-                fileName.Text = answer;
-                Press(form, accept);
-            }
-            else
-            {
-                Console.Out.Write(form.Text + ": " + string.Join(" ", controls.OfType<Label>().Select(l => l.Text)) +
-                    " [" + string.Join("/", buttons.Select(b => Plain(b.Text))) + "] ");
-                Console.Out.Flush();
-                string answer = Console.In.ReadLine() ?? "";
-                Button pressed = buttons.FirstOrDefault(b => string.Equals(Plain(b.Text), answer.Trim(), StringComparison.OrdinalIgnoreCase))
-                    ?? buttons.FirstOrDefault(b => b == form.CancelButton) ?? buttons.LastOrDefault();
-                if (pressed != null)
-                    Press(form, pressed);
-                else
-                    form.Close();
-            }
-        }
-
-        /// <summary>
-        /// Clicks after the timer's tick has returned, so a window the click opens is answered too.
-        /// </summary>
-        private static void Press(Form form, Button button)
-        {
-            pressing = true;
-            form.BeginInvoke((Action)(() => { pressing = false; button.PerformClick(); }));
-        }
-
-        private static bool pressing;
-
-        private static IEnumerable<Control> All(Control parent)
-        {
-            foreach (Control c in parent.Controls)
-            {
-                yield return c;
-                foreach (Control k in All(c))
-                    yield return k;
-            }
-        }
-
-        private static string Plain(string text)
-        {
-            return text.Replace("&", "");
         }
     }
 }
