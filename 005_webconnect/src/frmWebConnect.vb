@@ -85,7 +85,7 @@ Public Class frmWebConnect
             'If the command line arguments include the XML File
             If cmdArgs.FirstOrDefault(Function(x As String) x.StartsWith("-xml=")) IsNot Nothing Then
 
-                xmlFileName = cmdArgs(1).Replace("-xml=", "").ToString
+                xmlFileName = cmdArgs.First(Function(x As String) x.StartsWith("-xml=")).Replace("-xml=", "").ToString
                 hasCmdParams = True
 
             Else
@@ -573,7 +573,7 @@ Public Class frmWebConnect
 
         Dim imageLocationString As String = dtSearch.Rows(currentItemIndex).Item("ModelImageFileName").ToString
 
-        Dim fileNamePathString As String = exeWorkingDir & "\" & "WebconnectImages" & "\" & imageLocationString.Substring(imageLocationString.LastIndexOf("/"))
+        Dim fileNamePathString As String = exeWorkingDir & "/" & "WebconnectImages" & "/" & imageLocationString.Substring(imageLocationString.LastIndexOf("/"))
 
         Dim pic As PictureBox = e.DataRepeaterItem.Controls("PictureBox1")
 
@@ -996,7 +996,7 @@ Public Class frmWebConnect
 
                 If dRow.Item("ModelNotes").ToString.Contains("img src=") Then
 
-                    dRow.Item("ModelNotes") = dRow.Item("ModelNotes").ToString.Replace("/MAP%20Content/", "http://content.example/MAP%20Content/")
+                    dRow.Item("ModelNotes") = dRow.Item("ModelNotes").ToString.Replace("/MAP%20Content/", My.Settings.ContentAddress)
 
                 End If
 
@@ -1484,6 +1484,8 @@ Public Class frmWebConnect
                 End Try
 
                 pbar.PerformStep()
+
+                downLoadCount += 1
 
                 Me.Cursor = Cursors.Default
 
