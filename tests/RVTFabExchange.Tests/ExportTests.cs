@@ -36,8 +36,7 @@ namespace RVTFabExchange.Tests
         {
             // No earlier file seeds the dialog.
             RVTFabExchange.Application.SetLastUsedRIFFile("");
-            using (new Dialogs(rif == null ? Dialogs.Press("Cancel") : Dialogs.File(rif)))
-                return s.Press("Out");
+            return Answers.Run(() => s.Press("Out"), rif ?? "");
         }
 
         /// <summary>The .RIF as plain XML, its tags named by the add-in's tag table.</summary>

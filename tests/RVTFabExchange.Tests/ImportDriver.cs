@@ -1,131 +1,43 @@
+extern alias RevitHost;
 using System;
-using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using StandInHost;
-using RVTFabExchange;
+using Xunit;
 
 namespace RVTFabExchange.Tests
 {
     /// <summary>
-    /// Answers the add-in's modal windows in-process, as a user would: a WinForms timer finds the
-    /// topmost modal window while a command runs and hands it to the next queued step.
+    /// Runs a step with the modal windows it opens answered by the host stand-in's Answerer, a line each (see the
+    /// README), and fails unless each line answered a window and none was left over; look sees each window as it is asked.
     /// </summary>
-    public sealed class Dialogs : IDisposable
+    public static class Answers
     {
-        readonly Queue<Action<Form>> steps = new Queue<Action<Form>>();
-        readonly Timer timer = new Timer { Interval = 50 };
-        bool busy;
-        Form last;
-        public readonly List<string> Seen = new List<string>();
-        public Exception Error;
+        public static T Run<T>(Func<T> step, params string[] lines) => Run(step, null, lines);
 
-        public Dialogs(params Action<Form>[] answers)
+        public static T Run<T>(Func<T> step, Action<Form> look, params string[] lines)
         {
-            foreach (var a in answers) steps.Enqueue(a);
-            timer.Tick += (s, e) => Tick();
-            timer.Start();
+            var log = new StringWriter();
+            T result;
+            using (RevitHost::StandInHost.Answerer.Start(new Script(lines, look), log))
+                result = step();
+            Assert.True(log.ToString().Count(c => c == '\n') == lines.Length, "Answered:\n" + log);
+            return result;
         }
 
-        void Tick()
+        public static T Find<T>(Form f, string name) where T : Control => f.Controls.Find(name, true).OfType<T>().FirstOrDefault();
+
+        sealed class Script : StringReader
         {
-            Form form = System.Windows.Forms.Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Modal && f.Visible);
-            // A window is answered when two ticks in a row find it on top, so a window that has just
-            // closed has also returned from its ShowDialog (and the code after it has run).
-            bool steady = form == last;
-            last = form;
-            if (busy || form == null || !steady) return;
-            busy = true;
-            last = null;
-            form.BeginInvoke((Action)(() =>
+            readonly Action<Form> look;
+            public Script(string[] lines, Action<Form> look) : base(string.Join("\n", lines)) { this.look = look; }
+
+            public override string ReadLine()
             {
-                busy = false;
-                // the window's title and texts (a message box keeps its text in a field), for the failure message
-                Seen.Add(form.Text + string.Concat(All(form).OfType<Label>().Select(l => " " + l.Text)) +
-                    string.Concat(form.GetType().GetFields(BindingFlags.Instance | BindingFlags.NonPublic).Where(x => x.FieldType == typeof(string)).Select(x => " " + x.GetValue(form))));
-                try
-                {
-                    if (steps.Count == 0) throw new InvalidOperationException("Unexpected window '" + form.Text + "'");
-                    steps.Dequeue()(form);
-                }
-                catch (Exception e)
-                {
-                    Error = Error ?? e;
-                    form.Close();
-                }
-            }));
-        }
-
-        public void Dispose()
-        {
-            timer.Dispose();
-            if (Error != null) throw new Exception("A dialog step failed after: " + string.Join(", ", Seen), Error);
-        }
-
-        static IEnumerable<Control> All(Control parent)
-        {
-            foreach (Control c in parent.Controls)
-            {
-                yield return c;
-                foreach (Control k in All(c)) yield return k;
+                look?.Invoke(System.Windows.Forms.Application.OpenForms.Cast<Form>().Last(f => f.Modal && f.Visible));
+                return base.ReadLine();
             }
-        }
-
-        /// <summary>Types the path into a file dialog and opens/saves it.</summary>
-        public static Action<Form> File(string path) => f =>
-        {
-            var box = All(f).OfType<ComboBox>().First(c => c.DropDownStyle != ComboBoxStyle.DropDownList);
-            box.Text = path;
-            Press("Open", "Save")(f);
-        };
-
-        /// <summary>Clicks the first visible button with one of the given texts.</summary>
-        public static Action<Form> Press(params string[] texts) => f =>
-            All(f).OfType<Button>().First(b => b.Visible && texts.Contains(b.Text.Replace("&", ""))).PerformClick();
-
-        public static T Field<T>(Form f, string name) =>
-            (T)f.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public).GetValue(f);
-
-        public static object Call(Form f, string name, params object[] args) =>
-            f.GetType().GetMethod(name, BindingFlags.Instance | BindingFlags.NonPublic, null, args.Select(a => a?.GetType() ?? typeof(object)).ToArray(), null).Invoke(f, args);
-
-        /// <summary>MappingUI: selects the imported item and double-clicks the tree node at the path (e.g. "Ducts/Round/Round Duct").</summary>
-        public static Action<Form> Map(string item, string nodePath) => f =>
-        {
-            SelectItem(f, item);
-            var tree = Field<TreeView>(f, "treeViewFamilies");
-            TreeNodeCollection nodes = tree.Nodes;
-            TreeNode node = null;
-            foreach (string part in nodePath.Split('/'))
-            {
-                node = nodes.Cast<TreeNode>().First(n => n.Text == part);
-                nodes = node.Nodes;
-            }
-            tree.SelectedNode = node;
-            Call(f, "treeViewFamilies_DoubleClick", tree, EventArgs.Empty);
-        };
-
-        /// <summary>
-        /// Dimension grid (DimMappingUI or MappingUI): sets the map type of the parameter's row, then picks
-        /// or types the item dimension (a dimension name, a constant or a formula) as a user would.
-        /// </summary>
-        public static Action<Form> Dim(string parameter, DimType type, string text) => f =>
-        {
-            var grid = Field<DataGridView>(f, "mappingDimensionsGrid");
-            var row = grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells[0].Value == parameter);
-            row.Cells[1].Value = type;
-            grid.CurrentCell = row.Cells[2];
-            grid.BeginEdit(true);
-            grid.EditingControl.Text = text;
-            grid.CurrentCell = row.Cells[0];
-        };
-
-        public static void SelectItem(Form f, string item)
-        {
-            var list = Field<ListBox>(f, "importedFamilyItemList");
-            list.SelectedIndex = list.Items.Cast<object>().Select(list.GetItemText).ToList().IndexOf(item);
         }
     }
 

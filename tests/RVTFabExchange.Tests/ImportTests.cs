@@ -57,8 +57,7 @@ namespace RVTFabExchange.Tests
             var s = Repo.Start(Path.Combine(Repo.Samples, "sample.model"), new StringWriter());
             s.Select(new[] { "all" });
             s.Press("Store Design Line Elements");
-            using (new Dialogs(Dialogs.File(rif)))
-                s.Press("Out");
+            Answers.Run(() => s.Press("Out"), rif);
             s.Shutdown();
             return rif;
         }
@@ -108,35 +107,28 @@ namespace RVTFabExchange.Tests
 
             var s = Repo.Start(Model(dir, "imperial", "air-handler", "round-elbow", "round-tee"), new StringWriter());
             List<string> shown = null;
-            var dialogs = new Dialogs(Dialogs.File(rif),
-                f =>
-                {
-                    var list = Dialogs.Field<ListBox>(f, "importedFamilyItemList");
-                    shown = list.Items.Cast<object>().Select(list.GetItemText).ToList();
-                    Dialogs.Map("Air Handler_Small", "Mechanical Equipment/Air Handler/Small")(f);
-                },
-                Dialogs.Map("Round Duct", "Ducts/Round/Round Duct"),
-                Dialogs.Map("Rectangular Duct", "Ducts/Rectangular/Rectangular Duct"),
-                Dialogs.Map("Pipe", "Pipes/Standard"),
-                Dialogs.Map("Round FlexDuct", "Flex Ducts/Round/Flex Round"),
-                Dialogs.Map("Round Tee_Standard", "Duct Fittings/Round Tee/Standard"),
-                f => { Dialogs.Map("Round Elbow_Standard", "Duct Fittings/Round Elbow/Standard")(f); Dialogs.Press("Edit Dimension ...")(f); },
-                f => { Dialogs.Dim("Angle", DimType.Constant, "90")(f); Dialogs.Press("Close")(f); },
+            Action<Form> look = f =>
+            {
+                var list = Answers.Find<ListBox>(f, "importedFamilyItemList");
+                shown = shown ?? list?.Items.Cast<object>().Select(list.GetItemText).ToList();
+            };
+            Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, Answers.Run(() => s.RunCommand(Cmd), look, rif,
+                "pick Air Handler_Small", "open Mechanical Equipment/Air Handler/Small",
+                "pick Round Duct", "open Ducts/Round/Round Duct",
+                "pick Rectangular Duct", "open Ducts/Rectangular/Rectangular Duct",
+                "pick Pipe", "open Pipes/Standard",
+                "pick Round FlexDuct", "open Flex Ducts/Round/Flex Round",
+                "pick Round Tee_Standard", "open Duct Fittings/Round Tee/Standard",
+                "pick Round Elbow_Standard", "open Duct Fittings/Round Elbow/Standard", "Edit Dimension ...",
+                "set Angle | Map Type | Constant", "set Angle | Item Dimensions | 90", "Close",
                 // a family not in the model yet, loaded from its file
-                Dialogs.Press("Load Family ..."), Dialogs.File(Path.Combine(Repo.Samples, "air-terminal.rfa")),
-                f => { Dialogs.Map("Air Terminal_Standard", "Air Terminals/Air Terminal/Standard")(f); Dialogs.Press("Edit Dimension ...")(f); },
-                f => { Dialogs.Dim("Neck Diameter", DimType.Dimension, "Neck Diameter")(f); Dialogs.Press("Close")(f); },
-                f => { Dialogs.SelectItem(f, "Air Handler_Small"); Dialogs.Press("Edit Dimension ...")(f); },
-                f =>
-                {
-                    Dialogs.Dim("Outlet Diameter", DimType.Calculation, "Outlet Diameter*1.5")(f);
-                    Dialogs.Dim("Fan Power", DimType.Constant, "7.5")(f);
-                    Dialogs.Press("Close")(f);
-                },
-                Dialogs.Press("Save Mapping ..."), Dialogs.File(map),
-                Dialogs.Press("OK"));
-            using (dialogs)
-                Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.RunCommand(Cmd));
+                "Load Family ...", Path.Combine(Repo.Samples, "air-terminal.rfa"),
+                "pick Air Terminal_Standard", "open Air Terminals/Air Terminal/Standard", "Edit Dimension ...",
+                "set Neck Diameter | Map Type | Dimension", "set Neck Diameter | Item Dimensions | Neck Diameter", "Close",
+                "pick Air Handler_Small", "Edit Dimension ...",
+                "set Outlet Diameter | Map Type | Calculation", "set Outlet Diameter | Item Dimensions | Outlet Diameter*1.5",
+                "set Fan Power | Map Type | Constant", "set Fan Power | Item Dimensions | 7.5", "Close",
+                "Save Mapping ...", map, "OK"));
             Assert.Equal(new[] { "Air Handler_Small", "Round Duct", "Round Tee_Standard", "Round Elbow_Standard", "Air Terminal_Standard",
                 "Round FlexDuct", "Rectangular Duct", "Pipe", "Pipe Elbow_Standard", "FlexPipe" }, shown);
             AssertSampleImported(s.Document);
@@ -153,8 +145,7 @@ namespace RVTFabExchange.Tests
 
             // The saved mapping is the last used one: a second import shows it and needs only OK.
             s = Repo.Start(Model(dir, "imperial", "air-handler", "round-elbow", "round-tee", "air-terminal"), new StringWriter());
-            using (new Dialogs(Dialogs.File(rif), Dialogs.Press("OK")))
-                Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.RunCommand(Cmd));
+            Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, Answers.Run(() => s.RunCommand(Cmd), rif, "OK"));
             AssertSampleImported(s.Document);
             s.Shutdown();
         }
@@ -178,14 +169,12 @@ namespace RVTFabExchange.Tests
             File.Delete(cadMap);
 
             var s = Repo.Start(Model(dir, "metric", "air-handler"), new StringWriter());
-            using (new Dialogs(Dialogs.File(rif),
-                Dialogs.Map("Duct_Rectangular", "Ducts/Rectangular/Rectangular Duct"),
-                Dialogs.Map("Pipe_Round", "Pipes/Standard"),
-                Dialogs.Map("Cable Tray_Ladder", "Cable Trays/Ladder Cable Tray"),
-                Dialogs.Map("Air Handling Unit_Horizontal", "Mechanical Equipment/Air Handler/Large"),
-                Dialogs.Press("Save Mapping ..."), Dialogs.File(cadMap),
-                Dialogs.Press("OK")))
-                Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.RunCommand(Cmd));
+            Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, Answers.Run(() => s.RunCommand(Cmd), rif,
+                "pick Duct_Rectangular", "open Ducts/Rectangular/Rectangular Duct",
+                "pick Pipe_Round", "open Pipes/Standard",
+                "pick Cable Tray_Ladder", "open Cable Trays/Ladder Cable Tray",
+                "pick Air Handling Unit_Horizontal", "open Mechanical Equipment/Air Handler/Large",
+                "Save Mapping ...", cadMap, "OK"));
             Document doc = s.Document;
             Duct duct = Assert.Single(All<Duct>(doc));
             Assert.Equal("(0,0,9.84)(4.92,0,9.84)", Ends(duct));
@@ -217,23 +206,17 @@ namespace RVTFabExchange.Tests
             int before = new FilteredElementCollector(s.Document).ToElements().Count;
 
             bool hostOptions = false;
-            using (new Dialogs(Dialogs.File(rif), f =>
-            {
-                Dialogs.Map("Round Duct", "Ducts/Round/Round Duct")(f);
-                Dialogs.Map("Air Terminal_Standard", "Air Terminals/Hung Terminal/Standard")(f);
-                Dialogs.SelectItem(f, "Round Duct");
-                Dialogs.SelectItem(f, "Air Terminal_Standard");
-                hostOptions = Dialogs.Field<CheckBox>(f, "ceilingBasedCheckBox").Enabled && Dialogs.Field<CheckBox>(f, "wallBasedCheckBox").Enabled;
-                Dialogs.Press("Cancel")(f);
-            }))
-                Assert.Equal(Autodesk.Revit.UI.Result.Failed, s.RunCommand(Cmd));
+            // the options as the window is asked its last line, after the picks
+            Action<Form> look = f => hostOptions = Answers.Find<CheckBox>(f, "ceilingBasedCheckBox")?.Enabled == true && Answers.Find<CheckBox>(f, "wallBasedCheckBox").Enabled;
+            Assert.Equal(Autodesk.Revit.UI.Result.Failed, Answers.Run(() => s.RunCommand(Cmd), look, rif,
+                "pick Round Duct", "open Ducts/Round/Round Duct", "pick Air Terminal_Standard", "open Air Terminals/Hung Terminal/Standard",
+                "pick Round Duct", "pick Air Terminal_Standard", "Cancel"));
             Assert.True(hostOptions);
             Assert.Equal(before, new FilteredElementCollector(s.Document).ToElements().Count);
 
             string text = Path.Combine(dir, "notes.RIF");
             File.WriteAllText(text, "not an exchange file");
-            using (new Dialogs(Dialogs.File(text)))
-                Assert.Equal(Autodesk.Revit.UI.Result.Failed, s.RunCommand(Cmd));
+            Assert.Equal(Autodesk.Revit.UI.Result.Failed, Answers.Run(() => s.RunCommand(Cmd), text));
             Assert.Equal(before, new FilteredElementCollector(s.Document).ToElements().Count);
             s.Shutdown();
         }

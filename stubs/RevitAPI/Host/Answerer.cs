@@ -17,19 +17,23 @@ namespace StandInHost
     /// "open TEXT" selects it and double-clicks it (raises its DoubleClick); "set ROW | COLUMN | VALUE" types or chooses the
     /// value in the grid cell of the row whose first cell shows ROW, under the column header COLUMN.
     /// </summary>
-    static class Answerer
+    public static class Answerer
     {
         static TextReader answers;
+        static TextWriter log;
         static bool pressing;
 
-        public static void Start(TextReader reader)
+        /// <summary>Answers from the reader, each question and answer written to the log (standard output), until the returned timer is disposed.</summary>
+        public static Timer Start(TextReader reader, TextWriter output = null)
         {
             answers = reader;
+            log = output ?? Console.Out;
             var timer = new Timer { Interval = 100 };
             timer.Tick += (s, e) => Answer();
             // With no display there are no windows to answer; the steps that open none still run.
             try { timer.Start(); }
-            catch (TypeInitializationException) { GC.SuppressFinalize(timer); }
+            catch (TypeInitializationException) { GC.SuppressFinalize(timer); return null; }
+            return timer;
         }
 
         static void Answer()
@@ -43,9 +47,9 @@ namespace StandInHost
             Button accept = buttons.FirstOrDefault(b => Plain(b.Text) == "Save" || Plain(b.Text) == "Open");
             if (fileName != null && accept != null)
             {
-                Console.Out.Write(form.Text + " [" + fileName.Text + "]: ");
+                log.Write(form.Text + " [" + fileName.Text + "]: ");
                 string answer = answers.ReadLine();
-                Console.Out.WriteLine(answer ?? "");
+                log.WriteLine(answer ?? "");
                 if (string.IsNullOrEmpty(answer))
                 {
                     Press(form, buttons.First(b => Plain(b.Text) == "Cancel"));
@@ -56,9 +60,9 @@ namespace StandInHost
             }
             else
             {
-                Console.Out.Write(form.Text + " [" + string.Join("/", buttons.Select(b => Plain(b.Text))) + "]: ");
+                log.Write(form.Text + " [" + string.Join("/", buttons.Select(b => Plain(b.Text))) + "]: ");
                 string answer = (answers.ReadLine() ?? "").Trim();
-                Console.Out.WriteLine(answer);
+                log.WriteLine(answer);
                 Action act = Act(controls.Where(c => c.Visible).ToList(), answer);
                 if (act != null)
                 {
@@ -124,7 +128,7 @@ namespace StandInHost
             }
             else
                 return null;
-            return () => Console.Out.WriteLine("(nothing shows '" + text + "')");
+            return () => log.WriteLine("(nothing shows '" + text + "')");
         }
 
         static IEnumerable<Control> All(Control parent)
