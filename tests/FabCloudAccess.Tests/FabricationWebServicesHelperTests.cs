@@ -163,16 +163,7 @@ namespace FabCloudAccess.Tests
         public void NonOkRepliesWithoutMessageGiveTheFixedText()
         {
             Start(0, "another token");
-            Assert.False(FabricationWebServicesHelper.SubmitCloudNestJob(JobFile("a.esj"), out jobId, out message));
-            Assert.Equal(Unauthorized, message);
-            Assert.Equal(0, FabricationWebServicesHelper.GetJobState("1", out message));
-            Assert.Equal(Unauthorized, message);
-            Assert.False(FabricationWebServicesHelper.DownloadCloudNest(dir, "1", out message));
-            Assert.Equal(Unauthorized, message);
-            Assert.False(FabricationWebServicesHelper.CancelCloudNest("1", out message));
-            Assert.Equal(Unauthorized, message);
-            Assert.False(FabricationWebServicesHelper.MarkCloudNestForDelete("1", out message));
-            Assert.Equal(Unauthorized, message);
+            EveryCallFailsWith(Unauthorized);
         }
 
         [Fact]
@@ -182,16 +173,22 @@ namespace FabCloudAccess.Tests
             PointAt(ClosedPortUrl(), url);
             Submit();
             PointAt(ClosedPortUrl(), ClosedPortUrl());
+            EveryCallFailsWith(Unavailable);
+        }
+
+        // Submit, state, download, cancel and delete all fail with the same text.
+        private void EveryCallFailsWith(string text)
+        {
             Assert.False(FabricationWebServicesHelper.SubmitCloudNestJob(JobFile("a.esj"), out jobId, out message));
-            Assert.Equal(Unavailable, message);
+            Assert.Equal(text, message);
             Assert.Equal(0, FabricationWebServicesHelper.GetJobState("1", out message));
-            Assert.Equal(Unavailable, message);
+            Assert.Equal(text, message);
             Assert.False(FabricationWebServicesHelper.DownloadCloudNest(dir, "1", out message));
-            Assert.Equal(Unavailable, message);
+            Assert.Equal(text, message);
             Assert.False(FabricationWebServicesHelper.CancelCloudNest("1", out message));
-            Assert.Equal(Unavailable, message);
+            Assert.Equal(text, message);
             Assert.False(FabricationWebServicesHelper.MarkCloudNestForDelete("1", out message));
-            Assert.Equal(Unavailable, message);
+            Assert.Equal(text, message);
         }
 
         [Fact]
