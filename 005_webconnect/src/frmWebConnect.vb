@@ -1638,7 +1638,7 @@ Public Class frmWebConnect
 
                             xmlWriter.WriteStartElement("object")
 
-                            xmlWriter.WriteAttributeString("id", "Download" & downloadCount)
+                            xmlWriter.WriteAttributeString("id", "Download" & downloadCount + 1)
 
                             xmlWriter.WriteAttributeString("status", "Download Complete")
 

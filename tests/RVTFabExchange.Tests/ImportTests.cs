@@ -78,6 +78,8 @@ namespace RVTFabExchange.Tests
             FamilyInstance ahu = Instance(doc, "Air Handler", new XYZ(1, 0, 0));
             Assert.True(ahu.HandOrientation.IsAlmostEqualTo(new XYZ(1, 0, 0)));
             Assert.Equal(1.5, Param(ahu, "Outlet Diameter"), 6);
+            // its lining, written "Inside" 1 in
+            Assert.Equal(1.0 / 12, Param(ahu, "Lining Thickness"), 6);
             // terminals sized by the mapped dimension (12 in = 1 ft), on the ends of the duct and the flex duct
             foreach (var at in new[] { new XYZ(11, 12, 1), new XYZ(6.5, 6, 1) })
             {

@@ -104,10 +104,10 @@ Public Class JobTests
 
     <Fact>
     Public Sub DownloadFetchesRecordsUnpacksWritesTheImportXmlAndCloses()
-        Dim run = server.Start("-xml=import.xml -metric", "item:0:btntsAdd", "item:3:btntsAdd", "click:btnDownload")
+        Dim run = server.Start("-xml=import.xml -metric", "item:0:btntsAdd", "item:2:btntsAdd", "item:3:btntsAdd", "click:btnDownload")
         Assert.Contains("EXIT", run.Output)
         Assert.Empty(run.Lines("MSG"))
-        For Each f As String In {"rect-duct-fittings.iez", "rect-duct-fittings.png", "rect-duct-prices.txt", "rect-duct-update.txt", "pipe-hanger.ITM", "pipe-hanger.png"}
+        For Each f As String In {"rect-duct-fittings.iez", "rect-duct-fittings.png", "rect-duct-prices.txt", "rect-duct-update.txt", "cable-tray-update.txt", "pipe-hanger.ITM", "pipe-hanger.png"}
             Assert.True(File.Exists(run.PathOf(f)), f)
         Next
         Assert.False(Directory.Exists(run.PathOf("TempIEZ")))
@@ -115,9 +115,11 @@ Public Class JobTests
         Assert.Contains(server.Downloads(), Function(l) l.Contains(Hanger))
 
         Dim objects = XDocument.Load(run.PathOf("import.xml")).Root.Elements("object").ToList()
+        'two models with update documents: their items and the models themselves each have an id of their own
+        Assert.Equal(6, objects.Count)
         Assert.Equal(objects.Count, objects.Select(Function(o) CStr(o.Attribute("id"))).Distinct().Count())
         Assert.All(objects, Sub(o) Assert.Equal("Download Complete", CStr(o.Attribute("status"))))
-        Dim items = objects.Where(Function(o) CStr(o.Element("file")).EndsWith(".ITM") AndAlso CStr(o.Attribute("description")) <> "Pipe Hanger Service").ToList()
+        Dim items = objects.Where(Function(o) CStr(o.Element("file")).EndsWith(".ITM") AndAlso CStr(o.Attribute("path")).StartsWith("Ductwork")).ToList()
         Assert.Equal(New String() {"Radius Bend", "Straight"}, items.Select(Function(o) CStr(o.Attribute("description"))).OrderBy(Function(d) d))
         Assert.All(items, Sub(o)
                               Assert.Equal("Ductwork/Rectangular", CStr(o.Attribute("path")))

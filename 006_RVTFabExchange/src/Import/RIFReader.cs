@@ -1378,7 +1378,7 @@ namespace RVTFabExchange.Import
                     // Example: with a factor of 1/304.8, a thickness of 25 becomes about 0.082 ft.
                     value *= ImportCmd.DrawingFeetFactor;
                     if (type.Equals("Outside")) RevitUtils.SetInsulationThickness(element, value);
-                    else if (type.Equals("Outside")) RevitUtils.SetLiningThickness(element, value);
+                    else if (type.Equals("Inside")) RevitUtils.SetLiningThickness(element, value);
                 }
 
                 impItem.ItemDimensions.Clear();
