@@ -152,8 +152,11 @@ namespace RVTFabExchange.Tests
             s.Shutdown();
         }
 
-        [Fact]
-        public void A_file_written_by_ExportMEP_imports_its_mapped_duct_pipe_tray_and_equipment_in_millimetres()
+        [Theory]
+        [InlineData("metric", null)]
+        // an imperial model reads inches unless the box is cleared
+        [InlineData("imperial", "check Import Inch Values")]
+        public void A_file_written_by_ExportMEP_imports_its_mapped_duct_pipe_tray_and_equipment_in_millimetres(string units, string tick)
         {
             string dir = Repo.TempDir();
             string rif = Path.Combine(dir, "cad.RIF");
@@ -170,13 +173,13 @@ namespace RVTFabExchange.Tests
             string cadMap = Path.Combine(Repo.Bin, "cad.MAP");
             File.Delete(cadMap);
 
-            var s = Repo.Start(Model(dir, "metric", "air-handler"), new StringWriter());
-            Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, Answers.Run(() => s.RunCommand(Cmd), rif,
+            var s = Repo.Start(Model(dir, units, "air-handler"), new StringWriter());
+            Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, Answers.Run(() => s.RunCommand(Cmd), new[] { rif, tick,
                 "pick Duct_Rectangular", "open Ducts/Rectangular/Rectangular Duct",
                 "pick Pipe_Round", "open Pipes/Standard",
                 "pick Cable Tray_Ladder", "open Cable Trays/Ladder Cable Tray",
                 "pick Air Handling Unit_Horizontal", "open Mechanical Equipment/Air Handler/Large",
-                "Save Mapping ...", cadMap, "OK"));
+                "Save Mapping ...", cadMap, "OK" }.Where(line => line != null).ToArray()));
             Document doc = s.Document;
             Duct duct = Assert.Single(All<Duct>(doc));
             Assert.Equal("(0,0,9.84)(4.92,0,9.84)", Ends(duct));

@@ -15,7 +15,8 @@ namespace StandInHost
     /// lines that work its controls can go before the button line:
     /// "pick TEXT" selects the list item, or the tree node at the path "A/B/C", with that text;
     /// "open TEXT" selects it and double-clicks it (raises its DoubleClick); "set ROW | COLUMN | VALUE" types or chooses the
-    /// value in the grid cell of the row whose first cell shows ROW, under the column header COLUMN.
+    /// value in the grid cell of the row whose first cell shows ROW, under the column header COLUMN;
+    /// "check TEXT" clicks the check box with that text (raises its Click, which ticks or clears it).
     /// </summary>
     public static class Answerer
     {
@@ -87,7 +88,7 @@ namespace StandInHost
             form.BeginInvoke((Action)(() => { pressing = false; act(); }));
         }
 
-        // What a "pick", "open" or "set" line does to the window's controls (null for another line).
+        // What a "pick", "open", "set" or "check" line does to the window's controls (null for another line).
         static Action Act(List<Control> controls, string answer)
         {
             string verb = answer.Split(' ')[0], text = answer.Substring(verb.Length).Trim();
@@ -125,6 +126,12 @@ namespace StandInHost
                                 typeof(Control).GetMethod("OnDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(c, new object[] { EventArgs.Empty });
                         };
                 }
+            }
+            else if (verb == "check")
+            {
+                CheckBox box = controls.OfType<CheckBox>().FirstOrDefault(b => b.Enabled && Plain(b.Text) == text);
+                if (box != null)
+                    return () => typeof(Control).GetMethod("OnClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(box, new object[] { EventArgs.Empty });
             }
             else
                 return null;
