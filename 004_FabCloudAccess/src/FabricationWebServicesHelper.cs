@@ -213,9 +213,19 @@ namespace FabCloudAccess
                             MessageBox.Show("BIM360 Glue API Endpoint Error", "EndPoint not Found", MessageBoxButtons.OK, MessageBoxIcon.Error);
                             }
                         }
+                    else
+                        {
+                        MessageBox.Show("BIM360 Glue API Endpoint Error", "EndPoint not Found", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        }
                     }
-                catch (Exception)
+                catch (Exception ex)
                     {
+                    // A type that cannot be created, a missing GlueIt or a throwing add-in method
+                    // is shown to the user; the model was not glued.
+                    MessageBox.Show(String.Format("Failed to run the Addin\n {0} \n{1}", addinFile, (ex.InnerException ?? ex).Message),
+                                "Addin Error",
+                                MessageBoxButtons.OK,
+                                MessageBoxIcon.Error);
                     }
                 }
             else
@@ -291,8 +301,9 @@ namespace FabCloudAccess
                                     downloaded = true;
                                     returnMessage = "File downloaded successfully";
                                     }
-                                catch (Exception)
+                                catch (Exception ex)
                                     {
+                                    returnMessage = ex.Message;
                                     }
                                 break;
                                 }
@@ -652,6 +663,7 @@ namespace FabCloudAccess
                 // 0 is also returned when jobId or jobName is blank, because then no dialog is
                 // shown.
                 retVal = (int)cnDialog.ExitCode;
+                cnDialog.Dispose();
                 }
 
             return retVal;

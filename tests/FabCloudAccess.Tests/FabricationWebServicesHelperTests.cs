@@ -192,11 +192,12 @@ namespace FabCloudAccess.Tests
         }
 
         [Fact]
-        public void GlueItHandsTheModelToTheAddinOfTheYearOrTheYearBefore()
+        public void GlueItHandsTheModelToTheAddinOfTheYearOrTheYearBeforeAndShowsItsFailure()
         {
             var configHome = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME");
             var output = Console.Out;
             var written = new StringWriter();
+            var shown = new System.Collections.Generic.List<string>();
             try
             {
                 Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir);
@@ -204,11 +205,14 @@ namespace FabCloudAccess.Tests
                 foreach (var name in new[] { "BIM360GlueFabricationAddin.addin", "GlueAddin.dll" })
                     File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(addins, name));
                 Console.SetOut(written);
-                // A message box would mean the add-in was not found: it is closed so the test fails instead of waiting.
-                WithOpenForms(form => form.Close(), () =>
+                // Each message box is noted and closed, so the test goes on instead of waiting.
+                WithOpenForms(form => { shown.Add(form.Text); form.Close(); }, () =>
                 {
                     FabricationWebServicesHelper.GlueIt(JobFile("model.esj"), "2019");
                     FabricationWebServicesHelper.GlueIt(JobFile("model.esj"), "2020");
+                    Assert.Empty(shown);
+                    // The add-in throws on a model that is not there.
+                    FabricationWebServicesHelper.GlueIt(Path.Combine(dir, "missing.esj"), "2019");
                     return 0;
                 });
             }
@@ -219,6 +223,7 @@ namespace FabCloudAccess.Tests
             }
             var line = "Glue: model.esj handed on by " + WebServicesManager.Instance.LoginUserName + " to GET https://127.0.0.1/api";
             Assert.Equal(new[] { line, line }, written.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries));
+            Assert.Equal(new[] { "Addin Error" }, shown.Distinct());
         }
 
         [Fact]
@@ -235,6 +240,9 @@ namespace FabCloudAccess.Tests
             Assert.Equal("", jobId);
             Assert.Equal(3, showUntil("exitcode=3&jobId=9"));
             Assert.Equal("9", jobId);
+            // Built for a blank job, the dialog still holds its browser.
+            using (var form = new frmClientServices("", "a.esj"))
+                Assert.IsType<WebBrowser>(Assert.Single(form.Controls.Cast<Control>()));
         }
     }
 }

@@ -46,6 +46,7 @@ namespace FabCloudAccess.Dialogs
 
             //Set the Dialog exit state to unkown
             ExitCode = DialogExitCode.Unkown;
+            InitializeComponent();
 
             //Set the Job Name and Id
             if (!String.IsNullOrEmpty(jobId) && !String.IsNullOrEmpty(jobName))
@@ -60,7 +61,6 @@ namespace FabCloudAccess.Dialogs
                 byte[] postBytes;
                 string headers = string.Empty;
                 CreatePostData(postData, out postBytes, out headers);
-                InitializeComponent();
                 // Posts the form body to the landing page in this same browser control.
                 this.webBrowser1.Navigate(new Uri(strUri), "_self", postBytes, headers);
             }
