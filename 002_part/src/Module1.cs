@@ -281,7 +281,7 @@ internal unsafe partial class Module1
     internal static unsafe bool IsRealEqualValue(MapReal* param0, double other)
     {
         double value = *(double*)param0;
-        return value != other && (value > other + 0.000000001 || value < other - 0.000000001);
+        return value == other || (value > other - 0.000000001 && value < other + 0.000000001);
     }
     /// <summary>
     /// Adds in place and returns the same pointer so calls can be chained.

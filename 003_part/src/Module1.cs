@@ -810,7 +810,7 @@ internal partial class Module1 {
     internal static void RegisterDesignObjClasses() {
     }
     internal static unsafe Acad.ErrorStatus ReadMapDesignObjDwg(MapDesignObj* self, AcDbDwgFiler* pfiler) {
-        return MapsWrapperDwgOutFields((MapsWrapper*)self, pfiler);
+        return MapsWrapperDwgInFields((MapsWrapper*)self, pfiler);
     }
     internal static unsafe Acad.ErrorStatus ReadMapDesignObjDxf(MapDesignObj* self, AcDbDxfFiler* pfiler) {
         return ReadMapsWrapperDxf((MapsWrapper*)self, pfiler);

@@ -19,9 +19,11 @@ public unsafe class EntityTests
         Assert.Throws<InvalidOperationException>(() => Module1.ReadMapsContainerDxf(cont, null));
         Assert.Throws<InvalidOperationException>(() => Module1.ReadMapsDbArchive((MapsDbArchive*)o, null));
         Assert.Throws<InvalidOperationException>(() => Module1.MoveMslMapGrips((MSLMapWrapper*)o, null, null));
+        Assert.Throws<InvalidOperationException>(() => Module1.ReadMapDesignObjDwg((MapDesignObj*)o, null));
         o->Open = 2;
         Assert.Equal(Acad.ErrorStatus.eOk, Module1.ReadMapsContainerDxf(cont, null));
         Assert.Equal(Acad.ErrorStatus.eOk, Module1.ReadMslMapDwg((MSLMapWrapper*)o, null));
+        Assert.Equal(Acad.ErrorStatus.eOk, Module1.ReadMapDesignObjDwg((MapDesignObj*)o, null));
         Assert.Equal(Acad.ErrorStatus.eOk, Module1.MoveMslMapGrips((MSLMapWrapper*)o, null, null));
         Module1.delete(cont);
     }

@@ -17,6 +17,8 @@ public unsafe class ValueTests
         Assert.False(Module1.IsRealNotEqual(&two, &near));
         Assert.True(Module1.IsRealNotEqual(&two, &apart));
         Assert.True(Module1.IsRealEqualToValue(&two, 2.0000000005));
+        Assert.True(Module1.IsRealEqualValue(&two, 2.0000000005));
+        Assert.False(Module1.IsRealEqualValue(&two, 2.000000002));
         Assert.False(Module1.IsRealLess(&two, &near));
         Assert.True(Module1.IsRealLess(&two, &apart));
         Assert.False(Module1.IsRealGreater(&near, &two));

@@ -104,13 +104,13 @@ namespace TellaZa.Tests
         [Fact]
         public void ExportMEP_writes_each_selected_part_with_its_data()
         {
-            Assert.Contains("Command executed successfully, 8 objects processed and saved to " + export.Path, export.Output);
+            Assert.Contains("Command executed successfully, 9 objects processed and saved to " + export.Path, export.Output);
 
-            // The drawing's line and flex pipe do not pass the command's filter.
+            // The drawing's line does not pass the command's filter.
             Assert.Equal(new[] { "Air Handling Unit_Horizontal", "Duct_Rectangular", "Elbow_Rectangular", "Flex Duct_Round",
-                "Pipe_Round", "Tee_Round", "Cable Tray_Ladder", "Conduit_Round" },
+                "Pipe_Round", "Tee_Round", "Cable Tray_Ladder", "Conduit_Round", "Flex Pipe_Round" },
                 rif.Objects.Select(o => rif.Text(rif.Child(o, "NAME"))));
-            Assert.Equal(8, rif.Objects.Select(o => rif.Attr(o, "GUID")).Distinct().Count());
+            Assert.Equal(9, rif.Objects.Select(o => rif.Attr(o, "GUID")).Distinct().Count());
 
             IntPtr duct = rif.Object("Duct_Rectangular");
             Assert.Equal("Supply Air", rif.Text(rif.Child(rif.Child(duct, "SERVICES"), "SERVICE")));
@@ -162,6 +162,8 @@ namespace TellaZa.Tests
             Assert.Equal(new[] { "1700 200 3000", "1900 700 3000", "2500 1200 2800" },
                 rif.Children(vertices).Select(v => string.Join(" ", rif.Reals(v, 3))));
             Assert.Equal(rif.Children(vertices)[0], rif.Child(vertices, "XYZ"));
+            Assert.Equal(new[] { "0 0 0", "100 100 0" },
+                rif.Children(rif.Child(rif.Object("Flex Pipe_Round"), "VERTICES")).Select(v => string.Join(" ", rif.Reals(v, 3))));
             Assert.Equal(IntPtr.Zero, rif.Child(rif.Object("Duct_Rectangular"), "VERTICES"));
         }
     }
@@ -175,10 +177,30 @@ namespace TellaZa.Tests
             try
             {
                 string drawing = Path.Combine(dir, "plan.txt");
-                File.WriteAllText(drawing, "[LINE]\n[AECB_PIPEFLEX]\nPoint = 0,0,0\n");
+                File.WriteAllText(drawing, "[LINE]\n");
                 string output = Host.Run(drawing, Path.Combine(dir, "out") + "\n");
                 Assert.Contains("0 found", output);
                 Assert.DoesNotContain("MEP Export File Location", output);
+                Assert.DoesNotContain("Command executed", output);
+                Assert.Empty(Directory.GetFiles(dir, "*.RIF"));
+            }
+            finally
+            {
+                Directory.Delete(dir, true);
+            }
+        }
+
+        [Fact]
+        public void A_part_that_fails_to_export_writes_nothing_and_says_so()
+        {
+            string dir = Host.TempDir();
+            try
+            {
+                // The second duct has no part type, so its name cannot be read.
+                string drawing = Path.Combine(dir, "plan.txt");
+                File.WriteAllText(drawing, "[AECB_DUCT]\nPartType = Duct\nPartSubType = Round\nSystem = Supply Air\n[AECB_DUCT]\nSystem = Supply Air\n");
+                string output = Host.Run(drawing, Path.Combine(dir, "out") + "\n");
+                Assert.Contains("\nExport MEP failed: ", output);
                 Assert.DoesNotContain("Command executed", output);
                 Assert.Empty(Directory.GetFiles(dir, "*.RIF"));
             }

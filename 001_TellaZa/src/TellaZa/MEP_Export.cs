@@ -75,6 +75,7 @@ namespace TellaZa
             catch (System.Exception ex)
             {
                 trans.Abort();
+                mEditor.WriteMessage("\nExport MEP failed: " + ex.Message);
             }
             finally
             {
@@ -114,6 +115,7 @@ namespace TellaZa
             {
                 resultFile = saveDialog.FileName;
             }
+            saveDialog.Dispose();
 
             return resultFile;
         }
@@ -155,15 +157,13 @@ namespace TellaZa
                         }
                     }
                 }
+                // Written only after every part was added; a part that fails ends the export
+                // with nothing written, and the error reaches the command.
+                bXMLWriter.bXMLFile_WriteBinary(); // write the file after all the calls are added
             }
             catch (System.Exception ex)
             {
-            }
-            finally
-            {
-                // In finally, so the file is written even when a part fails partway; objects
-                // processed before the failure are kept.
-                bXMLWriter.bXMLFile_WriteBinary(); // write the file after all the calls are added
+                throw;
             }
         }
 
@@ -179,7 +179,7 @@ namespace TellaZa
                 PromptSelectionOptions options = new PromptSelectionOptions();
                 options.MessageForAdding = prompt;
                 //let's set a filter to filter our selection to data that is of type MEP Export. If there is no mep objects it will throw an error.
-                TypedValue typeVal = new TypedValue((int)DxfCode.Start, "AECB_DUCT,AECB_DUCTFITTING,AECB_DUCTFLEX,AECB_MVPART,AECB_PIPEFITTING,AECB_PIPE,AECB_CABLETRAY,AECB_CABLETRAYFITTING,AECB_CONDUIT,AECB_CONDUITFITTING");
+                TypedValue typeVal = new TypedValue((int)DxfCode.Start, "AECB_DUCT,AECB_DUCTFITTING,AECB_DUCTFLEX,AECB_MVPART,AECB_PIPEFITTING,AECB_PIPE,AECB_PIPEFLEX,AECB_CABLETRAY,AECB_CABLETRAYFITTING,AECB_CONDUIT,AECB_CONDUITFITTING");
                 SelectionFilter filter = new SelectionFilter(new TypedValue[] { typeVal });
 
 

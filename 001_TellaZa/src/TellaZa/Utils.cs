@@ -17,7 +17,7 @@ namespace TellaZa
             bool retBoolean = false;
 
             if ((memberObj is Duct) || (memberObj is DuctFitting) || (memberObj is DuctFlex) || (memberObj is MultiViewPart) ||
-            (memberObj is Pipe) || (memberObj is PipeFitting) ||
+            (memberObj is Pipe) || (memberObj is PipeFitting) || (memberObj is PipeFlex) ||
             (memberObj is CableTray) || (memberObj is CableTrayFitting) || (memberObj is Conduit) || (memberObj is ConduitFitting) ||
             memberObj == null)
             {
