@@ -42,7 +42,7 @@ namespace RVTFabExchange
         {
             UIApplication revit = commandData.Application;
             Document doc = revit.ActiveUIDocument.Document;
-            Transaction t = new Transaction(doc, "ExComm");
+            using Transaction t = new Transaction(doc, "ExComm");
             t.Start();
 
             ConnectorSet connectorSet = new ConnectorSet();
@@ -52,7 +52,7 @@ namespace RVTFabExchange
             foreach (ElementId eleId in revit.ActiveUIDocument.Selection.GetElementIds())
             {
                 Element ele = doc.GetElement(eleId);
-                
+            
                 if (ele is FamilyInstance)
                 {
                         FamilyInstance famIns = ele as FamilyInstance;
@@ -88,7 +88,7 @@ namespace RVTFabExchange
                 }
             }
 
-            MechanicalSystem ds1 = revit.ActiveUIDocument.Document.Create.NewMechanicalSystem(ahu_connector, connectorSet, DuctSystemType.ReturnAir);
+            MechanicalSystem ds1 = revit.ActiveUIDocument.Document.Create.NewMechanicalSystem(ahu_connector, connectorSet, DuctSystemType.SupplyAir);
 
             ds1.Name = "Test System";
 
@@ -116,61 +116,67 @@ namespace RVTFabExchange
             // untouched.
             importTransaction = new Transaction(ActiveDocument, "ImportFAB");
 
-            String filename;
-            if (Utils.GetRIFFile(out filename))
+            try
             {
-
-                Application.SetLastUsedRIFFile(filename);
-                Reports = new RVTFabExchange.Import.Reports(filename);
-
-                ImpServiceSystem = new RVTFabExchange.Import.MappingServiceSystem();
-
-                String bixfilename;
-                Import.RIFReader riffile = new Import.RIFReader(filename);
-                // The mappings are read before the BIX file is asked for. If either step fails, no
-                // transaction starts and the command returns Failed.
-                if (riffile.ReadMappings() && Utils.GetBIXFile(out bixfilename))
+                String filename;
+                if (Utils.GetRIFFile(out filename))
                 {
-                        RVTFabExchange.Import.MappingUI mapUI = new RVTFabExchange.Import.MappingUI(riffile, bixfilename);
-                        if (mapUI.ShowDialog() == System.Windows.Forms.DialogResult.OK) 
-                        {
-                            Application.SetSettings();
 
-                            // Items are read while the transaction is open because creating
-                            // elements needs one. Regenerate brings the model up to date before
-                            // the commit.
-                            importTransaction.Start();
-                            riffile.ReadItems();
-                            ActiveDocument.Regenerate();
-                            complete = true;
-                        }
+                    Application.SetLastUsedRIFFile(filename);
+                    Reports = new RVTFabExchange.Import.Reports(filename);
+
+                    ImpServiceSystem = new RVTFabExchange.Import.MappingServiceSystem();
+
+                    String bixfilename;
+                    Import.RIFReader riffile = new Import.RIFReader(filename);
+                    // The mappings are read before the BIX file is asked for. If either step fails, no
+                    // transaction starts and the command returns Failed.
+                    if (riffile.ReadMappings() && Utils.GetBIXFile(out bixfilename))
+                    {
+                            RVTFabExchange.Import.MappingUI mapUI = new RVTFabExchange.Import.MappingUI(riffile, bixfilename);
+                            if (mapUI.ShowDialog() == System.Windows.Forms.DialogResult.OK) 
+                            {
+                                Application.SetSettings();
+
+                                // Items are read while the transaction is open because creating
+                                // elements needs one. Regenerate brings the model up to date before
+                                // the commit.
+                                importTransaction.Start();
+                                riffile.ReadItems();
+                                ActiveDocument.Regenerate();
+                                complete = true;
+                            }
+                    }
                 }
             }
-
-            // Only a started transaction may be committed or rolled back. It has not started when
-            // any dialog was cancelled.
-            if (importTransaction.HasStarted())
-                if (complete)
-                {
-                    // An exception raised by the commit is shown to the user instead of leaving
-                    // the command.
-                    try
+            finally
+            {
+                // Only a started transaction may be committed or rolled back. It has not started when
+                // any dialog was cancelled, and it is rolled back when reading the items throws.
+                if (importTransaction.HasStarted())
+                    if (complete)
                     {
-                        importTransaction.Commit();
+                        // An exception raised by the commit is shown to the user instead of leaving
+                        // the command, and the command fails.
+                        try
+                        {
+                            importTransaction.Commit();
+                        }
+                        catch (Exception)
+                        {
+                            TaskDialog.Show("Import Error", "Error Encountered, System could not be created", TaskDialogCommonButtons.Ok);
+                            complete = false;
+                        }
                     }
-                    catch (Exception)
-                    {
-                        TaskDialog.Show("Import Error", "Error Encountered, System could not be created", TaskDialogCommonButtons.Ok);
-                    }
-                }
-                else
-                    importTransaction.RollBack();
+                    else
+                        importTransaction.RollBack();
 
-            // Clearing these stops a document reference from outliving the command.
-            ActiveDocument = null;
-            CreationDocument = null;
-            UIApplication = null;
-            Reports = null;
+                // Clearing these stops a document reference from outliving the command.
+                ActiveDocument = null;
+                CreationDocument = null;
+                UIApplication = null;
+                Reports = null;
+            }
 
             return complete ? Result.Succeeded : Result.Failed;
         }

@@ -370,15 +370,16 @@ namespace RVTFabExchange
         public static Element lookForHostObject(Outline outline)
         {
             ElementClassFilter typeFilter = new ElementClassFilter(typeof(HostObject));
+            ElementFilter boundFilter;
             try
             {
-                BoundingBoxIntersectsFilter boundIntersectsFilter = new BoundingBoxIntersectsFilter(outline, false);
+                boundFilter = new BoundingBoxIntersectsFilter(outline, false);
             }
             catch
             {
                 try
                 {
-                    BoundingBoxIsInsideFilter boundIsInsideFilter = new BoundingBoxIsInsideFilter(outline, false);
+                    boundFilter = new BoundingBoxIsInsideFilter(outline, false);
                 }
                 catch
                 {
@@ -387,8 +388,7 @@ namespace RVTFabExchange
             }
 
             FilteredElementCollector collector = new FilteredElementCollector(ImportCmd.ActiveDocument);
-            var elems = collector.WherePasses(typeFilter).ToElements();
-            FilteredElementIterator iterator = collector.WherePasses(typeFilter).GetElementIterator();
+            FilteredElementIterator iterator = collector.WherePasses(typeFilter).WherePasses(boundFilter).GetElementIterator();
             Element host = null;
 
             if (iterator != null)
@@ -610,11 +610,12 @@ namespace RVTFabExchange
 
         /// <summary>
         /// Reads parameter names from a temporary curve. The curve is deleted before commit, so the
-        /// committed transaction adds nothing to the model.
+        /// committed transaction adds nothing to the model. When an exception leaves the method, the
+        /// transaction is rolled back as it is disposed.
         /// </summary>
         public static bool lookForMEPCurveParameters(MEPCurveType curveType, MappingDimensions dimensionMappings)
         {
-            Transaction trans = new Transaction(ImportCmd.ActiveDocument, "CurveParams");
+            using Transaction trans = new Transaction(ImportCmd.ActiveDocument, "CurveParams");
             trans.Start();
             MEPCurve curve = createMEPCurve(curveType);
             bool rtn = false;
@@ -922,9 +923,9 @@ namespace RVTFabExchange
                             if (null != connConnected)
                             {
                                 // Each connected branch is visited, so a fitting joined to several
-                                // curves updates every one of their types. The last branch's
-                                // result is what gets returned.
-                                hasCurve = setFamilySymbolInMEPCurve(connConnected, symbol, partType);
+                                // curves updates every one of their types. True is returned when
+                                // any branch reached a curve.
+                                hasCurve = setFamilySymbolInMEPCurve(connConnected, symbol, partType) || hasCurve;
                             }
                         }
                     }
@@ -1091,7 +1092,7 @@ namespace RVTFabExchange
 
         public static PartType getCableTrayPartType(FamilyInstance familyInstance)
         {
-            BuiltInParameter builtInParam = BuiltInParameter.FABRICATION_PART_ANGLE_AUTO; // -1114206
+            BuiltInParameter builtInParam = BuiltInParameter.FAMILY_CONTENT_PART_TYPE;
             Parameter param = familyInstance.Symbol.Family.get_Parameter(builtInParam);
             return (PartType)param.AsInteger();
         }
@@ -1166,9 +1167,9 @@ namespace RVTFabExchange
 
         /// <summary>
         /// WaitCursor is used to show a busy indicator.
-        /// The old cursor is restored when the WaitCursor is finalized.
+        /// The old cursor is restored when the WaitCursor is disposed.
         /// </summary>
-        private class WaitCursor
+        private class WaitCursor : IDisposable
         {
             private Cursor _oldCursor;
 
@@ -1178,7 +1179,7 @@ namespace RVTFabExchange
                 Cursor.Current = Cursors.WaitCursor;
             }
 
-            ~WaitCursor()
+            public void Dispose()
             {
                 Cursor.Current = _oldCursor;
             }
@@ -1191,7 +1192,7 @@ namespace RVTFabExchange
         public static List<ParameterData> getParams(Element e)
         {
             List<ParameterData> dataList = new List<ParameterData>();
-            new WaitCursor();
+            WaitCursor waitCursor = new WaitCursor();
             Array names = System.Enum.GetValues(typeof(BuiltInParameter));
 
             foreach (BuiltInParameter bip in names)
@@ -1212,6 +1213,7 @@ namespace RVTFabExchange
                 {
                 }
             }
+            waitCursor.Dispose();
             return dataList;
         }
 
@@ -1310,7 +1312,7 @@ namespace RVTFabExchange
             ProjectPosition pp = current.GetProjectPosition(point);
             // Internal lengths are in feet, and 304.8 turns them into millimetres. For example, 10
             // ft north-south shows as 3048.
-            TaskDialog.Show("Project Position", "Angle: " + (pp.Angle * 0.017453292519943295) + "\nNorth South: " + (pp.NorthSouth * 304.8) + "\nEast West: " + (pp.EastWest * 304.8) + "\nElevation: " + (pp.Elevation * 304.8));
+            TaskDialog.Show("Project Position", "Angle: " + (pp.Angle * 57.295779513082323) + "\nNorth South: " + (pp.NorthSouth * 304.8) + "\nEast West: " + (pp.EastWest * 304.8) + "\nElevation: " + (pp.Elevation * 304.8));
 
             return current;
         }

@@ -457,7 +457,7 @@ namespace RVTFabExchange
         /// </remarks>
         public XYZ ParamEval(double t)
         {
-            return new XYZ(Direction.X * t, Direction.Y * t, Direction.Z * t);
+            return new XYZ(Start.X + Direction.X * t, Start.Y + Direction.Y * t, Start.Z + Direction.Z * t);
         }
 
         /// <summary>

@@ -301,7 +301,7 @@ namespace Autodesk.Revit.DB
     public enum BuiltInParameterGroup { INVALID = -1, PG_IDENTITY_DATA = -5000100 }
 
     /// <summary>Built-in parameters the add-in asks for by name; others are reached by number.</summary>
-    public enum BuiltInParameter { INVALID = -1, FAMILY_BASED_HOST_PARAM = -1000001, FABRICATION_PART_ANGLE_AUTO = -1114206 }
+    public enum BuiltInParameter { INVALID = -1, FAMILY_BASED_HOST_PARAM = -1000001, FABRICATION_PART_ANGLE_AUTO = -1114206, FAMILY_CONTENT_PART_TYPE }
 
     public class Definition
     {

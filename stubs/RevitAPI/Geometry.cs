@@ -125,7 +125,7 @@ namespace Autodesk.Revit.DB
     public class Outline
     {
         internal XYZ MinimumPoint, MaximumPoint;
-        internal Outline(XYZ minimumPoint, XYZ maximumPoint) { MinimumPoint = minimumPoint; MaximumPoint = maximumPoint; }
+        public Outline(XYZ minimumPoint, XYZ maximumPoint) { MinimumPoint = minimumPoint; MaximumPoint = maximumPoint; }
         internal bool Intersects(Outline o) => MinimumPoint.X <= o.MaximumPoint.X && o.MinimumPoint.X <= MaximumPoint.X
             && MinimumPoint.Y <= o.MaximumPoint.Y && o.MinimumPoint.Y <= MaximumPoint.Y && MinimumPoint.Z <= o.MaximumPoint.Z && o.MinimumPoint.Z <= MaximumPoint.Z;
         internal bool Contains(Outline o) => o.MinimumPoint.X >= MinimumPoint.X && o.MaximumPoint.X <= MaximumPoint.X

@@ -37,7 +37,7 @@ namespace Autodesk.Revit.DB
         {
             var f = doc.Add(new Family { Definition = def }, def.Name, def.Category);
             f.AddParameter("Host", BuiltInParameterGroup.INVALID, ParameterType.Integer, StorageType.Integer, def.Host, BuiltInParameter.FAMILY_BASED_HOST_PARAM, true);
-            f.AddParameter("Part Type", BuiltInParameterGroup.INVALID, ParameterType.Integer, StorageType.Integer, (int)def.PartType, BuiltInParameter.FABRICATION_PART_ANGLE_AUTO, true);
+            f.AddParameter("Part Type", BuiltInParameterGroup.INVALID, ParameterType.Integer, StorageType.Integer, (int)def.PartType, BuiltInParameter.FAMILY_CONTENT_PART_TYPE, true);
             foreach (var s in def.Symbols)
             {
                 var sym = doc.Add(new FamilySymbol { Family = f, FamilyName = def.Name }, s.Key, def.Category);

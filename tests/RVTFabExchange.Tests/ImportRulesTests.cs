@@ -51,5 +51,14 @@ namespace RVTFabExchange.Tests
             Assert.Contains("Invalid formula near: Width", Assert.ThrowsAny<Exception>(() => ExpressionCalculator.Calculate("2*Width")).Message);
             Assert.Contains("Invalid formula member: Foo", Assert.ThrowsAny<Exception>(() => ExpressionCalculator.Calculate("Math.Foo(1)")).Message);
         }
+
+        [Fact]
+        public void A_segment_evaluated_at_a_parameter_gives_the_point_that_far_along_it_from_its_start()
+        {
+            Type type = typeof(ImportCmd).Assembly.GetType("RVTFabExchange.LineSegment");
+            object segment = Activator.CreateInstance(type, new Autodesk.Revit.DB.XYZ(1, 2, 3), new Autodesk.Revit.DB.XYZ(1, 6, 3));
+            var at = (Autodesk.Revit.DB.XYZ)type.GetMethod("ParamEval").Invoke(segment, new object[] { 3.0 });
+            Assert.True(at.IsAlmostEqualTo(new Autodesk.Revit.DB.XYZ(1, 5, 3)), at.ToString());
+        }
     }
 }

@@ -197,6 +197,33 @@ namespace RVTFabExchange.Tests
                 Assert.Contains("'" + item + "' not imported.", log);
         }
 
+        /// <summary>Calls a static method of the add-in's RevitUtils with these arguments.</summary>
+        static object RevitUtils(string name, params object[] args) => typeof(ImportCmd).Assembly.GetType("RVTFabExchange.RevitUtils")
+            .GetMethod(name, args.Select(a => a.GetType()).ToArray()).Invoke(null, args);
+
+        [Fact]
+        public void The_host_looked_for_in_an_outline_lies_in_it_and_a_cable_tray_fitting_has_its_familys_part_type()
+        {
+            string dir = Repo.TempDir();
+            string elbow = Path.Combine(dir, "tray-elbow.rfa");
+            File.WriteAllLines(elbow, new[] { "family \"Tray Elbow\"", "category \"Cable Tray Fittings\"", "parttype CableTrayElbow",
+                "connector CableTrayConduit Rectangular 0,0,0 -1,0,0 width=1 height=0.5", "symbol \"Standard\"" });
+            string model = Path.Combine(dir, "hosts.model");
+            File.WriteAllLines(model, new[] { "family " + elbow, "wall w1 0,0,0 1,10,10", "wall w2 20,0,0 21,10,10", "instance e \"Tray Elbow\" \"Standard\" 5,5,5" });
+            var s = Repo.Start(model, new StringWriter());
+            ImportCmd.ActiveDocument = s.Document;
+            try
+            {
+                Assert.Equal(s.Find("w2").Id, ((Element)RevitUtils("lookForHostObject", new Outline(new XYZ(19, -1, -1), new XYZ(22, 11, 11)))).Id);
+                Assert.Equal(PartType.CableTrayElbow, RevitUtils("getCableTrayPartType", s.Find("e")));
+            }
+            finally
+            {
+                ImportCmd.ActiveDocument = null;
+                s.Shutdown();
+            }
+        }
+
         [Fact]
         public void A_cancelled_mapping_creates_nothing_and_a_file_the_reader_cannot_read_fails()
         {
