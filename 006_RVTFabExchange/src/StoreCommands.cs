@@ -55,7 +55,7 @@ namespace RVTFabExchange
         public Result Execute(ExternalCommandData commandData, ref string message, ElementSet elements)
         {
             // Clears the current selection first so that only stored elements stay highlighted.
-            commandData.Application.ActiveUIDocument.Selection.SetElementIds((ICollection<ElementId>)null);
+            commandData.Application.ActiveUIDocument.Selection.SetElementIds(new List<ElementId>());
             var ids = new List<ElementId>();
 
             // The stored elements are from the document that was active when they were stored. If
@@ -139,7 +139,7 @@ namespace RVTFabExchange
         /// </summary>
         public Result Execute(ExternalCommandData commandData, ref string message, ElementSet elements)
         {
-            commandData.Application.ActiveUIDocument.Selection.SetElementIds((ICollection<ElementId>)null);
+            commandData.Application.ActiveUIDocument.Selection.SetElementIds(new List<ElementId>());
             var ids = new List<ElementId>();
 
             foreach (Element elem in Application.DesignLineElements)
