@@ -91,6 +91,8 @@ namespace Autodesk.Revit.DB
         {
             var def = Symbol.Family.Definition;
             var solids = def.Boxes.Select(b => (GeometryObject)Solid.Box(Transform.Identity, b[0], b[1])).ToList();
+            // neither box nor connector: no geometry, as the host gives for an empty family
+            if (solids.Count == 0 && connectorDefs.Count == 0) return null;
             if (solids.Count == 0)
             {
                 // no box given: a box around the connector points, at least half a foot across

@@ -133,6 +133,37 @@ namespace RVTFabExchange.Tests
         }
 
         [Fact]
+        public void TextLineKeepsItsDecimalPointsWhereTheCultureWritesCommas()
+        {
+            string txt = Path.Combine(Repo.TempDir(), "de.txt");
+            var s = Start("de.model", "units metric", "duct d1 \"Round Duct\" 2,0,1 6,0,1 Diameter=1");
+            Store(s, "Store Design Line Elements", "d1");
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try { Assert.Equal(Result.Succeeded, Out(s, txt)); }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+            Assert.StartsWith("Round Duct,,Standard,2,Round,304.8x304.8,(609.6,0,304.8),", File.ReadAllLines(txt).Single());
+            s.Shutdown();
+        }
+
+        [Fact]
+        public void AnInstanceWithoutGeometryIsWrittenWithoutAMatrix()
+        {
+            string dir = Repo.TempDir(), rif = Path.Combine(dir, "g.RIF");
+            File.WriteAllLines(Path.Combine(dir, "marker.rfa"), new[] { "family \"Marker\"", "symbol \"Standard\"" });
+            File.WriteAllLines(Path.Combine(dir, "g.model"), new[] { "family marker.rfa", "instance m1 \"Marker\" \"Standard\" 1,0,0",
+                "duct d1 \"Round Duct\" 2,0,1 6,0,1 Diameter=1" });
+            var s = Start(Path.Combine(dir, "g.model"));
+            Store(s, "Store Design Line Elements", "m1", "d1");
+            Assert.Equal(Result.Succeeded, Out(s, rif));
+            var objects = Read(rif);
+            Assert.Equal("Marker_Standard", (string)Object(objects, s, "m1").Element("name"));
+            Assert.Null(Object(objects, s, "m1").Element("matrix"));
+            Assert.NotNull(Object(objects, s, "d1").Element("matrix"));
+            s.Shutdown();
+        }
+
+        [Fact]
         public void ConnectorsCarryShapeSizeServiceAndSource()
         {
             string rif = Path.Combine(Repo.TempDir(), "c.RIF");
@@ -220,8 +251,10 @@ namespace RVTFabExchange.Tests
         public void SelectCoordinatesChoiceIsReadByTheExport()
         {
             string dir = Repo.TempDir();
+            // r1 meets a riser of another width: its rectangular connectors take BasisY as their width axis.
             var s = Start("c.model", "site 100 50 10 0", "family air-handler.rfa", "instance ahu \"Air Handler\" \"Small\" 1,0,0",
-                "duct d1 \"Round Duct\" 2,0,1 6,0,1 Diameter=1");
+                "duct d1 \"Round Duct\" 2,0,1 6,0,1 Diameter=1", "duct r1 \"Rectangular Duct\" 0,3,0 0,3,4 Width=1.5 Height=0.75",
+                "duct r2 \"Rectangular Duct\" 0,3,4 0,3,8 Width=1 Height=1", "connect r1:1 r2:0");
             var split = (SplitButton)s.UIApplication.GetRibbonPanels()[0].GetItems().Single(i => i.Name == "SelectCoords");
             int n = 0;
             Func<string, XElement> export = choice =>
@@ -238,12 +271,13 @@ namespace RVTFabExchange.Tests
             var back = export("ProjectOrign");
             // Every position moves by the site's offset; directions stay.
             var offset = new[] { -1200.0, -600, -120 };
-            foreach (string label in new[] { "ahu", "d1" })
+            foreach (string label in new[] { "ahu", "d1", "r1" })
             {
                 Func<XElement, IEnumerable<double[]>> points = o => Object(o, s, label).Descendants().Where(e => e.Name == "origin" || e.Name == "XYZ" || e.Name == "matrix")
                     .Select(e => Reals(e).Reverse().Take(e.Name == "matrix" ? 4 : 3).Reverse().Take(3).ToArray());
                 Assert.Equal(points(project).Select(p => p.Zip(offset, (a, b) => Math.Round(a + b, 6))), points(shared).Select(p => p.Select(v => Math.Round(v, 6))));
-                Assert.Equal(Object(project, s, label).Descendants("norm").Select(Reals), Object(shared, s, label).Descendants("norm").Select(Reals));
+                Func<XElement, IEnumerable<double[]>> directions = o => Object(o, s, label).Descendants().Where(e => e.Name == "norm" || e.Name == "right").Select(Reals);
+                Assert.Equal(directions(project), directions(shared));
                 Assert.Equal(points(project), points(back));
             }
             s.Shutdown();

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.IO;
 using Autodesk.Revit.UI;
@@ -177,18 +178,19 @@ namespace RVTFabExchange.Export
 
         public void Write(StreamWriter streamWriter)
         {
-            // Numbers here use the current culture's formatting.
+            // Numbers are written with the invariant culture, so a decimal comma never mixes
+            // with the commas between the fields.
             streamWriter.Write(",{0}", Shape);
 
             // Width comes first, so a width of 12 and a height of 8 give ",12x8".
-            streamWriter.Write(",{0}x{1}", Width, Height);
+            streamWriter.Write(string.Format(CultureInfo.InvariantCulture, ",{0}x{1}", Width, Height));
 
             // Source, Service and ProjectedOrigin are not part of the text line.
-            streamWriter.Write(",({0},{1},{2})", Location.X, Location.Y, Location.Z);
+            streamWriter.Write(string.Format(CultureInfo.InvariantCulture, ",({0},{1},{2})", Location.X, Location.Y, Location.Z));
 
-            streamWriter.Write(",({0},{1},{2})", NormalVector.X, NormalVector.Y, NormalVector.Z);
+            streamWriter.Write(string.Format(CultureInfo.InvariantCulture, ",({0},{1},{2})", NormalVector.X, NormalVector.Y, NormalVector.Z));
 
-            streamWriter.Write(",({0},{1},{2})", WidthVector.X, WidthVector.Y, WidthVector.Z);
+            streamWriter.Write(string.Format(CultureInfo.InvariantCulture, ",({0},{1},{2})", WidthVector.X, WidthVector.Y, WidthVector.Z));
         }
 
         public unsafe void WriteXml(bXMLManaged.bXMLWrapper bXMLWriter, IntPtr slx_root)

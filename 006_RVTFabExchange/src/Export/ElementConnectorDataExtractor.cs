@@ -196,15 +196,14 @@ namespace RVTFabExchange.Export
                         break;
                 }
 
-                // This overrides the vectors chosen in the switch. The width vector is always
-                // BasisX here, so the BasisY swap for mismatched rectangular connectors is not
-                // kept when shared coordinates are used.
+                // This moves the vectors chosen in the switch to the shared co-ordinates, so the
+                // BasisY swap for mismatched rectangular connectors is kept.
                 if (useSharedCoords)
                 {
                     connectorData.NormalVector = projectPositionTransform.OfVector(
                         connector.CoordinateSystem.BasisZ);
                     connectorData.WidthVector = projectPositionTransform.OfVector(
-                        connector.CoordinateSystem.BasisX);
+                        connectorData.WidthVector);
                     connectorData.Location = projectPositionTransform.OfPoint(
                         origin * conversionFactor);
                     if (pOrigin != null)

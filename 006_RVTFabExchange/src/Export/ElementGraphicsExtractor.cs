@@ -45,13 +45,16 @@ namespace RVTFabExchange.Export
         }
 
         /// <summary>
-        /// Uses the first GeometryInstance as the placement and returns null when there is none.
-        /// The origin is scaled to output units before the shared-coordinates transform is applied.
+        /// Uses the first GeometryInstance as the placement and returns null when there is none,
+        /// or no geometry at all. The origin is scaled to output units before the
+        /// shared-coordinates transform is applied.
         /// </summary>
         public double[] GetFamilyInstanceMatrix(Element element, bool useSharedCoords,
             Transform projectPositionTransform)
         {
             GeometryElement gElem = element.get_Geometry(options);
+            if (gElem == null)
+                return null;
             IEnumerator<GeometryObject> eGeoObject = gElem.GetEnumerator();
 
             while (eGeoObject.MoveNext())
@@ -108,7 +111,7 @@ namespace RVTFabExchange.Export
 
         /// <summary>
         /// Solids are written as meshes. Nested instances are followed recursively with their own
-        /// transform, which replaces the parent one instead of being combined with it.
+        /// transform combined with the parent one.
         /// </summary>
         private void WriteObjects(GeometryElement gElement, Transform transform,
             IntPtr slx_root, bool useSharedCoords, Transform projectPositionTransform)
@@ -127,7 +130,7 @@ namespace RVTFabExchange.Export
                     GeometryInstance instance = eGeoObject.Current as GeometryInstance;
                     if (instance != null)
                     {
-                        WriteObjects(instance.SymbolGeometry, instance.Transform,
+                        WriteObjects(instance.SymbolGeometry, transform.Multiply(instance.Transform),
                             slx_root,
                             useSharedCoords, projectPositionTransform);
                     }
