@@ -55,6 +55,7 @@ namespace RVTFabExchange.Import
                     alreadyThrown.Add(idName);
                     ImportCmd.Reports.AddNewItem(string.Format("'{0}' not imported.", idName));
                 }
+                bXMLReader.Unlock(object_xml, false);
             }
         }
 
@@ -613,8 +614,8 @@ namespace RVTFabExchange.Import
                             t1.Dispose();
                         }
                     }
-                    this.bXMLReader.Unlock(object_xml, false);
                 }
+                this.bXMLReader.Unlock(object_xml, false);
             }
             ImportCmd.ActiveDocument.Regenerate();
             return true;
@@ -1081,8 +1082,8 @@ namespace RVTFabExchange.Import
                             t1.Dispose();
                         }
                     }
-                    this.bXMLReader.Unlock(object_xml, false);
                 }
+                this.bXMLReader.Unlock(object_xml, false);
             }
 
             return true;
@@ -1229,8 +1230,8 @@ namespace RVTFabExchange.Import
                             }
                         }
                     }
-                    this.bXMLReader.Unlock(object_xml, false);
                 }
+                this.bXMLReader.Unlock(object_xml, false);
             }
 
             return true;
@@ -1959,7 +1960,7 @@ namespace RVTFabExchange.Import
                     }
                     else
                     {
-                        ImportCmd.Reports.Add(false, impItem, "Part type '{0}' was not found.");
+                        ImportCmd.Reports.Add(false, impItem, string.Format("Part type '{0}' was not found.", partType));
                     }
                 }
                 else if (partType == PartType.Transition)
@@ -2506,8 +2507,7 @@ namespace RVTFabExchange.Import
         /// <summary>
         /// Creates a two-foot stub curve, in the domain of the first family connector, that starts
         /// at the file connector (optionally moved away) and runs along its out direction.
-        /// newFirstCconnector is the stub end at the start point. Any failure returns null, or
-        /// whatever curve was created before the throw.
+        /// newFirstCconnector is the stub end at the start point. Any failure returns null.
         /// </summary>
         public MEPCurve CreateMEPCurve(
           ImpItem impItem,
@@ -2603,6 +2603,8 @@ namespace RVTFabExchange.Import
             }
             catch (Exception)
             {
+                // The sub-transaction was rolled back, so the curve is gone.
+                newCable = null;
             }
             return newCable;
         }
@@ -3249,11 +3251,8 @@ namespace RVTFabExchange.Import
                             // mapping whose ImpDimName is "n/a".
                             impItem.ItemDimensions.Insert(0, new ImpDimension("n/a", 0.0));
                             this.impFamilyItemMapping.Add(impItem);
-
-                            // Objects whose item name was already seen are not unlocked on this
-                            // path. Only newly added items reach this Unlock.
-                            this.bXMLReader.Unlock(object_xml, false);
                         }
+                        this.bXMLReader.Unlock(object_xml, false);
                     }
                     this.bXMLReader.Unlock(objects_xml, false);
                 }
