@@ -156,7 +156,7 @@ namespace RVTFabExchange.Tests
         [InlineData("metric", null)]
         // an imperial model reads inches unless the box is cleared
         [InlineData("imperial", "check Import Inch Values")]
-        public void A_file_written_by_ExportMEP_imports_its_mapped_duct_pipe_tray_and_equipment_in_millimetres(string units, string tick)
+        public void A_file_written_by_ExportMEP_imports_its_mapped_duct_pipe_tray_flex_and_equipment_in_millimetres(string units, string tick)
         {
             string dir = Repo.TempDir();
             string rif = Path.Combine(dir, "cad.RIF");
@@ -179,6 +179,7 @@ namespace RVTFabExchange.Tests
                 "pick Pipe_Round", "open Pipes/Standard",
                 "pick Cable Tray_Ladder", "open Cable Trays/Ladder Cable Tray",
                 "pick Air Handling Unit_Horizontal", "open Mechanical Equipment/Air Handler/Large",
+                "pick Flex Duct_Round", "open Flex Ducts/Round/Flex Round",
                 "Save Mapping ...", cadMap, "OK" }.Where(line => line != null).ToArray()));
             Document doc = s.Document;
             Duct duct = Assert.Single(All<Duct>(doc));
@@ -190,10 +191,13 @@ namespace RVTFabExchange.Tests
             Assert.Equal(50 / 304.8, Param(pipe, "Diameter"), 6);
             Assert.Equal("(0,-4.92,11.48)(7.87,-4.92,11.48)", Ends(Assert.Single(All<Autodesk.Revit.DB.Electrical.CableTray>(doc))));
             Assert.Equal("Large", Assert.Single(All<FamilyInstance>(doc)).Name);
+            // the flex duct follows the drawing's spline points, in millimetres there
+            Func<XYZ, string> mm = x => string.Format("({0:0.##},{1:0.##},{2:0.##})", x.X * 304.8, x.Y * 304.8, x.Z * 304.8);
+            Assert.Equal("(1700,200,3000)(1900,700,3000)(2500,1200,2800)", string.Concat(Assert.Single(All<FlexDuct>(doc)).Points.Select(mm)));
             s.Shutdown();
 
             string log = File.ReadAllText(Path.ChangeExtension(rif, "log"));
-            foreach (string item in new[] { "Elbow_Rectangular", "Flex Duct_Round", "Tee_Round", "Conduit_Round" })
+            foreach (string item in new[] { "Elbow_Rectangular", "Tee_Round", "Conduit_Round" })
                 Assert.Contains("'" + item + "' not imported.", log);
         }
 

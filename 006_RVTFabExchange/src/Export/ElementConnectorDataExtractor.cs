@@ -644,13 +644,14 @@ namespace RVTFabExchange.Export
                             FlexPipe flexPipe = element as FlexPipe;
                             if (flexDuct != null || flexPipe != null)
                             {
-                                // Spline control points are stored flat as x,y,z triples in feet,
-                                // unscaled. For example, 4 points give 12 doubles.
+                                // Spline control points are stored flat as x,y,z triples in output
+                                // units, placed like the connectors. For example, 4 points give 12 doubles.
                                 data.splineControlCount = (flexDuct != null) ? flexDuct.Points.Count : flexPipe.Points.Count;
                                 data.splineControls = new double[data.splineControlCount * 3];
                                 for (int i = 0; i < data.splineControlCount; i++)
                                 {
-                                    XYZ point = (flexDuct != null) ? flexDuct.Points[i] : flexPipe.Points[i];
+                                    XYZ point = ((flexDuct != null) ? flexDuct.Points[i] : flexPipe.Points[i]) * conversionFactor;
+                                    if (useSharedCoords) { point = projectPositionTransform.OfPoint(point); }
                                     data.splineControls[i * 3] = point.X;
                                     data.splineControls[i * 3 + 1] = point.Y;
                                     data.splineControls[i * 3 + 2] = point.Z;

@@ -2287,7 +2287,7 @@ namespace RVTFabExchange.Import
         }
 
         /// <summary>
-        /// Scales nothing: control points are returned in file units. Fewer than three points
+        /// Control points are scaled to feet like every other coordinate. Fewer than three points
         /// counts as failure, so the caller falls back to building the curve from stubs.
         /// </summary>
         public bool GetFlexPoints(System.IntPtr object_xml, out List<XYZ> points, List<ImpConnector> impConnectors)
@@ -2301,7 +2301,7 @@ namespace RVTFabExchange.Import
                 for (int i = 0; i < manyPoints; i++)
                 {
                     System.IntPtr point_xml = this.bXMLReader.GetChildByIndex(ctrl_points_xml, i);
-                    points.Add(this.GetXmlPointData(point_xml));
+                    points.Add(this.GetXmlPointData(point_xml).Multiply(ImportCmd.DrawingFeetFactor));
                 }
             }
             ImportCmd.Reports.Add(points != null && points.Count > 0, "Flex pipe doesn't define any spline point");
