@@ -292,6 +292,8 @@ Public Class frmWebConnect
 
         End Try
 
+        imageClient.Dispose()
+
     End Sub
 
     Sub getLatestResults()
@@ -336,6 +338,8 @@ Public Class frmWebConnect
 
         End Try
 
+        imageClient.Dispose()
+
 
     End Sub
 
@@ -379,6 +383,8 @@ Public Class frmWebConnect
         Catch ex As Exception
 
         End Try
+
+        imageClient.Dispose()
 
     End Sub
 
@@ -442,6 +448,12 @@ Public Class frmWebConnect
                 txtKeywords.Focus()
 
                 MessageBox.Show("Please Enter Search Criteria", "Info", MessageBoxButtons.OK, MessageBoxIcon.Information)
+
+                searchClicked = False
+
+                lblUserInfo.Visible = False
+
+                ProgressBar1.Visible = False
 
                 Exit Sub
 
@@ -1053,7 +1065,7 @@ Public Class frmWebConnect
 
             For Each dRow As DataRow In dt.Rows
 
-                tempDocs = "<tr><td valign=" & Chr(34) & "top" & Chr(34) & "><p>" & dRow.Item("DateSubmitted").ToString & "</p></td><td valign=" & Chr(34) & "top" & Chr(34) & "><p>" & dRow.Item("ModelDocumentOriginalFileName").ToString & "</p></td><td valign=" & Chr(34) & "top" & Chr(34) & ">" & dRow.Item("ModelDocumentDescription").ToString & "</td><td valign=" & Chr(34) & "top" & Chr(34) & "><p><a target=" & Chr(34) + "_blank" + Chr(34) & " href=" & Chr(34) & docBaseURL & dRow.Item("ModelDocumentOriginalFileName").ToString & Chr(34) & ">View</a></p></td></tr>"
+                tempDocs = "<tr><td valign=" & Chr(34) & "top" & Chr(34) & "><p>" & WebUtility.HtmlEncode(dRow.Item("DateSubmitted").ToString) & "</p></td><td valign=" & Chr(34) & "top" & Chr(34) & "><p>" & WebUtility.HtmlEncode(dRow.Item("ModelDocumentOriginalFileName").ToString) & "</p></td><td valign=" & Chr(34) & "top" & Chr(34) & ">" & WebUtility.HtmlEncode(dRow.Item("ModelDocumentDescription").ToString) & "</td><td valign=" & Chr(34) & "top" & Chr(34) & "><p><a target=" & Chr(34) + "_blank" + Chr(34) & " href=" & Chr(34) & WebUtility.HtmlEncode(docBaseURL & dRow.Item("ModelDocumentOriginalFileName").ToString) & Chr(34) & ">View</a></p></td></tr>"
 
                 showDocs = showDocs & tempDocs
 
@@ -1167,6 +1179,8 @@ Public Class frmWebConnect
                 Catch ex As Exception
 
                     MessageBox.Show("Error Installing Package", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+                    Return False
 
                 Finally
 
@@ -1323,7 +1337,11 @@ Public Class frmWebConnect
 
                                                 End If
 
-                                                ExtractITM(xmlWriter, filename1, arr(0), datesubmitted, usersubmitted, downLoadCount, arr(1), lstDocsForPackage, filename2, modelOGfilename2)
+                                                If Not ExtractITM(xmlWriter, filename1, arr(0), datesubmitted, usersubmitted, downLoadCount, arr(1), lstDocsForPackage, filename2, modelOGfilename2) Then
+
+                                                    MessageBox.Show("Error Extracting Items from " & modelTitle, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+                                                End If
 
                                             End If
 
@@ -1557,6 +1575,8 @@ Public Class frmWebConnect
 
                             pbar.Value = 1
 
+                            Directory.Delete(webconnectIEZPackageLoc, True)
+
                         End If
 
 
@@ -1626,7 +1646,7 @@ Public Class frmWebConnect
 
                         If File.Exists(itmFile) Then
 
-                            Dim pathNew As String = Path.GetDirectoryName(itmFile).Remove(0, iezExtractPath.Length)
+                            Dim pathNew As String = Path.GetDirectoryName(itmFile).Remove(0, iezExtractPath.Length - 1).TrimStart("/"c, "\"c)
 
                             pathNew = pathNew.Replace("\", "/")
 

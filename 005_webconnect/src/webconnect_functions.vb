@@ -47,7 +47,7 @@ Public Class webconnect_functions
             ' the same to the caller.
             Return False
         Finally
-
+            clientWC.Dispose()
         End Try
 
 
@@ -63,17 +63,21 @@ Public Class webconnect_functions
         Try
             ' The existence of the key decides the branch, not the values in it. An existing key
             ' with missing values gives two empty strings.
-            If (My.Computer.Registry.CurrentUser.OpenSubKey("Software\LANVEDEX\Webconnect") IsNot Nothing) Then
+            Dim key As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\LANVEDEX\Webconnect")
+            If (key IsNot Nothing) Then
+                key.Close()
                 'reg entries exist so return their respective values
                 Dim uname As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", "")
                 Dim pword As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", "")
+                'the password is stored encrypted for the current Windows user (see writeRegistryEntries)
+                If pword <> "" Then pword = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(pword), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
                 ' Index 0 is the username and index 1 is the password. Readers of the list depend
                 ' on this order.
                 regResults.Add(uname)
                 regResults.Add(pword)
             Else
                 'Create Reg entries and leave blank values
-                My.Computer.Registry.CurrentUser.CreateSubKey("Software\LANVEDEX\Webconnect", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
+                My.Computer.Registry.CurrentUser.CreateSubKey("Software\LANVEDEX\Webconnect", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree).Close()
                 My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", "")
                 My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", "")
                 ' On first run blank values are written but Nothing is returned, so Nothing means
@@ -96,9 +100,10 @@ Public Class webconnect_functions
         Try
 
             ' Registry.SetValue creates the key if it is missing, so this works even if
-            ' getRegistryEntries never ran. Any failure is ignored silently.
+            ' getRegistryEntries never ran. Any failure is ignored silently. The password is stored
+            ' encrypted for the current Windows user (DPAPI), never as plain text.
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", uname)
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", pword)
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(pword), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)))
 
         Catch ex As Exception
 

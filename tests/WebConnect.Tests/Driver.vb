@@ -56,6 +56,8 @@ Public NotInheritable Class Driver
             If Not answered.Add(f) Then Continue For
             If TypeOf f Is webconnect.frmModelNotes Then
                 Console.WriteLine("NOTES " & f.Text)
+                'the documents table of the notes page as webconnect builds it (Mono's browser keeps no page text)
+                Console.WriteLine("DOCS " & CType(mainForm, webconnect.frmWebConnect).modelDocs())
             ElseIf f.GetType().Name = "MessageBoxForm" Then
                 Console.WriteLine("MSG " & f.Text & ": " & f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f))
             Else

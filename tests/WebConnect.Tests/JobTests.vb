@@ -91,6 +91,28 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub NotesPageShowsDocumentDescriptionsAsText()
+        Dim copy As String = Server.CopyOfCatalogue()
+        Dim xml As String = Path.Combine(copy, "catalogue.xml")
+        File.WriteAllText(xml, File.ReadAllText(xml).Replace("description=""Price list""", "description=""Prices &lt;b&gt;net&lt;/b&gt; &amp; gross"""))
+        Try
+            Using other As New Server(copy)
+                Dim run = other.Start("-xml=import.xml", "item:0:btntsViewNotes", "close")
+                Assert.Contains(">Prices &lt;b&gt;net&lt;/b&gt; &amp; gross</td>", run.Lines("DOCS").Single())
+            End Using
+        Finally
+            Directory.Delete(copy, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SearchWithoutCriteriaAsksForThemAndTheNextSearchRuns()
+        Dim run = server.Start("-xml=import.xml", "maker:", "click:btnSearch", "maker:<Any>", "text:ducts", "click:btnSearch", "report", "close")
+        Assert.Equal(New String() {"Info: Please Enter Search Criteria"}, run.Lines("MSG"))
+        Assert.Equal("Your search returned 3 results", run.Lines("CAPTION").Single())
+    End Sub
+
+    <Fact>
     Public Sub DownloadListEntryCanBeViewedAndDeleted()
         Dim run = server.Start("-xml=import.xml -metric", "item:0:btntsAdd", "item:2:btntsAdd",
             "select:0", "menu:GoToModelEntryToolStripMenuItem", "report", "click:btnBack", "report",
@@ -134,12 +156,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub ModelWhoseFileIsMissingIsWrittenAsFailed()
-        Dim copy As String = Path.Combine(Path.GetTempPath(), "webconnect-catalogue-" & Guid.NewGuid().ToString())
-        For Each f As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "catalogue"), "*", SearchOption.AllDirectories)
-            Dim target As String = copy & f.Substring(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "catalogue").Length)
-            Directory.CreateDirectory(Path.GetDirectoryName(target))
-            File.Copy(f, target)
-        Next
+        Dim copy As String = Server.CopyOfCatalogue()
         File.Delete(Path.Combine(copy, "files", "Models", "Level2", "cable-tray.iez"))
         Try
             Using other As New Server(copy)
@@ -148,6 +165,26 @@ Public Class JobTests
                 Assert.Equal(New String() {"Cable Tray Fittings:Download Failed:", "Pipe Hanger Service:Download Complete:Pipework/Supports"},
                     objects.Select(Function(o) o.Attribute("description").Value & ":" & o.Attribute("status").Value & ":" & CStr(o.Attribute("path"))))
                 Assert.Single(other.Downloads())
+            End Using
+        Finally
+            Directory.Delete(copy, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ItemAtTheRootOfAModelArchiveIsImported()
+        Dim copy As String = Server.CopyOfCatalogue()
+        Dim iez As String = Path.Combine(copy, "files", "Models", "Level2", "cable-tray.iez")
+        File.Delete(iez)
+        Using zip = ZipFile.Open(iez, ZipArchiveMode.Create), writer As New StreamWriter(zip.CreateEntry("Cable Tray Bend.ITM").Open())
+            writer.Write("cable tray bend")
+        End Using
+        Try
+            Using other As New Server(copy)
+                Dim run = other.Start("-xml=import.xml -metric", "item:2:btntsAdd", "click:btnDownload")
+                Dim item = XDocument.Load(run.PathOf("import.xml")).Root.Elements("object").Single(Function(o) CStr(o.Attribute("description")) = "Cable Tray Bend")
+                Assert.Equal("", CStr(item.Attribute("path")))
+                Assert.True(File.Exists(run.PathOf(CStr(item.Element("file")))))
             End Using
         Finally
             Directory.Delete(copy, True)

@@ -20,6 +20,17 @@ Public NotInheritable Class Server
         service.Start(Port)
     End Sub
 
+    'A copy of the shipped catalogue in a new temporary folder, for a test to change; the test deletes it.
+    Public Shared Function CopyOfCatalogue() As String
+        Dim copy As String = Path.Combine(Path.GetTempPath(), "webconnect-catalogue-" & Guid.NewGuid().ToString())
+        For Each f As String In Directory.GetFiles(Path.Combine(Bin, "catalogue"), "*", SearchOption.AllDirectories)
+            Dim target As String = copy & f.Substring(Path.Combine(Bin, "catalogue").Length)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(f, target)
+        Next
+        Return copy
+    End Function
+
     Public ReadOnly Property Port As Integer
     Public ReadOnly Property DownloadLog As String
 
