@@ -1,6 +1,10 @@
 using System;
+using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
+using Autodesk.Revit.DB;
+using System.Windows.Forms;
 using RVTFabExchange.Import;
 using Xunit;
 
@@ -50,6 +54,50 @@ namespace RVTFabExchange.Tests
             Assert.Equal(0.0, ExpressionCalculator.Calculate("1/2"));
             Assert.Contains("Invalid formula near: Width", Assert.ThrowsAny<Exception>(() => ExpressionCalculator.Calculate("2*Width")).Message);
             Assert.Contains("Invalid formula member: Foo", Assert.ThrowsAny<Exception>(() => ExpressionCalculator.Calculate("Math.Foo(1)")).Message);
+
+            // the left-to-right parser reads a formula's number alike where the culture has a decimal comma
+            CultureInfo culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                object parser = Activator.CreateInstance(typeof(ImpItem).Assembly.GetType("RVTFabExchange.Import.MathParser"), "Width*1.5", new List<ImpDimension> { new ImpDimension("Width", 2) });
+                parser.GetType().GetMethod("Evaluate").Invoke(parser, null);
+                Assert.Equal(3.0, parser.GetType().GetProperty("Result").GetValue(parser));
+            }
+            finally
+            {
+                CultureInfo.CurrentCulture = culture;
+            }
+        }
+
+        [Fact]
+        public void Points_equal_within_tolerance_across_a_thousandth_boundary_are_one_key()
+        {
+            var comparer = (IEqualityComparer<XYZ>)Activator.CreateInstance(typeof(ImpItem).Assembly.GetType("RVTFabExchange.Import.XyzComparer"));
+            var points = new HashSet<XYZ>(comparer) { new XYZ(0.9999999999, 2, -1.0000000001), new XYZ(1, 2, -1) };
+            Assert.Single(points);
+        }
+
+        [Fact]
+        public void An_unmapped_service_gives_the_invalid_system_type_id_and_a_blank_choice_stores_no_mapping()
+        {
+            var s = Repo.Start(Path.Combine(Repo.Samples, "sample.model"), new StringWriter());
+            var services = new MappingServiceSystem();
+            ImportCmd.ImpServiceSystem = services;
+            services.lstFabServiceNames.AddRange(new[] { "Supply Air", "Return Air" });
+            services.lstRevitSystemTypes.Add(new KeyValuePair<int, string>(7, "SA"));
+            services.applyMappingToList(new KeyValuePair<int, string>(7, "Supply Air"));
+            Element[] elements = new FilteredElementCollector(s.Document).WhereElementIsNotElementType().ToElements().Take(2).ToArray();
+            services.addElementToFinalMapping(elements[0], "Supply Air");
+            services.addElementToFinalMapping(elements[1], "Return Air");
+            Assert.Equal(new[] { new ElementId(7), ElementId.InvalidElementId }, services.lstElementToSystem.Select(kvp => kvp.Value));
+
+            // the user clears the one mapping shown by picking the blank entry, which the cell holds as its key -1
+            Action<Form> pickBlank = f => { var grid = Answers.Find<DataGridView>(f, "gvMappings"); if (grid != null) grid.Rows[0].Cells[1].Value = -1; };
+            using (var form = new frmSystemMapping())
+                Answers.Run(() => form.ShowDialog(), pickBlank, "Apply Mappings", "Yes");
+            Assert.Empty(services.lstSystemMappings);
+            s.Shutdown();
         }
     }
 }

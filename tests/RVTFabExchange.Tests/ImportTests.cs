@@ -225,5 +225,29 @@ namespace RVTFabExchange.Tests
             Assert.Equal(before, new FilteredElementCollector(s.Document).ToElements().Count);
             s.Shutdown();
         }
+
+        [Fact]
+        public void Moving_between_items_hosted_on_a_wall_and_on_a_ceiling_keeps_each_items_host_face()
+        {
+            string dir = Repo.TempDir();
+            string rif = ExportSample(dir);
+            FreshMap(dir);
+            string hung = Path.Combine(dir, "hung.rfa");
+            File.WriteAllLines(hung, new[] { "family \"Hung Terminal\"", "category \"Air Terminals\"", "host 5",
+                "connector Hvac Round 0,0,0 0,-1,0 diameter=1", "symbol \"Standard\"" });
+            var s = Repo.Start(Model(dir, "imperial", hung), new StringWriter());
+            string map = Path.Combine(dir, "hosts.MAP");
+            Answers.Run(() => s.RunCommand(Cmd), rif,
+                "pick Air Terminal_Standard", "open Air Terminals/Hung Terminal/Standard",
+                "pick Round Elbow_Standard", "open Air Terminals/Hung Terminal/Standard",
+                "pick Air Terminal_Standard", "check Wall based", "pick Round Elbow_Standard", "check Ceiling based",
+                "pick Air Terminal_Standard", "pick Round Elbow_Standard", "Save Mapping ...", map, "Cancel");
+            s.Shutdown();
+
+            var read = new RVTFabExchange.Import.MappingFamilyDictionary();
+            read.ReadXml(map);
+            Assert.Equal(new[] { RVTFabExchange.HostFaceType.Wall, RVTFabExchange.HostFaceType.Ceiling },
+                new[] { read["Air Terminal_Standard"].HostFaceType, read["Round Elbow_Standard"].HostFaceType });
+        }
     }
 }

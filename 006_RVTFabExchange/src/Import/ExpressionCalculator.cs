@@ -1,6 +1,7 @@
 using System;
 using System.CodeDom.Compiler;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Reflection;
 using System.Text.RegularExpressions;
 using Microsoft.CSharp;
@@ -64,6 +65,7 @@ class CalcClass {
             var provider = new Microsoft.CSharp.CSharpCodeProvider();
             var compilerResults =
                 provider.CompileAssemblyFromSource(compilerParams, code);
+            provider.Dispose();
             // The collection also holds warnings, so its first entry of either kind is thrown as
             // the message.
             foreach (var err in compilerResults.Errors)
@@ -137,7 +139,7 @@ class CalcClass {
                         return imp.Value;
                     }
                 }
-                return Convert.ToDouble(arg);
+                return Convert.ToDouble(arg, CultureInfo.InvariantCulture);
             }
             catch (Exception ex)
             {

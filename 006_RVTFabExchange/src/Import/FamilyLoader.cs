@@ -49,6 +49,9 @@ namespace RVTFabExchange.Import
         public bool CheckFamilies(List<ImpItem> uniqueImpFamilyItems, Document doc)
         {
             List<ImpItem> missingFamilyTypes;
+            // messages of an earlier call on this instance are not shown again
+            loadedMessage = null;
+            missingMessage = null;
             // check if all the required family types are in the document
             if (!RevitUtils.CheckFamiliesInCurrentDocument(
                 uniqueImpFamilyItems,
@@ -98,8 +101,6 @@ namespace RVTFabExchange.Import
                     loadedMessage = iLoadedCount.ToString() + " Family(ies) loaded to Revit." + loadedMessage;
                 else
                     loadedMessage = null;
-                // missingMessage is set here but never reset, so it can carry over from an earlier
-                // call on the same instance.
                 if (iMissingCount > 0) missingMessage = "Some family(ies) are not loaded.\nThe missing once are shown in the opened text editor.";
                 return false;
             }

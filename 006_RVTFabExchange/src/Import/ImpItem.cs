@@ -100,7 +100,7 @@ namespace RVTFabExchange.Import
         {
             if (this.Family == null)
             {
-                if ("null(" + this.FamilySymbolName == null)
+                if (this.FamilySymbolName == null)
                 {
                     return "null)";
                 }

@@ -155,11 +155,11 @@ namespace RVTFabExchange.Import
         {
 
 
-            // An unmapped service gives default(KeyValuePair), key 0, so the element is assigned
-            // ElementId 0.
-            Int32 systemTypeId = lstSystemMappings.Find(item => item.Value == fabServiceName).Key;
+            // An unmapped service gives default(KeyValuePair), with a null name, so the element is
+            // assigned the invalid id and keeps its system type.
+            KeyValuePair<Int32, String> mapping = lstSystemMappings.Find(item => item.Value == fabServiceName);
 
-            return new ElementId(systemTypeId);
+            return mapping.Value == null ? ElementId.InvalidElementId : new ElementId(mapping.Key);
         }
 
         private Boolean checkForNullElement(Element systemTypeElement)
@@ -245,8 +245,8 @@ namespace RVTFabExchange.Import
                     sysParameter = elem.get_Parameter((BuiltInParameter)(-1133408));
                 }
 
-                // Set parameter if systemtype is applicable
-                if (sysParameter != null)
+                // Set parameter if systemtype is applicable and the service is mapped
+                if (sysParameter != null && value != ElementId.InvalidElementId)
                 {
                     sysParameter.Set(value);
                 }

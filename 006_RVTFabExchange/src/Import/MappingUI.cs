@@ -183,12 +183,14 @@ namespace RVTFabExchange.Import
             mepCurveBasedCheckBox.Enabled = NeedsHostObject;
 
             // When no host is needed, the boxes are only disabled and keep their previous checked
-            // state.
+            // state. The item's host face is read once: each box set raises its handler, which
+            // writes the item's host face from the boxes as they are at that moment.
             if (NeedsHostObject)
             {
-                ceilingBasedCheckBox.Checked = ImpItem.HostFaceType == HostFaceType.Ceiling || ImpItem.HostFaceType == HostFaceType.WallOrCeiling;
-                wallBasedCheckBox.Checked    = ImpItem.HostFaceType == HostFaceType.Wall    || ImpItem.HostFaceType == HostFaceType.WallOrCeiling;
-                mepCurveBasedCheckBox.Checked = ImpItem.HostFaceType == HostFaceType.MEPCurve;
+                HostFaceType hostFaceType = ImpItem.HostFaceType;
+                ceilingBasedCheckBox.Checked = hostFaceType == HostFaceType.Ceiling || hostFaceType == HostFaceType.WallOrCeiling;
+                wallBasedCheckBox.Checked    = hostFaceType == HostFaceType.Wall    || hostFaceType == HostFaceType.WallOrCeiling;
+                mepCurveBasedCheckBox.Checked = hostFaceType == HostFaceType.MEPCurve;
             }
         }
 

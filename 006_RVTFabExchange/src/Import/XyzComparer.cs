@@ -15,15 +15,15 @@ namespace RVTFabExchange.Import
         }
 
         /// <summary>
-        /// Each coordinate is scaled by 1000 and truncated toward zero, so X = 1.23456 contributes
-        /// 1234 and -0.0004 contributes 0.
+        /// Each coordinate is scaled by 1000 and rounded, so X = 1.23456 contributes 1234 and
+        /// -0.0004 contributes 0; 0.9999999 and 1.0 both contribute 1000.
         /// </summary>
         public int GetHashCode(XYZ pt)
         {
             return
-              ((int)(pt.X * 1000)).GetHashCode()
-              ^ ((int)(pt.Y * 1000)).GetHashCode()
-              ^ ((int)(pt.Z * 1000)).GetHashCode();
+              ((int)System.Math.Round(pt.X * 1000)).GetHashCode()
+              ^ ((int)System.Math.Round(pt.Y * 1000)).GetHashCode()
+              ^ ((int)System.Math.Round(pt.Z * 1000)).GetHashCode();
         }
     }
 }

@@ -92,8 +92,8 @@ namespace RVTFabExchange.Import
             for (int i = 0; i < gvMappings.Rows.Count; i++)
             {
                 revitSysCell = (DataGridViewComboBoxCell)gvMappings.Rows[i].Cells[1];
-                // Only a null cell counts as unmapped.
-                if (revitSysCell.Value == null)
+                // A null cell or the blank choice (-1) counts as unmapped.
+                if (revitSysCell.Value == null || (int)revitSysCell.Value == -1)
                 {
                     emptyMapping++;
                     continue;
@@ -112,6 +112,7 @@ namespace RVTFabExchange.Import
                 if (MessageBox.Show("No Mappings assigned, Cancel?", "Information", MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
                 {
                     this.Close();
+                    return;
                 }
                 else
                     return; 
