@@ -3,8 +3,8 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
-using Autodesk.Revit.DB;
 using System.Windows.Forms;
+using Autodesk.Revit.DB;
 using RVTFabExchange.Import;
 using Xunit;
 
