@@ -45,6 +45,15 @@ namespace RVTFabExchange.Tests
             return p(k.GetEndPoint(0)) + p(k.GetEndPoint(1));
         }
 
+        /// <summary>A face-based family: mapping an item to it offers the host-face options.</summary>
+        static string HungTerminal(string dir)
+        {
+            string hung = Path.Combine(dir, "hung.rfa");
+            File.WriteAllLines(hung, new[] { "family \"Hung Terminal\"", "category \"Air Terminals\"", "host 5",
+                "connector Hvac Round 0,0,0 0,-1,0 diameter=1", "symbol \"Standard\"" });
+            return hung;
+        }
+
         static FamilyInstance Instance(Document doc, string family, XYZ at) =>
             All<FamilyInstance>(doc).Single(i => i.Symbol.Family.Name == family && ((LocationPoint)i.Location).Point.IsAlmostEqualTo(at));
 
@@ -234,10 +243,7 @@ namespace RVTFabExchange.Tests
             string dir = Repo.TempDir();
             string rif = ExportSample(dir);
             FreshMap(dir);
-            // a face-based family: mapping an item to it offers the host-face options
-            string hung = Path.Combine(dir, "hung.rfa");
-            File.WriteAllLines(hung, new[] { "family \"Hung Terminal\"", "category \"Air Terminals\"", "host 5",
-                "connector Hvac Round 0,0,0 0,-1,0 diameter=1", "symbol \"Standard\"" });
+            string hung = HungTerminal(dir);
             var s = Repo.Start(Model(dir, "imperial", "air-handler", hung), new StringWriter());
             int before = new FilteredElementCollector(s.Document).ToElements().Count;
 
@@ -263,9 +269,7 @@ namespace RVTFabExchange.Tests
             string dir = Repo.TempDir();
             string rif = ExportSample(dir);
             FreshMap(dir);
-            string hung = Path.Combine(dir, "hung.rfa");
-            File.WriteAllLines(hung, new[] { "family \"Hung Terminal\"", "category \"Air Terminals\"", "host 5",
-                "connector Hvac Round 0,0,0 0,-1,0 diameter=1", "symbol \"Standard\"" });
+            string hung = HungTerminal(dir);
             var s = Repo.Start(Model(dir, "imperial", hung), new StringWriter());
             string map = Path.Combine(dir, "hosts.MAP");
             Answers.Run(() => s.RunCommand(Cmd), rif,

@@ -2455,10 +2455,9 @@ namespace RVTFabExchange.Import
                             foreach (ImpDimension dim in impItem.ItemDimensions) {
                                 int indx = theFormula.IndexOf(dim.Name);
                                 while (indx >= 0) {
-                                    // Values are put in with the current culture's ToString, so
-                                    // the resulting text must suit what ExpressionCalculator
-                                    // parses.
-                                    theFormula = theFormula.Replace(dim.Name, dim.Value.ToString());
+                                    // Values are put in with the invariant culture, which is what
+                                    // ExpressionCalculator parses.
+                                    theFormula = theFormula.Replace(dim.Name, dim.Value.ToString(System.Globalization.CultureInfo.InvariantCulture));
                                     indx = theFormula.IndexOf(dim.Name);
                                 }
                             }
