@@ -50,7 +50,6 @@ namespace TellaZa
 
         private string getMepConnectorShape()
         {
-            string shapeVal = string.Empty;
             return profDef.ProfileShape.ToString();
         }
 

@@ -85,8 +85,7 @@ namespace TellaZa
             string myName = memberObj.PartType.ToString();
             string myPartSubType = memberObj.PartSubType.ToString();
 
-            string returnName = myName + "_" + myPartSubType;
-            return returnName;
+            return myName + "_" + myPartSubType;
 
         }
 		private string getMepObjID()
@@ -113,8 +112,7 @@ namespace TellaZa
 		private double[] getObjectMatrix()
         {
             // The cast to Geo exposes GeoEcs, the part's placement coordinate system.
-            double[] matrix3d = GetMatrixArray(((Autodesk.Aec.DatabaseServices.Geo)memberObj).GeoEcs);
-            return matrix3d;
+            return GetMatrixArray(((Autodesk.Aec.DatabaseServices.Geo)memberObj).GeoEcs);
         }
 
 
