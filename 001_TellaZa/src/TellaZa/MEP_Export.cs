@@ -129,14 +129,14 @@ namespace TellaZa
             // The tag count sizes the writer's tag table, so NO_OF_TAGS has to stay the last enum
             // member.
             bXMLWrapper bXMLWriter = new bXMLWrapper(exportSaveFilePath, (int)XmlTags.NO_OF_TAGS); //call to the API to instantiate the object
-            IntPtr slx_root = IntPtr.Zero;
+            IntPtr slx_objects = IntPtr.Zero;
 
             try
             {
                 // Tags must be registered before any element using them is added.
                 bXmlUtils.InitTagArray(bXMLWriter);
                 IntPtr slx_doc = bXMLWriter.AddRootElement((int)XmlTags.SLX_DOC); // SLX_DOC < doc />
-                slx_root = bXMLWriter.AddChildElement(slx_doc, (int)XmlTags.SLX_OBJECTS);
+                slx_objects = bXMLWriter.AddChildElement(slx_doc, (int)XmlTags.SLX_OBJECTS);
 
                 foreach (ObjectId oid in arrOids)
                 {
@@ -148,7 +148,7 @@ namespace TellaZa
                         mepObj = new MepExportObj(memberObj);
                         if (mepObj != null)
                         {
-                            IntPtr slx_object = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_OBJECT);
+                            IntPtr slx_object = bXMLWriter.AddChildElement(slx_objects, (int)XmlTags.SLX_OBJECT);
                             mepObj.WriteXml(bXMLWriter, slx_object);
                             // Each object element is compressed right after it is filled; nothing
                             // may be added to it afterwards.

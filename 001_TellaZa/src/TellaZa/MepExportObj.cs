@@ -82,10 +82,10 @@ namespace TellaZa
 
         private string getMepObjItemName()
         {
-            string myName = memberObj.PartType.ToString();
+            string myPartType = memberObj.PartType.ToString();
             string myPartSubType = memberObj.PartSubType.ToString();
 
-            return myName + "_" + myPartSubType;
+            return myPartType + "_" + myPartSubType;
 
         }
 		private string getMepObjID()
@@ -123,32 +123,32 @@ namespace TellaZa
         /// </summary>
         private double[] GetMatrixArray(Matrix3d matrix3d)
         {
-            double[] points3d = new double[16];
+            double[] matrixValues = new double[16];
 
 
             CoordinateSystem3d coordSystem3d = matrix3d.CoordinateSystem3d;
 
-            points3d[0] = coordSystem3d.Xaxis.X;
-            points3d[1] = coordSystem3d.Xaxis.Y;
-            points3d[2] = coordSystem3d.Xaxis.Z;
-            points3d[3] = 0.0;
+            matrixValues[0] = coordSystem3d.Xaxis.X;
+            matrixValues[1] = coordSystem3d.Xaxis.Y;
+            matrixValues[2] = coordSystem3d.Xaxis.Z;
+            matrixValues[3] = 0.0;
 
-            points3d[4] = coordSystem3d.Yaxis.X;
-            points3d[5] = coordSystem3d.Yaxis.Y;
-            points3d[6] = coordSystem3d.Yaxis.Z;
-            points3d[7] = 0.0;
+            matrixValues[4] = coordSystem3d.Yaxis.X;
+            matrixValues[5] = coordSystem3d.Yaxis.Y;
+            matrixValues[6] = coordSystem3d.Yaxis.Z;
+            matrixValues[7] = 0.0;
 
-            points3d[8] = coordSystem3d.Zaxis.X;
-            points3d[9] = coordSystem3d.Zaxis.Y;
-            points3d[10] = coordSystem3d.Zaxis.Z;
-            points3d[11] = 0.0;
+            matrixValues[8] = coordSystem3d.Zaxis.X;
+            matrixValues[9] = coordSystem3d.Zaxis.Y;
+            matrixValues[10] = coordSystem3d.Zaxis.Z;
+            matrixValues[11] = 0.0;
 
-            points3d[12] = coordSystem3d.Origin.X;
-            points3d[13] = coordSystem3d.Origin.Y;
-            points3d[14] = coordSystem3d.Origin.Z;
-            points3d[15] = 1.0;
+            matrixValues[12] = coordSystem3d.Origin.X;
+            matrixValues[13] = coordSystem3d.Origin.Y;
+            matrixValues[14] = coordSystem3d.Origin.Z;
+            matrixValues[15] = 1.0;
 
-            return points3d;
+            return matrixValues;
 
         }
 
@@ -280,8 +280,8 @@ namespace TellaZa
             bXMLWriter.SetTextAttribute(slx_root, (int)XmlTags.SLX_GUID, guid);
 
 
-            IntPtr slx_type = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_NAME);
-            bXMLWriter.SetText(slx_type, itemName);
+            IntPtr slx_name = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_NAME);
+            bXMLWriter.SetText(slx_name, itemName);
 
             IntPtr slx_services = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SERVICES);
             IntPtr slx_service_name = bXMLWriter.AddChildElement(slx_services, (int)XmlTags.SLX_SERVICE);
@@ -294,17 +294,17 @@ namespace TellaZa
             {
                 IntPtr slx_insulation = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_INSULATION);
 
-                IntPtr slx_mterial = bXMLWriter.AddChildElement(slx_insulation, (int)XmlTags.SLX_TYPE);
-                bXMLWriter.SetText(slx_mterial, insulationMaterial);
+                IntPtr slx_material = bXMLWriter.AddChildElement(slx_insulation, (int)XmlTags.SLX_TYPE);
+                bXMLWriter.SetText(slx_material, insulationMaterial);
 
                 IntPtr slx_thickness = bXMLWriter.AddChildElement(slx_insulation, (int)XmlTags.SLX_GAUGE);
                 bXMLWriter.SetReal(slx_thickness, insulationThickness);
             }
 
 
-            IntPtr slx_source = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SECTION);
+            IntPtr slx_section = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SECTION);
 
-            IntPtr slx_level = bXMLWriter.AddChildElement(slx_source, (int)XmlTags.SLX_NAME);
+            IntPtr slx_level = bXMLWriter.AddChildElement(slx_section, (int)XmlTags.SLX_NAME);
             bXMLWriter.SetText(slx_level, level); 
 
 
