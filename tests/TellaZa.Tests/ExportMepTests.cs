@@ -59,7 +59,7 @@ namespace TellaZa.Tests
 
         public Rif(string path)
         {
-            R = new bXMLWrapper(path, 36);
+            R = new bXMLWrapper(path, (int)Enum.Parse(Tags, "NO_OF_TAGS"));
             R.bXMLFile_ReadBinary();
         }
 

@@ -8,12 +8,12 @@ using Autodesk.Aec.DatabaseServices;
 
 namespace TellaZa
 {
+    /// <summary>
+    /// Captures a connector's profile size, shape, position and orientation from its owning
+    /// member.
+    /// </summary>
     internal partial class MepConnector
     {
-        /// <summary>
-        /// Captures a connector's profile size, shape, position and orientation from its owning
-        /// member.
-        /// </summary>
         ConnectionComponentMember mepConn;
         Autodesk.Aec.Building.DatabaseServices.ProfileDefinition profDef;
         Member member;
