@@ -161,7 +161,7 @@ namespace TellaZa
                 // with nothing written, and the error reaches the command.
                 bXMLWriter.bXMLFile_WriteBinary(); // write the file after all the calls are added
             }
-            catch (System.Exception ex)
+            catch (System.Exception)
             {
                 throw;
             }
@@ -181,9 +181,6 @@ namespace TellaZa
                 //let's set a filter to filter our selection to data that is of type MEP Export. If there is no mep objects it will throw an error.
                 TypedValue typeVal = new TypedValue((int)DxfCode.Start, "AECB_DUCT,AECB_DUCTFITTING,AECB_DUCTFLEX,AECB_MVPART,AECB_PIPEFITTING,AECB_PIPE,AECB_PIPEFLEX,AECB_CABLETRAY,AECB_CABLETRAYFITTING,AECB_CONDUIT,AECB_CONDUITFITTING");
                 SelectionFilter filter = new SelectionFilter(new TypedValue[] { typeVal });
-
-
-
 
                 PromptSelectionResult selRes = mEditor.GetSelection(options, filter);
 
@@ -238,11 +235,6 @@ namespace TellaZa
 
             return memberObj;
         }
-
-
-
-
-
 
     }
     #endregion

@@ -34,12 +34,6 @@ namespace TellaZa
 		private int flexPointCount { get; set; }
 		private double[] flexPoints { get; set; }
 
-
-
-
-
-
-
 		/// <summary>
 		/// Reads everything from the member up front; WriteXml only serialises these captured
 		/// values.
