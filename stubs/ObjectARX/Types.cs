@@ -11,7 +11,7 @@ namespace AcDb
     internal enum Intersect { }
 }
 namespace c { internal struct gh { } }
-// Named by a using in Module1.2.cs; none of the code's types is known to live in it.
+// Named by a using in Module1.UserInterface.cs; none of the code's types is known to live in it.
 namespace _Acad { }
 // The renamed two-letter types of the plug-in core (opaque: a leading pointer, a count and a state word).
 namespace d
