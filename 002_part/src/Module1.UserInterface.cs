@@ -3,7 +3,6 @@ using System.Runtime.CompilerServices;
 using Microsoft.VisualC;
 using d;
 using c;
-using _Acad;
 using System.Security;
 
 internal partial class Module1
@@ -86,7 +85,7 @@ internal partial class Module1
 			}
 			else
 			{
-				Module1.iaw((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.memcpy_s((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
 			}
 		}
 	}
@@ -96,9 +95,9 @@ internal partial class Module1
 		return Module1.kme((AcDbSymbolTable*)blockTable, recordId, (AcDbSymbolTableRecord*)pRecord);
 	}
 
-	internal unsafe static MapText* GetMapTextAt(bq* texts, int which)
+	internal unsafe static MapText* GetMapTextAt(MapTextArray* texts, int which)
 	{
-		return Module1.ibe(texts, which);
+		return Module1.GetMapTextSlot(texts, which);
 	}
 
 	/// <summary>
@@ -119,7 +118,7 @@ internal partial class Module1
 
 	internal unsafe static Acad.ErrorStatus LookUpViewportRecord(AcDbViewportTable* viewportTable, char* entryName, AcDbObjectId* recordId, bool getErasedRecord)
 	{
-		return Module1.kmf((AcDbSymbolTable*)viewportTable, entryName, recordId, getErasedRecord);
+		return Module1.SymbolTableGetAt((AcDbSymbolTable*)viewportTable, entryName, recordId, getErasedRecord);
 	}
 
 	internal unsafe static void ResetStateDefault(cl* state)
@@ -188,7 +187,7 @@ internal partial class Module1
 			bool flag2 = ptr != null;
 			if (flag2)
 			{
-				result = (Storable*)Module1.imc(ptr);
+				result = (Storable*)Module1.ConstructItemTextInfo(ptr);
 				flag = true;
 			}
 			else
@@ -220,7 +219,7 @@ internal partial class Module1
 
 	internal unsafe static void ShutdownService(CadductService* service)
 	{
-		Module1.knz((AcRxService*)service);
+		Module1.DestroyRxService((AcRxService*)service);
 	}
 
 	internal unsafe static Filler* GetFiller(CadductService* service)
@@ -230,17 +229,17 @@ internal partial class Module1
 
 	internal unsafe static void SetDocVarsFlag(CadductService* service, int flag)
 	{
-		// Both the document variables and their entry from gxk must exist before the flag is
-		// written. gxk is called twice, once to test and once to use.
-		bool flag2 = Module1.DocVars != null && Module1.gxk(Module1.DocVars, 0L, 0, 0) != null;
+		// Both the document variables and their entry from GetDocData must exist before the flag is
+		// written. GetDocData is called twice, once to test and once to use.
+		bool flag2 = Module1.DocVars != null && Module1.GetDocData(Module1.DocVars, 0L, 0, 0) != null;
 		if (flag2)
 		{
-			Module1.idj(Module1.gxk(Module1.DocVars, 0L, 0, 0), flag);
+			Module1.SetDocDataFlag(Module1.GetDocData(Module1.DocVars, 0L, 0, 0), flag);
 		}
 	}
 
 	/// <summary>
-	/// Returns 1 only when DocVars exists and gxl reports nonzero. Otherwise it returns 0.
+	/// Returns 1 only when DocVars exists and GetDataManagerStatus reports nonzero. Otherwise it returns 0.
 	/// </summary>
 	internal unsafe static int GetDocVarsStatus(CadductService* service)
 	{
@@ -249,7 +248,7 @@ internal partial class Module1
 		if (flag)
 		{
 			int num2;
-			bool flag2 = Module1.gxl(Module1.DocVars) == 0;
+			bool flag2 = Module1.GetDataManagerStatus(Module1.DocVars) == 0;
 			if (flag2)
 			{
 				num2 = num;
@@ -268,7 +267,7 @@ internal partial class Module1
 		bool flag = *(long*)handle != 0L;
 		if (flag)
 		{
-			Module1.iem((NativeValueNine*)handle);
+			Module1.CloseNativeValueNine((NativeValueNine*)handle);
 		}
 	}
 
@@ -285,7 +284,7 @@ internal partial class Module1
 	{
 	}
 
-	internal unsafe static bool IsNestedEntitySelectable(CursorMonitor* monitor, bn* nestedEntity, int gsSelectionMark)
+	internal unsafe static bool IsNestedEntitySelectable(CursorMonitor* monitor, ObjectIdArray* nestedEntity, int gsSelectionMark)
 	{
 		return false;
 	}
@@ -294,12 +293,12 @@ internal partial class Module1
 	{
 	}
 
-	internal unsafe static bool ShouldSkipInputPoint(AcEdInputPointMonitor* monitor, bn* entity, long marker)
+	internal unsafe static bool ShouldSkipInputPoint(AcEdInputPointMonitor* monitor, ObjectIdArray* entity, long marker)
 	{
 		return false;
 	}
 
-	internal unsafe static Acad.ErrorStatus ProcessInputPoint(AcEdInputPointMonitor* monitor, bool* appendToTooltip, char** additionalTooltip, AcGiViewportDraw* drawContext, AcApDocument* document, bool pointComputed, int history, AcGePoint3d* lastPoint, AcGePoint3d* rawPoint, AcGePoint3d* grippedPoint, AcGePoint3d* cartesianSnappedPoint, AcGePoint3d* osnappedPoint, AcDb.OsnapMask osnapMask, HostRecordTwo* customOsnapModes, AcDb.OsnapMask osnapOverrides, HostRecordTwo* customOsnapOverrides, bn* apertureEntities, HostRecordOne* nestedApertureEntities, HostRecordNine* gsSelectionMarks, bn* keyPointEntities, HostRecordOne* nestedKeyPointEntities, HostRecordNine* keyPointGsSelectionMarks, HostRecordFour* alignmentPaths, AcGePoint3d* computedPoint, char* tooltipString)
+	internal unsafe static Acad.ErrorStatus ProcessInputPoint(AcEdInputPointMonitor* monitor, bool* appendToTooltip, char** additionalTooltip, AcGiViewportDraw* drawContext, AcApDocument* document, bool pointComputed, int history, AcGePoint3d* lastPoint, AcGePoint3d* rawPoint, AcGePoint3d* grippedPoint, AcGePoint3d* cartesianSnappedPoint, AcGePoint3d* osnappedPoint, AcDb.OsnapMask osnapMask, HostRecordTwo* customOsnapModes, AcDb.OsnapMask osnapOverrides, HostRecordTwo* customOsnapOverrides, ObjectIdArray* apertureEntities, HostRecordOne* nestedApertureEntities, HostRecordNine* gsSelectionMarks, ObjectIdArray* keyPointEntities, HostRecordOne* nestedKeyPointEntities, HostRecordNine* keyPointGsSelectionMarks, HostRecordFour* alignmentPaths, AcGePoint3d* computedPoint, char* tooltipString)
 	{
 		return Acad.ErrorStatus.eOk;
 	}
@@ -333,13 +332,13 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// The object is always destroyed through kgn. Its 112-byte storage is freed only when bit 0 of
+	/// The object is always destroyed through DestroyFace3D. Its 112-byte storage is freed only when bit 0 of
 	/// flags is set. The original pointer is returned either way, so after a freeing call the
 	/// caller must not dereference it.
 	/// </summary>
 	internal unsafe static void* ReleaseFace3D(Face3D* face, uint flags)
 	{
-		Module1.kgn(face);
+		Module1.DestroyFace3D(face);
 		bool flag = (flags & 1u) != 0u;
 		if (flag)
 		{
@@ -364,19 +363,19 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static LineSection* GetFirstLineSection(DesignLineJig* jig)
 	{
-		LineNode* lineNode = Module1.iib(jig);
+		LineNode* lineNode = Module1.GetJigLineNode(jig);
 		LineSection* result = null;
-		bool flag = lineNode != null && Module1.kts(lineNode) > 0;
+		bool flag = lineNode != null && Module1.GetLineSectionCount(lineNode) > 0;
 		if (flag)
 		{
-			result = Module1.ktr(lineNode, 0);
+			result = Module1.GetLineSection(lineNode, 0);
 		}
 		return result;
 	}
 
 	internal unsafe static void DisposeCircArc(AcGeCircArc3d* arc)
 	{
-		Module1.ktx((AcGeEntity3d*)arc);
+		Module1.DestroyGeEntity3d((AcGeEntity3d*)arc);
 	}
 
 	internal unsafe static void OnEditorClosed(EditorReactor* reactor)
@@ -393,7 +392,7 @@ internal partial class Module1
 		bool flag = *(long*)value != 0L;
 		if (flag)
 		{
-			Module1.hyg((NativeValueFour*)value);
+			Module1.CloseNativeValueFour((NativeValueFour*)value);
 		}
 	}
 
@@ -530,7 +529,7 @@ internal partial class Module1
 		bool flag = Module1.AFill != null && cont != null;
 		if (flag)
 		{
-			ItemStruct* item = Module1.jyg(cont, 1);
+			ItemStruct* item = Module1.GetItemStruct(cont, 1);
 			bool flag2 = item != null;
 			if (flag2)
 			{
@@ -554,10 +553,10 @@ internal partial class Module1
 	internal unsafe static FabricationJob* GetCurrentPMJob()
 	{
 		FabricationJob* result = null;
-		bool flag = Module1.DocVars != null && Module1.gxk(Module1.DocVars, 0L, 0, 0) != null;
+		bool flag = Module1.DocVars != null && Module1.GetDocData(Module1.DocVars, 0L, 0, 0) != null;
 		if (flag)
 		{
-			result = Module1.idh(Module1.gxk(Module1.DocVars, 0L, 0, 0));
+			result = Module1.GetDocDataJob(Module1.GetDocData(Module1.DocVars, 0L, 0, 0));
 		}
 		return result;
 	}
@@ -663,7 +662,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int HandleFillStartCommand(FillStartDlg* dialog, CommandEvt* ev)
 	{
-		int num = Module1.kyd(ev);
+		int num = Module1.GetCommandId(ev);
 		int result;
 		if (num != 768)
 		{
@@ -747,7 +746,7 @@ internal partial class Module1
 
 	internal unsafe static void ReleaseKernelDescriptor(AcGsKernelDescriptor* descriptor)
 	{
-		Module1.iza((HostRecordEight*)descriptor, 0);
+		Module1.DestroyHostRecordEight((HostRecordEight*)descriptor, 0);
 	}
 
 	internal unsafe static void PrepareUniqueStringMove(bool bSameBuffer, AcUniqueString** pDest, ulong nBufLen, AcUniqueString** pSource, ulong nCount)
@@ -817,7 +816,7 @@ internal partial class Module1
 			}
 			else
 			{
-				Module1.iyy((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.memcpy_s((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
 			}
 		}
 	}
@@ -875,7 +874,7 @@ internal partial class Module1
 
 	internal unsafe static void DisposePlane(AcGePlane* plane)
 	{
-		Module1.ktx((AcGeEntity3d*)plane);
+		Module1.DestroyGeEntity3d((AcGeEntity3d*)plane);
 	}
 
 	internal unsafe static void ResetPlState(pl* state)
@@ -905,7 +904,7 @@ internal partial class Module1
 			}
 			else
 			{
-				Module1.jbg((void*)pDest, nBufLen * (ulong)24, (void*)pSource, nCount * (ulong)24);
+				Module1.memcpy_s((void*)pDest, nBufLen * (ulong)24, (void*)pSource, nCount * (ulong)24);
 			}
 		}
 	}
@@ -979,7 +978,7 @@ internal partial class Module1
 
 	internal unsafe static void DisposeWrappedPane(WrappedPane* pane)
 	{
-		Module1.lct((Pane*)pane);
+		Module1.DestroyPane((Pane*)pane);
 	}
 
 	internal unsafe static int HandleOleTreeExpand(OleTreeView* view, CommandEvt* ev)
@@ -1004,7 +1003,7 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetMapControlBarMessageMap(MapControlBar* bar)
 	{
-		return Module1.jcu();
+		return Module1.MapControlBarMessageMap();
 	}
 
 	internal unsafe static bool IsMapControlBarVisible(MapControlBar* bar)
@@ -1014,7 +1013,7 @@ internal partial class Module1
 
 	internal unsafe static int CreateMapControlBar(MapControlBar* bar, tagCREATESTRUCTW* lpCreateStruct)
 	{
-		return Module1.lgs((CAdUiDockControlBar*)bar, lpCreateStruct);
+		return Module1.DockControlBarOnCreate((CAdUiDockControlBar*)bar, lpCreateStruct);
 	}
 
 	internal unsafe static CRuntimeClass* GetDockBarRuntimeClass()
@@ -1024,7 +1023,7 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetItemToolBarMessageMap(ItemToolBar* bar)
 	{
-		return Module1.jdi();
+		return Module1.ItemToolBarMessageMap();
 	}
 
 	internal unsafe static CRuntimeClass* GetToolBarRuntimeClass()
@@ -1034,7 +1033,7 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetFillToolBarMessageMap(FillToolBar* bar)
 	{
-		return Module1.jdw();
+		return Module1.FillToolBarMessageMap();
 	}
 
 	internal unsafe static int CreateFillToolBar(FillToolBar* bar)
@@ -1054,12 +1053,12 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetIconToolBarMessageMap(IconToolBar* bar)
 	{
-		return Module1.jei();
+		return Module1.IconToolBarMessageMap();
 	}
 
 	internal unsafe static int OnIconToolBarCreate(IconToolBar* bar, tagCREATESTRUCTW* lpCreateStruct)
 	{
-		Module1.jcy((MapControlBar*)bar, lpCreateStruct);
+		Module1.MapControlBarOnCreate((MapControlBar*)bar, lpCreateStruct);
 		return 0;
 	}
 
@@ -1080,7 +1079,7 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetControlToolBarMessageMap(ControlToolBar* bar)
 	{
-		return Module1.jeu();
+		return Module1.ControlToolBarMessageMap();
 	}
 
 	internal unsafe static int CreateControlToolBar(ControlToolBar* bar, tagCREATESTRUCTW* lpCreateStruct)
@@ -1091,11 +1090,11 @@ internal partial class Module1
 	internal unsafe static int CreateControlToolBarChecked(ControlToolBar* bar, tagCREATESTRUCTW* lpCreateStruct)
 	{
 		int result = -1;
-		bool flag = Module1.jcy((MapControlBar*)bar, lpCreateStruct) != -1;
+		bool flag = Module1.MapControlBarOnCreate((MapControlBar*)bar, lpCreateStruct) != -1;
 		if (flag)
 		{
 			// Bitwise complement of -1 is 0, so a successful create returns 0 and a failed one
-			// (jcy returned -1) keeps -1.
+			// (MapControlBarOnCreate returned -1) keeps -1.
 			result = ~result;
 		}
 		return result;
@@ -1108,17 +1107,17 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetPositionBarMessageMap(PositionDlgBar* bar)
 	{
-		return Module1.jff();
+		return Module1.PositionBarMessageMap();
 	}
 
 	internal unsafe static int HandleWrappedPaneCommand(WrappedPane* pane, CommandEvt* ev)
 	{
-		return Module1.lho((Window*)pane, ev);
+		return Module1.HandleWindowCommand((Window*)pane, ev);
 	}
 
 	internal unsafe static int HandleWrappedPanePopup(WrappedPane* pane, PopupEvt* ev)
 	{
-		return Module1.lfm((Window*)pane, ev);
+		return Module1.HandleWindowPopup((Window*)pane, ev);
 	}
 
 	internal unsafe static int HandleWrappedPaneClick(WrappedPane* pane, MouseClickEvt* ev)
@@ -1133,7 +1132,7 @@ internal partial class Module1
 
 	internal unsafe static int HandleWrappedPaneMouseMove(WrappedPane* pane, MouseMoveEvt* ev)
 	{
-		return Module1.lhl((Window*)pane, ev);
+		return Module1.HandleWindowMouseMove((Window*)pane, ev);
 	}
 
 	internal unsafe static void ReleaseLhHandle(NativeValueFourteen* handle)
@@ -1141,7 +1140,7 @@ internal partial class Module1
 		bool flag = *(long*)handle != 0L;
 		if (flag)
 		{
-			Module1.hyi((NativeValueSeven*)handle);
+			Module1.CloseNativeValueSeven((NativeValueSeven*)handle);
 		}
 	}
 
@@ -1159,7 +1158,7 @@ internal partial class Module1
 
 	internal unsafe static void DisposeLine3d(AcGeLine3d* line)
 	{
-		Module1.ktx((AcGeEntity3d*)line);
+		Module1.DestroyGeEntity3d((AcGeEntity3d*)line);
 	}
 
 	internal unsafe static int HandleNewFillSize(NewFillDlg* dialog, SizeEvt* ev)
@@ -1243,13 +1242,13 @@ internal partial class Module1
 
 	internal unsafe static int HandleNewFillCommand(NewFillDlg* dialog, CommandEvt* ev)
 	{
-		return Module1.lho((Window*)dialog, ev);
+		return Module1.HandleWindowCommand((Window*)dialog, ev);
 	}
 
 	internal unsafe static int ReleaseFittingInserter(DesignFittingInserter* inserter)
 	{
 		// Reads the first 8 bytes of the inserter as a handle. It returns 1 only when a handle was
-		// present and passed to kht; it returns 0 when there was nothing to release. The field is
+		// present and passed to ReleaseInserterHandle; it returns 0 when there was nothing to release. The field is
 		// not cleared here.
 		ulong num = (ulong)(*(long*)inserter);
 		int result;
@@ -1259,7 +1258,7 @@ internal partial class Module1
 		}
 		else
 		{
-			Module1.kht(num);
+			Module1.ReleaseInserterHandle(num);
 			result = 1;
 		}
 		return result;
@@ -1274,7 +1273,7 @@ internal partial class Module1
 	{
 		// Activation acts only when the list has exactly one entry, entry 0 exists, and a drawing
 		// view is open.
-		bool flag = Module1.ldk((ListView*)view) == 1 && Module1.llv((ListView*)view, 0) != null && Module1.acedGetAcadDwgView() != null;
+		bool flag = Module1.GetListViewCount((ListView*)view) == 1 && Module1.GetListViewEntry((ListView*)view, 0) != null && Module1.acedGetAcadDwgView() != null;
 		if (flag)
 		{
 			Module1.jkl(view, 0L);
@@ -1339,7 +1338,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int getApplication(IDispatch** pVal)
 	{
-		IDispatch* ptr = Module1.lqe((CCmdTarget*)Module1.acedGetAcadWinApp(), 1);
+		IDispatch* ptr = Module1.GetIDispatch((CCmdTarget*)Module1.acedGetAcadWinApp(), 1);
 		bool flag = ptr == null;
 		int result;
 		if (flag)
@@ -1385,7 +1384,7 @@ internal partial class Module1
 		bool flag = num != 0UL;
 		if (flag)
 		{
-			Module1.jpr(num);
+			Module1.ReleaseBstrData(num);
 			*(long*)bstr = 0L;
 		}
 	}

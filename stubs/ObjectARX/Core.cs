@@ -45,10 +45,10 @@ internal unsafe partial class Module1
     internal static int inh(Filler* filler, int value) => value;
 
     // Document data: the manager holds the current document's data, which holds its job and a flag.
-    internal static DocData* gxk(AsdkDataManager* manager, long document, int create, int unused) => manager->Current;
-    internal static int gxl(AsdkDataManager* manager) => manager->Status;
-    internal static FabricationJob* idh(DocData* data) => data->Job;
-    internal static void idj(DocData* data, int flag) => data->Flag = flag;
+    internal static DocData* GetDocData(AsdkDataManager* manager, long document, int create, int unused) => manager->Current;
+    internal static int GetDataManagerStatus(AsdkDataManager* manager) => manager->Status;
+    internal static FabricationJob* GetDocDataJob(DocData* data) => data->Job;
+    internal static void SetDocDataFlag(DocData* data, int flag) => data->Flag = flag;
 
     // The design interface: objects are looked up by unique id inside the id bracket, and listeners are counted.
     internal static int UpdateLabelIDWithVerify(CadDesignInterface* design, int forWrite)
@@ -125,7 +125,6 @@ internal unsafe partial class Module1
         return copy;
     }
     internal static ItemStruct* GetItemStruct(MapsContainer* cont, int create) => cont->Item;
-    internal static ItemStruct* jyg(MapsContainer* cont, int create) => cont->Item;
     internal static void GetItemStructIndexRange(ItemStruct* item, int* startIndex, int* endIndex)
     {
         *startIndex = item->StartIndex;
@@ -194,23 +193,23 @@ internal unsafe partial class Module1
     internal static AcDbObjectId* GetSessionObjectId(SessionRecord* record, int which) => (AcDbObjectId*)record->Data + which;
     internal static ItemStruct* GetItemSlot(ItemArray* array, int which, int unused) => ((ItemStruct**)array->Data)[which];
     internal static AnnotMod* GetAnnotModSlot(RoutePlan* plan, int which) => ((AnnotMod**)plan->Data)[which];
-    internal static MapText* ibe(bq* texts, int which) => ((MapText**)texts->Data)[which];
-    internal static LineNode* iib(DesignLineJig* jig) => (LineNode*)jig->Data;
-    internal static int kts(LineNode* node) => node->Count;
-    internal static LineSection* ktr(LineNode* node, int which) => ((LineSection**)node->Data)[which];
+    internal static MapText* GetMapTextSlot(MapTextArray* texts, int which) => ((MapText**)texts->Data)[which];
+    internal static LineNode* GetJigLineNode(DesignLineJig* jig) => (LineNode*)jig->Data;
+    internal static int GetLineSectionCount(LineNode* node) => node->Count;
+    internal static LineSection* GetLineSection(LineNode* node, int which) => ((LineSection**)node->Data)[which];
     internal static void ResetItemArray(ItemArray* array, int flags) => array->Count = 0;
     internal static void ResetUniqueIdVector(UniqueIdArray* array) => array->Count = 0;
 
     // Constructors and destructors of the core's own objects.
-    internal static ItemTextInfo* imc(ItemTextInfo* info)
+    internal static ItemTextInfo* ConstructItemTextInfo(ItemTextInfo* info)
     {
         *info = default(ItemTextInfo);
         return info;
     }
     // A point owns nothing.
     internal static void DestroyPoint3D(Point3D* point) { }
-    internal static void kht(ulong handle) => delete((void*)handle);
-    internal static void kgn(Face3D* face) => Release(face, 0);
+    internal static void ReleaseInserterHandle(ulong handle) => delete((void*)handle);
+    internal static void DestroyFace3D(Face3D* face) => Release(face, 0);
     internal static void FreeHandleRecord(HandleRecord* p) => Release(p, 0);
     internal static void DestroyCharBuffer(CharBuffer* p, int flags) => Release(p, flags);
     internal static void DestroyItemArray(ItemArray* p, int flags) => Release(p, flags);

@@ -41,9 +41,6 @@ internal unsafe partial class Module1
     internal static int SafeMemCopyBytes(void* dest, ulong destSize, void* src, ulong count) => memcpy_s(dest, destSize, src, count);
     internal static int SafeMemCopyRefs(void* dest, ulong destSize, void* src, ulong count) => memcpy_s(dest, destSize, src, count);
     internal static int SafeMemCopyInts(void* dest, ulong destSize, void* src, ulong count) => memcpy_s(dest, destSize, src, count);
-    internal static int iaw(void* dest, ulong destSize, void* src, ulong count) => memcpy_s(dest, destSize, src, count);
-    internal static int iyy(void* dest, ulong destSize, void* src, ulong count) => memcpy_s(dest, destSize, src, count);
-    internal static int jbg(void* dest, ulong destSize, void* src, ulong count) => memcpy_s(dest, destSize, src, count);
 
     // operator new and the plain and sized operator delete; every native block of the stand-ins comes from this one heap.
     internal static void* @new(ulong size) => (void*)Marshal.AllocHGlobal((IntPtr)(long)size);
@@ -64,8 +61,8 @@ internal unsafe partial class Module1
     internal static void jqf() { }
 
     // COM and window helpers: the dispatch interface of a command target, a string release, a window-handle check.
-    internal static IDispatch* lqe(CCmdTarget* target, int addRef) => target == null ? null : (IDispatch*)target->Data;
-    internal static void jpr(ulong data) => delete((void*)data);
+    internal static IDispatch* GetIDispatch(CCmdTarget* target, int addRef) => target == null ? null : (IDispatch*)target->Data;
+    internal static void ReleaseBstrData(ulong data) => delete((void*)data);
     internal static int kza(ulong window) => window != 0 ? 1 : 0;
 }
 

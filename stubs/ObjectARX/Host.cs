@@ -178,7 +178,6 @@ internal unsafe partial class Module1
         }
         return Acad.ErrorStatus.eKeyNotFound;
     }
-    internal static Acad.ErrorStatus kmf(AcDbSymbolTable* table, char* entryName, AcDbObjectId* recordId, bool getErasedRecord) => SymbolTableGetAt(table, entryName, recordId, getErasedRecord);
     // The record joins the table when it is not there yet, and its id is given back.
     internal static Acad.ErrorStatus kme(AcDbSymbolTable* table, AcDbObjectId* recordId, AcDbSymbolTableRecord* record)
     {
@@ -242,7 +241,7 @@ internal unsafe partial class Module1
     internal static void DestroyObjectIdArray(ObjectIdArray* array, int flags) => Release(array, flags);
     internal static void FreePointBlock(PointBlock* array, int flags) => Release(array, flags);
     internal static void FreeSlotDx(SlotDx* array, int flags) => Release(array, flags);
-    internal static void iza(HostRecordEight* array, int flags) => Release(array, flags);
+    internal static void DestroyHostRecordEight(HostRecordEight* array, int flags) => Release(array, flags);
     internal static void DestroyHostRecordThree(HostRecordThree* array, int flags) => Release(array, flags);
     internal static void DestroyHostRecordFive(HostRecordFive* array, int flags) => Release(array, flags);
     internal static void DestroyHostRecordSix(HostRecordSix* array, int flags) => Release(array, flags);
@@ -265,17 +264,14 @@ internal unsafe partial class Module1
     internal static void CloseNativeValueSix(NativeValueSix* p) => CloseHeld(p);
     internal static void CloseNativeValueSeven(NativeValueSeven* p) => CloseHeld(p);
     internal static void CloseNativeValueEight(NativeValueEight* p) => CloseHeld(p);
-    internal static void hyg(NativeValueFour* p) => CloseHeld(p);
-    internal static void hyi(NativeValueSeven* p) => CloseHeld(p);
-    internal static void iem(NativeValueNine* p) => CloseHeld(p);
+    internal static void CloseNativeValueNine(NativeValueNine* p) => CloseHeld(p);
 
     // Geometry, service and drawable destructors and the docking bar.
     internal static void DestroyGeEntity3d(AcGeEntity3d* ent) => Release(ent, 0);
-    internal static void ktx(AcGeEntity3d* ent) => Release(ent, 0);
-    internal static void knz(AcRxService* service) => Release(service, 0);
+    internal static void DestroyRxService(AcRxService* service) => Release(service, 0);
     internal static void lcp(AcGiDrawable* drawable) => drawable->State++;
     internal static bool lhb(CAdUiDockControlBar* bar) => bar->State != 0;
-    internal static int lgs(CAdUiDockControlBar* bar, tagCREATESTRUCTW* createStruct)
+    internal static int DockControlBarOnCreate(CAdUiDockControlBar* bar, tagCREATESTRUCTW* createStruct)
     {
         bar->State = 1;
         return 0;

@@ -11,13 +11,9 @@ namespace AcDb
     internal enum Intersect { }
 }
 namespace c { internal struct gh { } }
-// Named by a using in Module1.UserInterface.cs; none of the code's types is known to live in it.
-namespace _Acad { }
 // The renamed two-letter types of the plug-in core (opaque: a leading pointer, a count and a state word).
 namespace d
 {
-    internal unsafe struct bn { public void* Data; public int Count; public int State; }
-    internal unsafe struct bq { public void* Data; public int Count; public int State; }
     internal unsafe struct ck { public void* Data; public int Count; public int State; }
     internal unsafe struct cl { public void* Data; public int Count; public int State; }
     internal unsafe struct cn { public void* Data; public int Count; public int State; }
@@ -215,6 +211,7 @@ internal unsafe struct ListView { public void* Data; public int Count; public in
 internal unsafe struct MSLMapWrapper { public void* Data; public int Count; public int State; }
 internal unsafe struct MapControlBar { public void* Data; public int Count; public int State; }
 internal unsafe struct MapText { public void* Data; public int Count; public int State; }
+internal unsafe struct MapTextArray { public void* Data; public int Count; public int State; }
 internal unsafe struct MapsCadInfo { public void* Data; public int Count; public int State; }
 internal unsafe struct MapsDbArchive { public void* Data; public int Count; public int State; }
 internal unsafe struct MapsTextJig { public void* Data; public int Count; public int State; }

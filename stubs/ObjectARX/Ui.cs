@@ -34,21 +34,21 @@ internal unsafe partial class Module1
     internal static int jiw(NewFillDlg* dialog, void* eventData) => 0;
 
     // Events and list views: a command event carries its id; a list view's buffer holds its entries.
-    internal static int kyd(CommandEvt* ev) => ev->Id;
-    internal static int ldk(ListView* view) => view->Count;
-    internal static void* llv(ListView* view, int index) => index < view->Count ? ((void**)view->Data)[index] : null;
+    internal static int GetCommandId(CommandEvt* ev) => ev->Id;
+    internal static int GetListViewCount(ListView* view) => view->Count;
+    internal static void* GetListViewEntry(ListView* view, int index) => index < view->Count ? ((void**)view->Data)[index] : null;
     internal static void jkl(OlePageView* view, long data) => view->State = 1;
     internal static int jcp(OleTreeView* view, uint action) => 0;
-    internal static int lho(Window* window, CommandEvt* ev) => 0;
-    internal static int lfm(Window* window, PopupEvt* ev) => 0;
+    internal static int HandleWindowCommand(Window* window, CommandEvt* ev) => 0;
+    internal static int HandleWindowPopup(Window* window, PopupEvt* ev) => 0;
     internal static int lhn(Window* window, MouseClickEvt* ev) => 0;
     internal static int lhm(Window* window, MouseClickEvt* ev) => 0;
-    internal static int lhl(Window* window, MouseMoveEvt* ev) => 0;
+    internal static int HandleWindowMouseMove(Window* window, MouseMoveEvt* ev) => 0;
     internal static int lkw(EvtFul* target, void* who, gh how, uint command, int index, uint flags, long data) => 0;
-    internal static void lct(Pane* pane) => Release(pane, 0);
+    internal static void DestroyPane(Pane* pane) => Release(pane, 0);
 
     // Tool bars: created is state 1, and the runtime class and message map are one shared block each.
-    internal static int jcy(MapControlBar* bar, tagCREATESTRUCTW* createStruct)
+    internal static int MapControlBarOnCreate(MapControlBar* bar, tagCREATESTRUCTW* createStruct)
     {
         bar->State = 1;
         return 0;
@@ -61,10 +61,10 @@ internal unsafe partial class Module1
     }
     internal static CRuntimeClass* jcr() => runtimeClass;
     internal static CRuntimeClass* lhe() => runtimeClass;
-    internal static AFX_MSGMAP* jcu() => messageMap;
-    internal static AFX_MSGMAP* jdi() => messageMap;
-    internal static AFX_MSGMAP* jdw() => messageMap;
-    internal static AFX_MSGMAP* jei() => messageMap;
-    internal static AFX_MSGMAP* jeu() => messageMap;
-    internal static AFX_MSGMAP* jff() => messageMap;
+    internal static AFX_MSGMAP* MapControlBarMessageMap() => messageMap;
+    internal static AFX_MSGMAP* ItemToolBarMessageMap() => messageMap;
+    internal static AFX_MSGMAP* FillToolBarMessageMap() => messageMap;
+    internal static AFX_MSGMAP* IconToolBarMessageMap() => messageMap;
+    internal static AFX_MSGMAP* ControlToolBarMessageMap() => messageMap;
+    internal static AFX_MSGMAP* PositionBarMessageMap() => messageMap;
 }
