@@ -19,16 +19,14 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int CopyBytesChecked(void* _Destination, ulong _DestinationSize, void* _Source, ulong _SourceSize)
 	{
-		bool flag = _SourceSize == 0UL;
 		int result;
-		if (flag)
+		if (_SourceSize == 0UL)
 		{
 			result = 0;
 		}
 		else
 		{
-			bool flag2 = _Destination == null;
-			if (flag2)
+			if (_Destination == null)
 			{
 				*Module1._errno() = 22;
 				Module1._invalid_parameter_noinfo();
@@ -36,8 +34,7 @@ internal partial class Module1
 			}
 			else
 			{
-				bool flag3 = _Source == null;
-				if (flag3)
+				if (_Source == null)
 				{
 					*Module1._errno() = 22;
 					Module1._invalid_parameter_noinfo();
@@ -47,8 +44,7 @@ internal partial class Module1
 				{
 					// Both sizes are in bytes. A destination of 16 bytes with a 24-byte source is
 					// refused, and nothing is written.
-					bool flag4 = _DestinationSize < _SourceSize;
-					if (flag4)
+					if (_DestinationSize < _SourceSize)
 					{
 						*Module1._errno() = 34;
 						Module1._invalid_parameter_noinfo();
@@ -73,19 +69,17 @@ internal partial class Module1
 	internal unsafe static void MoveObjectIds(AcDbObjectId* pDest, ulong nBufLen, AcDbObjectId* pSource, ulong nCount, bool bSameBuffer)
 	{
 		Module1.PrepareObjectIdMove(bSameBuffer, pDest, nBufLen, pSource, nCount);
-		bool flag = nCount > 0UL;
-		if (flag)
+		if (nCount > 0UL)
 		{
-			bool flag2 = bSameBuffer;
 			// When source and destination share one buffer, the overlap-tolerant checked copy is
 			// used. The return code of that copy is ignored here.
-			if (flag2)
+			if (bSameBuffer)
 			{
-				Module1.CopyBytesChecked((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.CopyBytesChecked((void*)pDest, nBufLen * 8UL, (void*)pSource, nCount * 8UL);
 			}
 			else
 			{
-				Module1.memcpy_s((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.memcpy_s((void*)pDest, nBufLen * 8UL, (void*)pSource, nCount * 8UL);
 			}
 		}
 	}
@@ -147,7 +141,7 @@ internal partial class Module1
 		// Returns true when the two ids differ, not when they match: the 8-byte values are
 		// compared and the result is set on inequality. Callers must not read a true result as
 		// "equal".
-		return (*(long*)left != *(long*)right) ? 1 != 0 : 0 != 0;
+		return *(long*)left != *(long*)right;
 	}
 
 	internal unsafe static AcDbHardPointerId* ClearObjectId(AcDbHardPointerId* objectId)
@@ -177,29 +171,27 @@ internal partial class Module1
 	internal unsafe static Storable* CreateItemTextInfo()
 	{
 		// Allocates 560 bytes and constructs the text info in place. If the constructor throws,
-		// flag stays false and the finally block frees the raw block, so no memory leaks. A failed
+		// completed stays false and the finally block frees the raw block, so no memory leaks. A failed
 		// allocation returns null without constructing anything.
 		ItemTextInfo* ptr = (ItemTextInfo*)Module1.@new(560UL);
-		bool flag = false;
+		bool completed = false;
 		Storable* result;
 		try
 		{
-			bool flag2 = ptr != null;
-			if (flag2)
+			if (ptr != null)
 			{
 				result = (Storable*)Module1.ConstructItemTextInfo(ptr);
-				flag = true;
+				completed = true;
 			}
 			else
 			{
 				result = null;
-				flag = true;
+				completed = true;
 			}
 		}
 		finally
 		{
-			bool flag3 = !flag;
-			if (flag3)
+			if (!completed)
 			{
 				Module1.delete((void*)ptr, 560UL);
 			}
@@ -231,8 +223,7 @@ internal partial class Module1
 	{
 		// Both the document variables and their entry from GetDocData must exist before the flag is
 		// written. GetDocData is called twice, once to test and once to use.
-		bool flag2 = Module1.DocVars != null && Module1.GetDocData(Module1.DocVars, 0L, 0, 0) != null;
-		if (flag2)
+		if (Module1.DocVars != null && Module1.GetDocData(Module1.DocVars, 0L, 0, 0) != null)
 		{
 			Module1.SetDocDataFlag(Module1.GetDocData(Module1.DocVars, 0L, 0, 0), flag);
 		}
@@ -244,28 +235,19 @@ internal partial class Module1
 	internal unsafe static int GetDocVarsStatus(CadductService* service)
 	{
 		int num = 0;
-		bool flag = Module1.DocVars != null;
-		if (flag)
+		if (Module1.DocVars != null)
 		{
-			int num2;
-			bool flag2 = Module1.GetDataManagerStatus(Module1.DocVars) == 0;
-			if (flag2)
+			if (Module1.GetDataManagerStatus(Module1.DocVars) != 0)
 			{
-				num2 = num;
+				num = 1;
 			}
-			else
-			{
-				num2 = 1;
-			}
-			num = num2;
 		}
 		return num;
 	}
 
 	internal unsafe static void ReleaseOwnedHandle(NativeValueTwo* handle)
 	{
-		bool flag = *(long*)handle != 0L;
-		if (flag)
+		if (*(long*)handle != 0L)
 		{
 			Module1.CloseNativeValueNine((NativeValueNine*)handle);
 		}
@@ -309,8 +291,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static void OpenRun()
 	{
-		bool flag = Module1.GotLicense() != 0;
-		if (flag)
+		if (Module1.GotLicense() != 0)
 		{
 			Module1.OpenRun(0L, 0L, -1);
 		}
@@ -339,8 +320,7 @@ internal partial class Module1
 	internal unsafe static void* ReleaseFace3D(Face3D* face, uint flags)
 	{
 		Module1.DestroyFace3D(face);
-		bool flag = (flags & 1u) != 0u;
-		if (flag)
+		if ((flags & 1u) != 0u)
 		{
 			Module1.delete((void*)face, 112UL);
 		}
@@ -365,8 +345,7 @@ internal partial class Module1
 	{
 		LineNode* lineNode = Module1.GetJigLineNode(jig);
 		LineSection* result = null;
-		bool flag = lineNode != null && Module1.GetLineSectionCount(lineNode) > 0;
-		if (flag)
+		if (lineNode != null && Module1.GetLineSectionCount(lineNode) > 0)
 		{
 			result = Module1.GetLineSection(lineNode, 0);
 		}
@@ -389,8 +368,7 @@ internal partial class Module1
 
 	internal unsafe static void ReleaseLc(NativeValueThirteen* value)
 	{
-		bool flag = *(long*)value != 0L;
-		if (flag)
+		if (*(long*)value != 0L)
 		{
 			Module1.CloseNativeValueFour((NativeValueFour*)value);
 		}
@@ -482,8 +460,7 @@ internal partial class Module1
 	/// </summary>
 	internal static void PolyFill()
 	{
-		bool flag = Module1.GotLicense() != 0;
-		if (flag)
+		if (Module1.GotLicense() != 0)
 		{
 			Module1.PlyFill(0);
 		}
@@ -491,8 +468,7 @@ internal partial class Module1
 
 	internal static void ESTFill()
 	{
-		bool flag = Module1.GotLicense() != 0;
-		if (flag)
+		if (Module1.GotLicense() != 0)
 		{
 			Module1.PlyFill(1);
 		}
@@ -526,12 +502,10 @@ internal partial class Module1
 	internal unsafe static int GetTypeOfItem(MapsContainer* cont)
 	{
 		int result = 0;
-		bool flag = Module1.AFill != null && cont != null;
-		if (flag)
+		if (Module1.AFill != null && cont != null)
 		{
 			ItemStruct* item = Module1.GetItemStruct(cont, 1);
-			bool flag2 = item != null;
-			if (flag2)
+			if (item != null)
 			{
 				int value = Module1.ink(Module1.AFill, item);
 				result = Module1.inh(Module1.AFill, value);
@@ -553,8 +527,7 @@ internal partial class Module1
 	internal unsafe static FabricationJob* GetCurrentPMJob()
 	{
 		FabricationJob* result = null;
-		bool flag = Module1.DocVars != null && Module1.GetDocData(Module1.DocVars, 0L, 0, 0) != null;
-		if (flag)
+		if (Module1.DocVars != null && Module1.GetDocData(Module1.DocVars, 0L, 0, 0) != null)
 		{
 			result = Module1.GetDocDataJob(Module1.GetDocData(Module1.DocVars, 0L, 0, 0));
 		}
@@ -566,8 +539,8 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int IsGfnParamsSet(GFNParams* parameters)
 	{
-		ulong num = (ulong)(*(long*)parameters);
-		return (num != 0UL && Module1.kza(num) != 0) ? 1 : 0;
+		ulong handle = (ulong)(*(long*)parameters);
+		return (handle != 0UL && Module1.kza(handle) != 0) ? 1 : 0;
 	}
 
 	internal unsafe static void ResetPositionDialog(PositionDlg* dialog)
@@ -662,11 +635,11 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int HandleFillStartCommand(FillStartDlg* dialog, CommandEvt* ev)
 	{
-		int num = Module1.GetCommandId(ev);
+		int commandId = Module1.GetCommandId(ev);
 		int result;
-		if (num != 768)
+		if (commandId != 768)
 		{
-			if (num == 769)
+			if (commandId == 769)
 			{
 				Module1.CloseFillStartDialog(dialog);
 			}
@@ -755,16 +728,14 @@ internal partial class Module1
 
 	internal unsafe static int CopyUniqueStringsChecked(void* _Destination, ulong _DestinationSize, void* _Source, ulong _SourceSize)
 	{
-		bool flag = _SourceSize == 0UL;
 		int result;
-		if (flag)
+		if (_SourceSize == 0UL)
 		{
 			result = 0;
 		}
 		else
 		{
-			bool flag2 = _Destination == null;
-			if (flag2)
+			if (_Destination == null)
 			{
 				*Module1._errno() = 22;
 				Module1._invalid_parameter_noinfo();
@@ -772,8 +743,7 @@ internal partial class Module1
 			}
 			else
 			{
-				bool flag3 = _Source == null;
-				if (flag3)
+				if (_Source == null)
 				{
 					*Module1._errno() = 22;
 					Module1._invalid_parameter_noinfo();
@@ -781,8 +751,7 @@ internal partial class Module1
 				}
 				else
 				{
-					bool flag4 = _DestinationSize < _SourceSize;
-					if (flag4)
+					if (_DestinationSize < _SourceSize)
 					{
 						*Module1._errno() = 34;
 						Module1._invalid_parameter_noinfo();
@@ -806,17 +775,15 @@ internal partial class Module1
 	internal unsafe static void MoveUniqueStrings(AcUniqueString** pDest, ulong nBufLen, AcUniqueString** pSource, ulong nCount, bool bSameBuffer)
 	{
 		Module1.PrepareUniqueStringMove(bSameBuffer, pDest, nBufLen, pSource, nCount);
-		bool flag = nCount > 0UL;
-		if (flag)
+		if (nCount > 0UL)
 		{
-			bool flag2 = bSameBuffer;
-			if (flag2)
+			if (bSameBuffer)
 			{
-				Module1.CopyUniqueStringsChecked((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.CopyUniqueStringsChecked((void*)pDest, nBufLen * 8UL, (void*)pSource, nCount * 8UL);
 			}
 			else
 			{
-				Module1.memcpy_s((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.memcpy_s((void*)pDest, nBufLen * 8UL, (void*)pSource, nCount * 8UL);
 			}
 		}
 	}
@@ -832,7 +799,7 @@ internal partial class Module1
 
 	internal unsafe static bool IsOrbitGadgetSelectable(OrbitGadget* gadget)
 	{
-		return 0 != 0;
+		return false;
 	}
 
 	internal unsafe static AcGiDrawable.DrawableType GetDrawableType(AcGiDrawable* drawable)
@@ -842,17 +809,17 @@ internal partial class Module1
 
 	internal unsafe static bool IsDrawableSubentityHit(AcGiDrawable* drawable, ulong first, ulong second, bool flag)
 	{
-		return 0 != 0;
+		return false;
 	}
 
 	internal unsafe static bool TryGetDrawableExtents(AcGiDrawable* drawable, AcDbExtents* extents)
 	{
-		return 0 != 0;
+		return false;
 	}
 
 	internal unsafe static bool ShouldWorldDraw(OrbitGadget* gadget, AcGiWorldDraw* wd)
 	{
-		return 0 != 0;
+		return false;
 	}
 
 	internal unsafe static uint GetViewportDrawFlags(AcGiDrawable* drawable, AcGiViewportDraw* vd)
@@ -894,17 +861,15 @@ internal partial class Module1
 	internal unsafe static void MoveVector3dArray(AcGeVector3d* pDest, ulong nBufLen, AcGeVector3d* pSource, ulong nCount, bool bSameBuffer)
 	{
 		Module1.PrepareVector3dMove(bSameBuffer, pDest, nBufLen, pSource, nCount);
-		bool flag = nCount > 0UL;
-		if (flag)
+		if (nCount > 0UL)
 		{
-			bool flag2 = bSameBuffer;
-			if (flag2)
+			if (bSameBuffer)
 			{
-				Module1.CopyVector3dChecked((void*)pDest, nBufLen * (ulong)24, (void*)pSource, nCount * (ulong)24);
+				Module1.CopyVector3dChecked((void*)pDest, nBufLen * 24UL, (void*)pSource, nCount * 24UL);
 			}
 			else
 			{
-				Module1.memcpy_s((void*)pDest, nBufLen * (ulong)24, (void*)pSource, nCount * (ulong)24);
+				Module1.memcpy_s((void*)pDest, nBufLen * 24UL, (void*)pSource, nCount * 24UL);
 			}
 		}
 	}
@@ -915,16 +880,14 @@ internal partial class Module1
 
 	internal unsafe static int CopyVector3dChecked(void* _Destination, ulong _DestinationSize, void* _Source, ulong _SourceSize)
 	{
-		bool flag = _SourceSize == 0UL;
 		int result;
-		if (flag)
+		if (_SourceSize == 0UL)
 		{
 			result = 0;
 		}
 		else
 		{
-			bool flag2 = _Destination == null;
-			if (flag2)
+			if (_Destination == null)
 			{
 				*Module1._errno() = 22;
 				Module1._invalid_parameter_noinfo();
@@ -932,8 +895,7 @@ internal partial class Module1
 			}
 			else
 			{
-				bool flag3 = _Source == null;
-				if (flag3)
+				if (_Source == null)
 				{
 					*Module1._errno() = 22;
 					Module1._invalid_parameter_noinfo();
@@ -941,8 +903,7 @@ internal partial class Module1
 				}
 				else
 				{
-					bool flag4 = _DestinationSize < _SourceSize;
-					if (flag4)
+					if (_DestinationSize < _SourceSize)
 					{
 						*Module1._errno() = 34;
 						Module1._invalid_parameter_noinfo();
@@ -1090,8 +1051,7 @@ internal partial class Module1
 	internal unsafe static int CreateControlToolBarChecked(ControlToolBar* bar, tagCREATESTRUCTW* lpCreateStruct)
 	{
 		int result = -1;
-		bool flag = Module1.MapControlBarOnCreate((MapControlBar*)bar, lpCreateStruct) != -1;
-		if (flag)
+		if (Module1.MapControlBarOnCreate((MapControlBar*)bar, lpCreateStruct) != -1)
 		{
 			// Bitwise complement of -1 is 0, so a successful create returns 0 and a failed one
 			// (MapControlBarOnCreate returned -1) keeps -1.
@@ -1137,8 +1097,7 @@ internal partial class Module1
 
 	internal unsafe static void ReleaseLhHandle(NativeValueFourteen* handle)
 	{
-		bool flag = *(long*)handle != 0L;
-		if (flag)
+		if (*(long*)handle != 0L)
 		{
 			Module1.CloseNativeValueSeven((NativeValueSeven*)handle);
 		}
@@ -1146,7 +1105,7 @@ internal partial class Module1
 
 	internal unsafe static bool CanTextJigContinue(MapsTextJig* jig)
 	{
-		return 1 != 0;
+		return true;
 	}
 
 	internal unsafe static void SwapStorables(Storable** Swap1, Storable** Swap2)
@@ -1164,8 +1123,7 @@ internal partial class Module1
 	internal unsafe static int HandleNewFillSize(NewFillDlg* dialog, SizeEvt* ev)
 	{
 		int result = 0;
-		bool flag = ev != null;
-		if (flag)
+		if (ev != null)
 		{
 			result = Module1.jia(dialog);
 		}
@@ -1179,8 +1137,7 @@ internal partial class Module1
 	internal unsafe static int HandleNewFillEvent(NewFillDlg* dialog, int eventId, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventId == 1076;
-		if (flag)
+		if (eventId == 1076)
 		{
 			result = Module1.jid(dialog, eventData);
 		}
@@ -1190,8 +1147,7 @@ internal partial class Module1
 	internal unsafe static int DispatchNewFillUpdate(NewFillDlg* dialog, int eventId, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventId == 1076;
-		if (flag)
+		if (eventId == 1076)
 		{
 			result = Module1.HandleNewFillValueChanged(dialog, eventData);
 		}
@@ -1205,12 +1161,10 @@ internal partial class Module1
 	internal unsafe static int HandleNewFillValueChanged(NewFillDlg* dialog, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventData != null;
-		if (flag)
+		if (eventData != null)
 		{
 			result = 0;
-			bool flag2 = Module1.AFill != null;
-			if (flag2)
+			if (Module1.AFill != null)
 			{
 				Module1.imv(Module1.AFill, *(int*)eventData, 1, 0L);
 			}
@@ -1221,8 +1175,7 @@ internal partial class Module1
 	internal unsafe static int DispatchNewFillNotify(NewFillDlg* dialog, int eventId, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventId == 1076;
-		if (flag)
+		if (eventId == 1076)
 		{
 			result = Module1.jir(dialog, eventData);
 		}
@@ -1232,8 +1185,7 @@ internal partial class Module1
 	internal unsafe static int DispatchNewFillCommand(NewFillDlg* dialog, int eventId, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventId == 1076;
-		if (flag)
+		if (eventId == 1076)
 		{
 			result = Module1.jiw(dialog, eventData);
 		}
@@ -1250,15 +1202,15 @@ internal partial class Module1
 		// Reads the first 8 bytes of the inserter as a handle. It returns 1 only when a handle was
 		// present and passed to ReleaseInserterHandle; it returns 0 when there was nothing to release. The field is
 		// not cleared here.
-		ulong num = (ulong)(*(long*)inserter);
+		ulong handle = (ulong)(*(long*)inserter);
 		int result;
-		if (num == 0UL)
+		if (handle == 0UL)
 		{
 			result = 0;
 		}
 		else
 		{
-			Module1.ReleaseInserterHandle(num);
+			Module1.ReleaseInserterHandle(handle);
 			result = 1;
 		}
 		return result;
@@ -1273,8 +1225,7 @@ internal partial class Module1
 	{
 		// Activation acts only when the list has exactly one entry, entry 0 exists, and a drawing
 		// view is open.
-		bool flag = Module1.GetListViewCount((ListView*)view) == 1 && Module1.GetListViewEntry((ListView*)view, 0) != null && Module1.acedGetAcadDwgView() != null;
-		if (flag)
+		if (Module1.GetListViewCount((ListView*)view) == 1 && Module1.GetListViewEntry((ListView*)view, 0) != null && Module1.acedGetAcadDwgView() != null)
 		{
 			Module1.jkl(view, 0L);
 		}
@@ -1339,9 +1290,8 @@ internal partial class Module1
 	internal unsafe static int getApplication(IDispatch** pVal)
 	{
 		IDispatch* ptr = Module1.GetIDispatch((CCmdTarget*)Module1.acedGetAcadWinApp(), 1);
-		bool flag = ptr == null;
 		int result;
-		if (flag)
+		if (ptr == null)
 		{
 			result = 0;
 		}
@@ -1359,8 +1309,7 @@ internal partial class Module1
 	/// </summary>
 	internal static void UpdateUserInterface(int doToolBar)
 	{
-		bool flag = doToolBar != 0;
-		if (flag)
+		if (doToolBar != 0)
 		{
 			Module1.CleanUpToolbars();
 			Module1.CleanUpMenus();
@@ -1380,11 +1329,10 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static void ReleaseBstr(_bstr_t* bstr)
 	{
-		ulong num = (ulong)(*(long*)bstr);
-		bool flag = num != 0UL;
-		if (flag)
+		ulong data = (ulong)(*(long*)bstr);
+		if (data != 0UL)
 		{
-			Module1.ReleaseBstrData(num);
+			Module1.ReleaseBstrData(data);
 			*(long*)bstr = 0L;
 		}
 	}
@@ -1428,7 +1376,7 @@ internal partial class Module1
 	[SecuritySafeCritical]
 	internal unsafe static bool IsNativeStartupPending()
 	{
-		return ((Module1.jqb() && !Module1.gtw) || (Module1.jqc() && !Module1.guc && Module1.__scrt_current_native_startup_state == Module1.__scrt_native_startup_state.uninitialized)) ? true : false;
+		return (Module1.jqb() && !Module1.gtw) || (Module1.jqc() && !Module1.guc && Module1.__scrt_current_native_startup_state == Module1.__scrt_native_startup_state.uninitialized);
 	}
 
 	internal static bool IsNativeInitialized()
