@@ -366,7 +366,7 @@ internal partial class Module1
 	{
 	}
 
-	internal unsafe static void ReleaseLc(NativeValueThirteen* value)
+	internal unsafe static void ReleaseNativeValueThirteen(NativeValueThirteen* value)
 	{
 		if (*(long*)value != 0L)
 		{
@@ -849,9 +849,9 @@ internal partial class Module1
 		Module1.jax(state, 0);
 	}
 
-	internal unsafe static void ResetPkState(HostRecordSeven* state)
+	internal unsafe static void ClearHostRecordSeven(HostRecordSeven* state)
 	{
-		Module1.jba(state, 0);
+		Module1.DestroyHostRecordSeven(state, 0);
 	}
 
 	/// <summary>
@@ -1095,7 +1095,7 @@ internal partial class Module1
 		return Module1.HandleWindowMouseMove((Window*)pane, ev);
 	}
 
-	internal unsafe static void ReleaseLhHandle(NativeValueFourteen* handle)
+	internal unsafe static void ReleaseNativeValueFourteen(NativeValueFourteen* handle)
 	{
 		if (*(long*)handle != 0L)
 		{

@@ -130,31 +130,31 @@ internal unsafe partial class Module1
     internal static unsafe void NoOpPointFilter(AcEdInputPointFilter* param0)
     {
     }
-    internal static unsafe void ClearIu(NativeListOne* param0)
+    internal static unsafe void ClearNativeListOne(NativeListOne* param0)
     {
         DestroyNativeListOne(param0, 0);
     }
-    internal static unsafe void ClearIt(NativeListTwo* param0)
+    internal static unsafe void ClearNativeListTwo(NativeListTwo* param0)
     {
         DestroyNativeListTwo(param0, 0);
     }
-    internal static unsafe void ClearIz(NativeListThree* param0)
+    internal static unsafe void ClearNativeListThree(NativeListThree* param0)
     {
         DestroyNativeListThree(param0, 0);
     }
-    internal static unsafe void ClearIx(NativeListFour* param0)
+    internal static unsafe void ClearNativeListFour(NativeListFour* param0)
     {
         DestroyNativeListFour(param0, 0);
     }
-    internal static unsafe void ClearIv(NativeListFive* param0)
+    internal static unsafe void ClearNativeListFive(NativeListFive* param0)
     {
         DestroyNativeListFive(param0, 0);
     }
-    internal static unsafe void ClearIr(NativeListSix* param0)
+    internal static unsafe void ClearNativeListSix(NativeListSix* param0)
     {
         DestroyNativeListSix(param0, 0);
     }
-    internal static unsafe void DisposeIw(NativeListSeven* param0)
+    internal static unsafe void DisposeNativeListSeven(NativeListSeven* param0)
     {
         DestroyNativeListSeven(param0);
     }
@@ -264,11 +264,11 @@ internal unsafe partial class Module1
         // to 1e-9 below the other.
         return value == otherValue || value > otherValue - 0.000000001;
     }
-    internal static unsafe void ClearBs(EntityArray* param0)
+    internal static unsafe void ClearEntities(EntityArray* param0)
     {
         DestroyEntityArray(param0, 0);
     }
-    internal static unsafe void ResetBs(EntityArray* param0)
+    internal static unsafe void ResetEntities(EntityArray* param0)
     {
         ResetEntityArray(param0, 0);
     }
@@ -291,7 +291,7 @@ internal unsafe partial class Module1
         *(double*)param0 = *(double*)param0 + val;
         return param0;
     }
-    internal static unsafe void ClearBp(Point3DArray* param0)
+    internal static unsafe void ClearPoint3DArray(Point3DArray* param0)
     {
         DestroyPoint3DArray(param0);
     }
@@ -428,15 +428,15 @@ internal unsafe partial class Module1
         ComputeAbsolute(value, result);
         return result;
     }
-    internal static unsafe void ClearBq(NativeListTwentyThree* param0)
+    internal static unsafe void ClearNativeListTwentyThree(NativeListTwentyThree* param0)
     {
         DestroyNativeListTwentyThree(param0);
     }
-    internal static unsafe void ClearDb(RealArray* param0)
+    internal static unsafe void ClearRealArray(RealArray* param0)
     {
         DestroyRealArray(param0);
     }
-    internal static unsafe void ClearBo(NativeListTwentyFour* param0)
+    internal static unsafe void ClearNativeListTwentyFour(NativeListTwentyFour* param0)
     {
         DestroyNativeListTwentyFour(param0);
     }
@@ -756,19 +756,19 @@ internal unsafe partial class Module1
     {
         return 0;
     }
-    internal static unsafe void ClearJh(NativeListEight* param0)
+    internal static unsafe void ClearNativeListEight(NativeListEight* param0)
     {
         DestroyNativeListEight(param0, 0);
     }
-    internal static unsafe void ClearJi(NativeListNine* param0)
+    internal static unsafe void ClearNativeListNine(NativeListNine* param0)
     {
         DestroyNativeListNine(param0, 0);
     }
-    internal static unsafe void ReleaseJj(TimerRecord* param0)
+    internal static unsafe void ReleaseTimerRecord(TimerRecord* param0)
     {
         DestroyTimerRecord(param0);
     }
-    internal static unsafe void ClearHn(NativeListTen* param0)
+    internal static unsafe void ClearNativeListTen(NativeListTen* param0)
     {
         DestroyNativeListTen(param0, 0);
     }
@@ -783,7 +783,7 @@ internal unsafe partial class Module1
         // Ids compare equal only when their 64-bit words are identical.
         return *(long*)param0 == *(long*)param1;
     }
-    internal static unsafe void ClearCc(ChannelState* param0)
+    internal static unsafe void ClearChannelState(ChannelState* param0)
     {
         DestroyPickobjs(param0);
     }
@@ -815,11 +815,11 @@ internal unsafe partial class Module1
     {
         return *(long*)param0 == 0L;
     }
-    internal static unsafe void ClearCz(UniqueIdArray* param0)
+    internal static unsafe void ClearUniqueIdArray(UniqueIdArray* param0)
     {
         ResetUniqueIdVector(param0);
     }
-    internal static unsafe void ClearIy(NativeListTwentyTwo* param0)
+    internal static unsafe void ClearNativeListTwentyTwo(NativeListTwentyTwo* param0)
     {
         DestroyNativeListTwentyTwo(param0, 0);
     }
@@ -831,15 +831,15 @@ internal unsafe partial class Module1
     {
         return GetSessionObjectId(param0, param1);
     }
-    internal static unsafe void ClearBt(SessionRecord* param0)
+    internal static unsafe void ClearSessionRecord(SessionRecord* param0)
     {
         DestroySessionRecord(param0);
     }
-    internal static unsafe void ClearJo(NativeListEleven* param0)
+    internal static unsafe void ClearNativeListEleven(NativeListEleven* param0)
     {
         DestroyNativeListEleven(param0, 0);
     }
-    internal static unsafe void ClearJa(NativeListTwelve* param0)
+    internal static unsafe void ClearNativeListTwelve(NativeListTwelve* param0)
     {
         DestroyNativeListTwelve(param0, 0);
     }
@@ -861,19 +861,19 @@ internal unsafe partial class Module1
     {
         return GetEntitySlot(param0, which, 0);
     }
-    internal static unsafe void ClearLt(NativeListThirteen* param0)
+    internal static unsafe void ClearNativeListThirteen(NativeListThirteen* param0)
     {
         DestroyNativeListThirteen(param0, 0);
     }
-    internal static unsafe void ClearCa(NativeListFourteen* param0)
+    internal static unsafe void ClearNativeListFourteen(NativeListFourteen* param0)
     {
         DestroyNativeListFourteen(param0, 0);
     }
-    internal static unsafe void ClearCb(NativeListFifteen* param0)
+    internal static unsafe void ClearNativeListFifteen(NativeListFifteen* param0)
     {
         DestroyNativeListFifteen(param0, 0);
     }
-    internal static unsafe void ClearLl(NativeListSixteen* param0)
+    internal static unsafe void ClearNativeListSixteen(NativeListSixteen* param0)
     {
         DestroyNativeListSixteen(param0, 0);
     }
@@ -891,11 +891,11 @@ internal unsafe partial class Module1
         }
         return num;
     }
-    internal static unsafe void ClearCi(NativeListSeventeen* param0)
+    internal static unsafe void ClearNativeListSeventeen(NativeListSeventeen* param0)
     {
         DestroyNativeListSeventeen(param0, 0);
     }
-    internal static unsafe void ClearLi(NativeListEighteen* param0)
+    internal static unsafe void ClearNativeListEighteen(NativeListEighteen* param0)
     {
         DestroyNativeListEighteen(param0, 0);
     }
@@ -903,11 +903,11 @@ internal unsafe partial class Module1
     {
         return GetRectSlot(param0, which);
     }
-    internal static unsafe void ClearLd(RectArray* param0)
+    internal static unsafe void ClearRectArray(RectArray* param0)
     {
         DestroyRectArray(param0);
     }
-    internal static unsafe void ClearLg(NativeListNineteen* param0)
+    internal static unsafe void ClearNativeListNineteen(NativeListNineteen* param0)
     {
         DestroyNativeListNineteen(param0, 0);
     }
@@ -915,7 +915,7 @@ internal unsafe partial class Module1
     {
         return GetItemSlot(param0, which, 0);
     }
-    internal static unsafe void ClearMc(NativeListTwenty* param0)
+    internal static unsafe void ClearNativeListTwenty(NativeListTwenty* param0)
     {
         DestroyNativeListTwenty(param0);
     }
@@ -938,7 +938,7 @@ internal unsafe partial class Module1
         // means not found.
         return IndexOf(param0, value, start) != -1;
     }
-    internal static unsafe void ClearDm(HostRecordEleven* param0)
+    internal static unsafe void ClearHostRecordEleven(HostRecordEleven* param0)
     {
         DestroyHostRecordEleven(param0, 0);
     }
@@ -950,7 +950,7 @@ internal unsafe partial class Module1
     {
         return *(void***)param0 + index;
     }
-    internal static unsafe void ClearBm(HostRecordSix* param0)
+    internal static unsafe void ClearHostRecordSix(HostRecordSix* param0)
     {
         DestroyHostRecordSix(param0, 0);
     }
@@ -958,18 +958,18 @@ internal unsafe partial class Module1
     {
         return *(AcGePoint3d**)param0 + index;
     }
-    internal static unsafe void ClearHo(HostRecordTen* param0)
+    internal static unsafe void ClearHostRecordTen(HostRecordTen* param0)
     {
         DestroyHostRecordTen(param0, 0);
     }
-    internal static unsafe void ClearLb(HostRecordThree* param0)
+    internal static unsafe void ClearHostRecordThree(HostRecordThree* param0)
     {
         DestroyHostRecordThree(param0, 0);
     }
     /// <summary>
     /// Self-assignment is skipped so the copy never reads from a record it is overwriting.
     /// </summary>
-    internal static unsafe HostRecordThree* AssignLb(HostRecordThree* param0, HostRecordThree* param1)
+    internal static unsafe HostRecordThree* AssignHostRecordThree(HostRecordThree* param0, HostRecordThree* param1)
     {
         if (param0 != param1)
         {
@@ -981,7 +981,7 @@ internal unsafe partial class Module1
     {
         return *(AcDbDatabase***)param0 + index;
     }
-    internal static unsafe void ClearLf(HostRecordFive* param0)
+    internal static unsafe void ClearHostRecordFive(HostRecordFive* param0)
     {
         DestroyHostRecordFive(param0, 0);
     }
@@ -1001,7 +1001,7 @@ internal unsafe partial class Module1
     /// A zero first field means nothing is open, so Close is skipped. This makes releasing twice on
     /// a zeroed value harmless.
     /// </summary>
-    internal static unsafe void ReleaseMk(NativeValueFour* param0)
+    internal static unsafe void ReleaseLayerRecord(NativeValueFour* param0)
     {
         if (*(long*)param0 != 0L)
         {
@@ -1021,7 +1021,7 @@ internal unsafe partial class Module1
         *Swap1 = *Swap2;
         *Swap2 = temp;
     }
-    internal static unsafe void ReleaseMl(NativeValueEight* param0)
+    internal static unsafe void ReleaseViewportTable(NativeValueEight* param0)
     {
         if (*(long*)param0 != 0L)
         {
@@ -1032,7 +1032,7 @@ internal unsafe partial class Module1
     {
         return *(AcDbViewportTable**)param0;
     }
-    internal static unsafe void ReleaseMm(NativeValueSeven* param0)
+    internal static unsafe void ReleaseTextStyleRecord(NativeValueSeven* param0)
     {
         if (*(long*)param0 != 0L)
         {
@@ -1043,7 +1043,7 @@ internal unsafe partial class Module1
     {
         return *(AcDbTextStyleTableRecord**)param0;
     }
-    internal static unsafe void ReleaseMn(NativeValueFive* param0)
+    internal static unsafe void ReleaseLayout(NativeValueFive* param0)
     {
         if (*(long*)param0 != 0L)
         {
@@ -1054,7 +1054,7 @@ internal unsafe partial class Module1
     {
         return *(AcDbLayout**)param0;
     }
-    internal static unsafe void ReleaseMo(NativeValueThree* param0)
+    internal static unsafe void ReleaseBlockTableRecord(NativeValueThree* param0)
     {
         if (*(long*)param0 != 0L)
         {
@@ -1096,7 +1096,7 @@ internal unsafe partial class Module1
             }
         }
     }
-    internal static unsafe void ReleaseMs(NativeValueSix* param0)
+    internal static unsafe void ReleaseNativeValueSix(NativeValueSix* param0)
     {
         if (*(long*)param0 != 0L)
         {
@@ -1240,7 +1240,7 @@ internal unsafe partial class Module1
     {
         return SaveDatabase(param0, fileName, true, AcDb.AcDbDwgVersion.kDHL_CURRENT, pSecParams);
     }
-    internal static unsafe void ClearCy(NativeListTwentyOne* param0)
+    internal static unsafe void ClearNativeListTwentyOne(NativeListTwentyOne* param0)
     {
         DestroyNativeListTwentyOne(param0, 0);
     }
@@ -1267,7 +1267,7 @@ internal unsafe partial class Module1
         *(long*)param0 = 0L;
         return param0;
     }
-    internal static unsafe void ClearBn(ObjectIdArray* param0)
+    internal static unsafe void ClearObjectIdArray(ObjectIdArray* param0)
     {
         DestroyObjectIdArray(param0, 0);
     }

@@ -296,7 +296,7 @@ internal unsafe partial class Module1
     internal static void ipm(oj* p, int flags) => Release(p, flags);
     internal static void ipv(oi* p, int flags) => Release(p, flags);
     internal static void jax(pl* p, int flags) => Release(p, flags);
-    internal static void jba(HostRecordSeven* p, int flags) => Release(p, flags);
+    internal static void DestroyHostRecordSeven(HostRecordSeven* p, int flags) => Release(p, flags);
     internal static void jbw(pm* p, int flags) => Release(p, flags);
     internal static void jjj(pv* p, int flags) => Release(p, flags);
     internal static void jmn(pz* p, int flags) => Release(p, flags);

@@ -123,7 +123,7 @@ public unsafe class DesignTests : IDisposable
         }
         finally { Console.SetIn(input); }
         Assert.Equal(12, Module1.GetIdAt(&ids, 1)->Value);
-        Module1.ClearCz(&ids);
+        Module1.ClearUniqueIdArray(&ids);
         Assert.Equal(1, Module1.IsFillerIdle((BaseFiller*)&filler));
         filler.Base.Active = 1;
         Assert.Equal(0, Module1.IsFillerIdle((BaseFiller*)&filler));
@@ -217,7 +217,7 @@ public unsafe class DesignTests : IDisposable
         Assert.Equal(0, Module1.TryRemoveEntity(&ents, &e1, 1));
         Assert.Equal(1, Module1.TryRemoveEntity(&ents, &e2, 1));
         Assert.True(Module1.GetEntityAt(&ents, 1) == &e2);
-        Module1.ClearBs(&ents);
+        Module1.ClearEntities(&ents);
         LayoutInfoArray infos = default(LayoutInfoArray);
         DisplayableInformationByLayout info;
         Assert.Equal(1, Module1.TryRemoveLayoutInfo(&infos, &info, 0));

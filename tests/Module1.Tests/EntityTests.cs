@@ -83,17 +83,17 @@ public unsafe class EntityTests
         Module1.ReleaseArchiveHandle(&handle);
         Assert.True(handle.Data == null);
         NativeListOne list = new NativeListOne { Data = Module1.@new(8), Count = 1 };
-        Module1.ClearIu(&list);
+        Module1.ClearNativeListOne(&list);
         Assert.Equal(0, list.Count);
 
         AcDbObject layer = new AcDbObject { Open = 2 };
         NativeValueFour closed = default(NativeValueFour), open = new NativeValueFour { Data = &layer };
-        Module1.ReleaseMk(&closed);
-        Module1.ReleaseMk(&open);
+        Module1.ReleaseLayerRecord(&closed);
+        Module1.ReleaseLayerRecord(&open);
         Assert.Equal(0, layer.Open);
         layer.Open = 1;
         NativeValueThirteen held = new NativeValueThirteen { Data = &layer };
-        Module1.ReleaseLc(&held);
+        Module1.ReleaseNativeValueThirteen(&held);
         Assert.Equal(0, layer.Open);
 
         _bstr_t bstr = new _bstr_t { Data = Module1.@new(8) };

@@ -154,13 +154,13 @@ public unsafe class ValueTests
     {
         HostRecordThree a = new HostRecordThree(), b = new HostRecordThree { Data = Module1.@new(16), Count = 2 };
         ((long*)b.Data)[1] = 11;
-        Assert.True(Module1.AssignLb(&b, &b) == &b);
+        Assert.True(Module1.AssignHostRecordThree(&b, &b) == &b);
         Assert.Equal(2, b.Count);
-        Module1.AssignLb(&a, &b);
+        Module1.AssignHostRecordThree(&a, &b);
         Assert.Equal(11, ((long*)a.Data)[1]);
         Assert.True(a.Data != b.Data);
-        Module1.ClearLb(&a);
-        Module1.ClearLb(&b);
+        Module1.ClearHostRecordThree(&a);
+        Module1.ClearHostRecordThree(&b);
         Assert.True(a.Data == null && b.Data == null);
     }
 }
