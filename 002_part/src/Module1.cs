@@ -6,25 +6,25 @@ internal unsafe partial class Module1
     /// An object id is handled as one 64-bit word, and zero is the null id tested by
     /// IsNullObjectId.
     /// </summary>
-    internal static unsafe AcDbObjectId* ClearObjectId(AcDbObjectId* param0)
+    internal static unsafe AcDbObjectId* ClearObjectId(AcDbObjectId* self)
     {
-        *(long*)param0 = 0L;
-        return param0;
+        *(long*)self = 0L;
+        return self;
     }
-    internal static unsafe AcDbObjectId* CopyObjectId(AcDbObjectId* param0, AcDbObjectId* param1)
+    internal static unsafe AcDbObjectId* CopyObjectId(AcDbObjectId* self, AcDbObjectId* source)
     {
-        *(long*)param0 = *(long*)param1;
-        return param0;
+        *(long*)self = *(long*)source;
+        return self;
     }
-    internal static unsafe MapReal* AssignReal(MapReal* param0, MapReal* other)
+    internal static unsafe MapReal* AssignReal(MapReal* self, MapReal* other)
     {
-        *(double*)param0 = *(double*)other;
-        return param0;
+        *(double*)self = *(double*)other;
+        return self;
     }
-    internal static unsafe MapReal* AssignRealValue(MapReal* param0, double val)
+    internal static unsafe MapReal* AssignRealValue(MapReal* self, double val)
     {
-        *(double*)param0 = val;
-        return param0;
+        *(double*)self = val;
+        return self;
     }
     /// <summary>
     /// Widens the int buffer length to the ulong that acedGetKword expects. A negative bufLen would
@@ -89,35 +89,35 @@ internal unsafe partial class Module1
             DestroyFiller(Afiller(), 0L);
         }
     }
-    internal static unsafe void ClearItems(ItemArray* param0)
+    internal static unsafe void ClearItems(ItemArray* self)
     {
-        DestroyItemArray(param0, 0);
+        DestroyItemArray(self, 0);
     }
-    internal static unsafe void ResetItems(ItemArray* param0)
+    internal static unsafe void ResetItems(ItemArray* self)
     {
-        ResetItemArray(param0, 0);
+        ResetItemArray(self, 0);
     }
-    internal static unsafe void RefreshTitleBar(AsdkDataManager* param0, AcApDocument* pActivatedDoc)
+    internal static unsafe void RefreshTitleBar(AsdkDataManager* self, AcApDocument* pActivatedDoc)
     {
         UpdateTitleBarText(1);
     }
-    internal static unsafe void ClearBuffer(CharBuffer* param0)
+    internal static unsafe void ClearBuffer(CharBuffer* self)
     {
-        DestroyCharBuffer(param0, 0);
+        DestroyCharBuffer(self, 0);
     }
-    internal static unsafe void NoOpDocReactor(AcApDocManagerReactor* param0)
+    internal static unsafe void NoOpDocReactor(AcApDocManagerReactor* self)
     {
     }
-    internal static unsafe void NoOpObject(AcRxObject* param0)
+    internal static unsafe void NoOpObject(AcRxObject* self)
     {
     }
     /// <summary>
     /// Returns 1 exactly when IsFillerActive reports 0, and 0 for any nonzero report.
     /// </summary>
-    internal static unsafe int IsFillerIdle(BaseFiller* param0)
+    internal static unsafe int IsFillerIdle(BaseFiller* self)
     {
         int result;
-        if (IsFillerActive(param0) == 0)
+        if (IsFillerActive(self) == 0)
         {
             result = 1;
         }
@@ -127,40 +127,40 @@ internal unsafe partial class Module1
         }
         return result;
     }
-    internal static unsafe void NoOpPointFilter(AcEdInputPointFilter* param0)
+    internal static unsafe void NoOpPointFilter(AcEdInputPointFilter* self)
     {
     }
-    internal static unsafe void ClearNativeListOne(NativeListOne* param0)
+    internal static unsafe void ClearNativeListOne(NativeListOne* self)
     {
-        DestroyNativeListOne(param0, 0);
+        DestroyNativeListOne(self, 0);
     }
-    internal static unsafe void ClearNativeListTwo(NativeListTwo* param0)
+    internal static unsafe void ClearNativeListTwo(NativeListTwo* self)
     {
-        DestroyNativeListTwo(param0, 0);
+        DestroyNativeListTwo(self, 0);
     }
-    internal static unsafe void ClearNativeListThree(NativeListThree* param0)
+    internal static unsafe void ClearNativeListThree(NativeListThree* self)
     {
-        DestroyNativeListThree(param0, 0);
+        DestroyNativeListThree(self, 0);
     }
-    internal static unsafe void ClearNativeListFour(NativeListFour* param0)
+    internal static unsafe void ClearNativeListFour(NativeListFour* self)
     {
-        DestroyNativeListFour(param0, 0);
+        DestroyNativeListFour(self, 0);
     }
-    internal static unsafe void ClearNativeListFive(NativeListFive* param0)
+    internal static unsafe void ClearNativeListFive(NativeListFive* self)
     {
-        DestroyNativeListFive(param0, 0);
+        DestroyNativeListFive(self, 0);
     }
-    internal static unsafe void ClearNativeListSix(NativeListSix* param0)
+    internal static unsafe void ClearNativeListSix(NativeListSix* self)
     {
-        DestroyNativeListSix(param0, 0);
+        DestroyNativeListSix(self, 0);
     }
-    internal static unsafe void DisposeNativeListSeven(NativeListSeven* param0)
+    internal static unsafe void DisposeNativeListSeven(NativeListSeven* self)
     {
-        DestroyNativeListSeven(param0);
+        DestroyNativeListSeven(self);
     }
-    internal static unsafe MapReal* GetRealAt(RealArray* param0, int which)
+    internal static unsafe MapReal* GetRealAt(RealArray* self, int which)
     {
-        return GetRealSlot(param0, which);
+        return GetRealSlot(self, which);
     }
     /// <summary>
     /// Only the two pointers are exchanged, and the arrays they point to are left untouched.
@@ -246,31 +246,31 @@ internal unsafe partial class Module1
         *Swap1 = *Swap2;
         *Swap2 = temp;
     }
-    internal static unsafe AcEdInputPointFilter* FilterIdentity(AcEdInputPointFilter* param0, AcEdInputPointFilter* param1)
+    internal static unsafe AcEdInputPointFilter* FilterIdentity(AcEdInputPointFilter* self, AcEdInputPointFilter* other)
     {
-        return param0;
+        return self;
     }
     internal static unsafe Acad.ErrorStatus PointFilterStub(AcEdInputPointFilter* param0, bool* param1, AcGePoint3d* param2, bool* param3, bool* param4, char** param5, bool* param6, AcGiViewportDraw* param7, AcApDocument* param8, [MarshalAs(UnmanagedType.U1)] bool param9, int param10, AcGePoint3d* param11, AcGePoint3d* param12, AcGePoint3d* param13, AcGePoint3d* param14, AcGePoint3d* param15, AcDb.OsnapMask param16, HostRecordTwo* param17, AcDb.OsnapMask param18, HostRecordTwo* param19, ObjectIdArray* param20, HostRecordOne* param21, HostRecordNine* param22, ObjectIdArray* param23, HostRecordOne* param24, HostRecordNine* param25, HostRecordFour* param26, AcGePoint3d* param27, char* param28)
     {
         return Acad.ErrorStatus.eOk;
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealGreaterOrEqual(MapReal* param0, MapReal* other)
+    internal static unsafe bool IsRealGreaterOrEqual(MapReal* self, MapReal* other)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         double otherValue = *(double*)other;
         // The exact-equality test comes first so that equal infinities, where the subtraction
         // would not help, still compare as greater-or-equal. Otherwise the first value may sit up
         // to 1e-9 below the other.
         return value == otherValue || value > otherValue - 0.000000001;
     }
-    internal static unsafe void ClearEntities(EntityArray* param0)
+    internal static unsafe void ClearEntities(EntityArray* self)
     {
-        DestroyEntityArray(param0, 0);
+        DestroyEntityArray(self, 0);
     }
-    internal static unsafe void ResetEntities(EntityArray* param0)
+    internal static unsafe void ResetEntities(EntityArray* self)
     {
-        ResetEntityArray(param0, 0);
+        ResetEntityArray(self, 0);
     }
     internal static unsafe MapReal* AddScalarInto(MapReal* result, double scalar, MapReal* value)
     {
@@ -278,36 +278,36 @@ internal unsafe partial class Module1
         return result;
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealEqualValue(MapReal* param0, double other)
+    internal static unsafe bool IsRealEqualValue(MapReal* self, double other)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         return value == other || (value > other - 0.000000001 && value < other + 0.000000001);
     }
     /// <summary>
     /// Adds in place and returns the same pointer so calls can be chained.
     /// </summary>
-    internal static unsafe MapReal* AddScalarToReal(MapReal* param0, double val)
+    internal static unsafe MapReal* AddScalarToReal(MapReal* self, double val)
     {
-        *(double*)param0 = *(double*)param0 + val;
-        return param0;
+        *(double*)self = *(double*)self + val;
+        return self;
     }
-    internal static unsafe void ClearPoint3DArray(Point3DArray* param0)
+    internal static unsafe void ClearPoint3DArray(Point3DArray* self)
     {
-        DestroyPoint3DArray(param0);
+        DestroyPoint3DArray(self);
     }
     internal static unsafe MapReal* MultiplyScalarInto(MapReal* result, double scalar, MapReal* value)
     {
         *(double*)result = *(double*)value * scalar;
         return result;
     }
-    internal static unsafe MapReal* MultiplyRealInPlace(MapReal* param0, MapReal* other)
+    internal static unsafe MapReal* MultiplyRealInPlace(MapReal* self, MapReal* other)
     {
-        *(double*)param0 = *(double*)other * *(double*)param0;
-        return param0;
+        *(double*)self = *(double*)other * *(double*)self;
+        return self;
     }
-    internal static unsafe MapReal* MultiplyRealInto(MapReal* param0, MapReal* result, MapReal* value)
+    internal static unsafe MapReal* MultiplyRealInto(MapReal* self, MapReal* result, MapReal* value)
     {
-        *(double*)result = *(double*)value * *(double*)param0;
+        *(double*)result = *(double*)value * *(double*)self;
         return result;
     }
     /// <summary>
@@ -322,23 +322,23 @@ internal unsafe partial class Module1
     /// Does no check on the divisor, so IEEE rules apply. A zero divisor gives an infinity or NaN
     /// rather than an exception.
     /// </summary>
-    internal static unsafe MapReal* DivideRealInto(MapReal* param0, MapReal* result, MapReal* divisor)
+    internal static unsafe MapReal* DivideRealInto(MapReal* self, MapReal* result, MapReal* divisor)
     {
-        *(double*)result = *(double*)param0 / *(double*)divisor;
+        *(double*)result = *(double*)self / *(double*)divisor;
         return result;
     }
-    internal static unsafe Point3D* GetPoint3DAt(Point3DArray* param0, int which)
+    internal static unsafe Point3D* GetPoint3DAt(Point3DArray* self, int which)
     {
-        return GetPoint3DSlot(param0, which);
+        return GetPoint3DSlot(self, which);
     }
-    internal static unsafe MapReal* AddRealToReal(MapReal* param0, MapReal* other)
+    internal static unsafe MapReal* AddRealToReal(MapReal* self, MapReal* other)
     {
-        *(double*)param0 = *(double*)other + *(double*)param0;
-        return param0;
+        *(double*)self = *(double*)other + *(double*)self;
+        return self;
     }
-    internal static unsafe MapReal* AddRealInto(MapReal* param0, MapReal* result, MapReal* value)
+    internal static unsafe MapReal* AddRealInto(MapReal* self, MapReal* result, MapReal* value)
     {
-        *(double*)result = *(double*)value + *(double*)param0;
+        *(double*)result = *(double*)value + *(double*)self;
         return result;
     }
     /// <summary>
@@ -346,9 +346,9 @@ internal unsafe partial class Module1
     /// lands on it. For example, 2.9999999995 gives 3 and -2.9999999995 gives -3, while 2.5 gives 2
     /// and -2.5 gives -2.
     /// </summary>
-    internal static unsafe int RoundToInt(MapReal* param0)
+    internal static unsafe int RoundToInt(MapReal* self)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         long result;
         // The value 2147483647.0 is truncated without the nudge and so maps to int.MaxValue.
         if (value == 2147483647.0)
@@ -368,56 +368,56 @@ internal unsafe partial class Module1
         return (int)result;
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealLessOrEqual(MapReal* param0, MapReal* other)
+    internal static unsafe bool IsRealLessOrEqual(MapReal* self, MapReal* other)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         double otherValue = *(double*)other;
         // Same shape as IsRealGreaterOrEqual with the band on the other side. For example,
         // 5.0000000005 counts as less-or-equal to 5.0.
         return value == otherValue || value < otherValue + 0.000000001;
     }
-    internal static unsafe double ReadReal(MapReal* param0)
+    internal static unsafe double ReadReal(MapReal* self)
     {
-        return *(double*)param0;
+        return *(double*)self;
     }
-    internal static unsafe MapReal* SubtractRealInPlace(MapReal* param0, MapReal* other)
+    internal static unsafe MapReal* SubtractRealInPlace(MapReal* self, MapReal* other)
     {
-        *(double*)param0 = *(double*)param0 - *(double*)other;
-        return param0;
+        *(double*)self = *(double*)self - *(double*)other;
+        return self;
     }
-    internal static unsafe MapReal* SubtractRealInto(MapReal* param0, MapReal* result, MapReal* value)
+    internal static unsafe MapReal* SubtractRealInto(MapReal* self, MapReal* result, MapReal* value)
     {
-        *(double*)result = *(double*)param0 - *(double*)value;
+        *(double*)result = *(double*)self - *(double*)value;
         return result;
     }
-    internal static unsafe MapReal* SetReal(MapReal* param0, double val)
+    internal static unsafe MapReal* SetReal(MapReal* self, double val)
     {
-        *(double*)param0 = val;
-        return param0;
+        *(double*)self = val;
+        return self;
     }
     /// <summary>
     /// Negates a value in place and returns the same pointer for chaining.
     /// </summary>
-    internal static unsafe MapReal* NegateReal(MapReal* param0)
+    internal static unsafe MapReal* NegateReal(MapReal* self)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         // The value 2147483647.0 skips the zero band and is negated directly.
         if (value == 2147483647.0)
         {
-            *(double*)param0 = -value;
-            return param0;
+            *(double*)self = -value;
+            return self;
         }
         // Values within 1e-9 of zero become exactly +0.0, so negating never produces -0.0 or a
         // tiny residue of the opposite sign.
         if (value > -0.000000001 && value < 0.000000001)
         {
-            *(double*)param0 = 0.0;
+            *(double*)self = 0.0;
         }
         else
         {
-            *(double*)param0 = -value;
+            *(double*)self = -value;
         }
-        return param0;
+        return self;
     }
     /// <summary>
     /// The arguments are passed to ComputeAbsolute in source-then-result order, the reverse of this
@@ -428,53 +428,53 @@ internal unsafe partial class Module1
         ComputeAbsolute(value, result);
         return result;
     }
-    internal static unsafe void ClearNativeListTwentyThree(NativeListTwentyThree* param0)
+    internal static unsafe void ClearNativeListTwentyThree(NativeListTwentyThree* self)
     {
-        DestroyNativeListTwentyThree(param0);
+        DestroyNativeListTwentyThree(self);
     }
-    internal static unsafe void ClearRealArray(RealArray* param0)
+    internal static unsafe void ClearRealArray(RealArray* self)
     {
-        DestroyRealArray(param0);
+        DestroyRealArray(self);
     }
-    internal static unsafe void ClearNativeListTwentyFour(NativeListTwentyFour* param0)
+    internal static unsafe void ClearNativeListTwentyFour(NativeListTwentyFour* self)
     {
-        DestroyNativeListTwentyFour(param0);
+        DestroyNativeListTwentyFour(self);
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealEqual(MapReal* param0, MapReal* other)
+    internal static unsafe bool IsRealEqual(MapReal* self, MapReal* other)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         double otherValue = *(double*)other;
         // Equal means either exactly equal or strictly inside the open band of ±1e-9. A difference
         // of exactly 1e-9 is not equal.
         return value == otherValue || (value > otherValue - 0.000000001 && value < otherValue + 0.000000001);
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealLess(MapReal* param0, MapReal* other)
+    internal static unsafe bool IsRealLess(MapReal* self, MapReal* other)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         double otherValue = *(double*)other;
         // Strict less needs a gap of more than 1e-9. For example, 4.9999999995 is not less than
         // 5.0, while 4.99999999 is.
         return value != otherValue && value < otherValue - 0.000000001;
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealGreater(MapReal* param0, MapReal* other)
+    internal static unsafe bool IsRealGreater(MapReal* self, MapReal* other)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         double otherValue = *(double*)other;
         // Strict greater needs a gap of more than 1e-9, so it is never true when IsRealEqual is
         // true for the same pair.
         return value != otherValue && value > otherValue + 0.000000001;
     }
-    internal static unsafe int BendFillFlag(BendFillObject* param0)
+    internal static unsafe int BendFillFlag(BendFillObject* self)
     {
         return 1;
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealNonZero(MapReal* param0)
+    internal static unsafe bool IsRealNonZero(MapReal* self)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         // Anything within ±1e-9 of zero, including the bounds themselves, counts as zero.
         return value > 0.000000001 || value < -0.000000001;
     }
@@ -482,7 +482,7 @@ internal unsafe partial class Module1
     /// Only capabilities 1 and 2 report 1, and every other value reports 0. The design interface is
     /// not consulted.
     /// </summary>
-    internal static unsafe int IsBasicCapability(CadDesignInterface* param0, int capability)
+    internal static unsafe int IsBasicCapability(CadDesignInterface* self, int capability)
     {
         int num = 0;
         if (capability == 1 || capability == 2)
@@ -491,52 +491,52 @@ internal unsafe partial class Module1
         }
         return num;
     }
-    internal static unsafe void ClearCutRun(CutRunParams* param0)
+    internal static unsafe void ClearCutRun(CutRunParams* self)
     {
-        DestroyMapText((MapText*)param0);
+        DestroyMapText((MapText*)self);
     }
     /// <summary>
     /// Notifies listeners that a design object is changing while it is held open. The object is
     /// looked up only inside an UpdateLabelIDWithVerify / UpdateLabelIDDone pair.
     /// </summary>
-    internal static unsafe void RemoveDesignObject(CadDesignInterface* param0, UniqueId* id)
+    internal static unsafe void RemoveDesignObject(CadDesignInterface* self, UniqueId* id)
     {
-        if (UpdateLabelIDWithVerify(param0, 1) != 0)
+        if (UpdateLabelIDWithVerify(self, 1) != 0)
         {
-            MapDesignObj* mapDesignObj = MapDesignObject(param0, id, 1, 1);
+            MapDesignObj* mapDesignObj = MapDesignObject(self, id, 1, 1);
             if (mapDesignObj != null)
             {
                 DesignObj* designObjectFromId = MapDesignObjectToDesignObject(mapDesignObj);
                 // The changing notification is raised before Close, while the mapped object is
                 // still open.
-                InvokeOnDesignChanging1((DesignInterface*)param0, designObjectFromId);
+                InvokeOnDesignChanging1((DesignInterface*)self, designObjectFromId);
                 Close((AcDbObject*)mapDesignObj);
             }
             // Done is called whether or not the lookup found an object, so the bracket opened by a
             // successful verify is always closed.
-            UpdateLabelIDDone(param0);
+            UpdateLabelIDDone(self);
         }
     }
     /// <summary>
     /// Returns 1 on every path, including when verification fails or the id is not found, so
     /// callers cannot tell from the result whether anything was updated.
     /// </summary>
-    internal static unsafe int ReplaceDesignObject(CadDesignInterface* param0, UniqueId* id)
+    internal static unsafe int ReplaceDesignObject(CadDesignInterface* self, UniqueId* id)
     {
         int result;
-        if (UpdateLabelIDWithVerify(param0, 1) == 0)
+        if (UpdateLabelIDWithVerify(self, 1) == 0)
         {
             result = 1;
         }
         else
         {
-            MapDesignObj* mapDesignObj = MapDesignObject(param0, id, 1, 1);
+            MapDesignObj* mapDesignObj = MapDesignObject(self, id, 1, 1);
             if (mapDesignObj != null)
             {
                 // The object is closed before UpdateLabel runs, and the design object is derived
                 // afterwards from the same pointer.
                 Close((AcDbObject*)mapDesignObj);
-                UpdateLabel(param0);
+                UpdateLabel(self);
                 DesignObj* designInterface = MapDesignObjectToDesignObject(mapDesignObj);
                 if (designInterface != null)
                 {
@@ -544,14 +544,14 @@ internal unsafe partial class Module1
                     // not flagged invalid.
                     if (IsInvalid(designInterface) == 0)
                     {
-                        InvokeOnDesignChanged1((DesignInterface*)param0, designInterface);
+                        InvokeOnDesignChanged1((DesignInterface*)self, designInterface);
                     }
                 }
                 // The inner label bracket closes only when an object was found, and the outer ID
                 // bracket closes in every verified case. Done runs in reverse order of Begin.
-                UpdateLabelDone(param0);
+                UpdateLabelDone(self);
             }
-            UpdateLabelIDDone(param0);
+            UpdateLabelIDDone(self);
             result = 1;
         }
         return result;
@@ -560,9 +560,9 @@ internal unsafe partial class Module1
     /// Falls back to GetCurrentPMJob only when this design interface has no job of its own, so the
     /// result may still be null if neither exists.
     /// </summary>
-    internal static unsafe FabricationJob* GetJobOrCurrent(CadDesignInterface* param0)
+    internal static unsafe FabricationJob* GetJobOrCurrent(CadDesignInterface* self)
     {
-        FabricationJob* fabricationJob = GetFabricationJobFromDesignInterface((DesignInterface*)param0);
+        FabricationJob* fabricationJob = GetFabricationJobFromDesignInterface((DesignInterface*)self);
         if (fabricationJob == null)
         {
             fabricationJob = GetCurrentPMJob();
@@ -573,16 +573,16 @@ internal unsafe partial class Module1
     /// Looks up a design object by id with the access flag 0 passed to both the verify call and the
     /// lookup. Returns null when verification fails or no object maps to the id.
     /// </summary>
-    internal static unsafe DesignObj* FindDesignObject(CadDesignInterface* param0, UniqueId* id)
+    internal static unsafe DesignObj* FindDesignObject(CadDesignInterface* self, UniqueId* id)
     {
         DesignObj* designObj = null;
-        if (UpdateLabelIDWithVerify(param0, 0) == 0)
+        if (UpdateLabelIDWithVerify(self, 0) == 0)
         {
             designObj = null;
         }
         else
         {
-            MapDesignObj* mapDesignObj = MapDesignObject(param0, id, 0, 1);
+            MapDesignObj* mapDesignObj = MapDesignObject(self, id, 0, 1);
             if (mapDesignObj != null)
             {
                 designObj = MapDesignObjectToDesignObject(mapDesignObj);
@@ -590,14 +590,14 @@ internal unsafe partial class Module1
                 // pointer is what gets returned.
                 Close((AcDbObject*)mapDesignObj);
             }
-            UpdateLabelIDDone(param0);
+            UpdateLabelIDDone(self);
         }
         return designObj;
     }
     /// <summary>
     /// A null item is rejected with 0 before reaching AddItemToDesign.
     /// </summary>
-    internal static unsafe int AddItem(CadDesignInterface* param0, ItemStruct* pItem)
+    internal static unsafe int AddItem(CadDesignInterface* self, ItemStruct* pItem)
     {
         int result;
         if (pItem == null)
@@ -606,7 +606,7 @@ internal unsafe partial class Module1
         }
         else
         {
-            result = AddItemToDesign(param0, pItem);
+            result = AddItemToDesign(self, pItem);
         }
         return result;
     }
@@ -614,7 +614,7 @@ internal unsafe partial class Module1
     /// Resolves an item by id, preferring the fabrication job attached to this design interface. If
     /// there is none, it builds a copy from the container in the database.
     /// </summary>
-    internal static unsafe ItemStruct* FindItem(CadDesignInterface* param0, UniqueId* id)
+    internal static unsafe ItemStruct* FindItem(CadDesignInterface* self, UniqueId* id)
     {
         ItemStruct* item = null;
         // A null UID returns null without touching the job or the database.
@@ -624,7 +624,7 @@ internal unsafe partial class Module1
         }
         else
         {
-            FabricationJob* currentPMJob = GetFabricationJobFromDesignInterface((DesignInterface*)param0);
+            FabricationJob* currentPMJob = GetFabricationJobFromDesignInterface((DesignInterface*)self);
             if (currentPMJob != null)
             {
                 // The -1 argument is passed through to GetItemFromJob unchanged.
@@ -649,7 +649,7 @@ internal unsafe partial class Module1
     /// <summary>
     /// Does nothing while AFill is null.
     /// </summary>
-    internal static unsafe void RemoveService(CadDesignInterface* param0, int serviceId)
+    internal static unsafe void RemoveService(CadDesignInterface* self, int serviceId)
     {
         if (AFill != null)
         {
@@ -662,7 +662,7 @@ internal unsafe partial class Module1
     /// Returns 0 without prompting while AFill is null. Otherwise the result of CADFillPickId is
     /// returned as is.
     /// </summary>
-    internal static unsafe int PromptForIds(CadDesignInterface* param0, UniqueIdArray* idList, char* pPromptText)
+    internal static unsafe int PromptForIds(CadDesignInterface* self, UniqueIdArray* idList, char* pPromptText)
     {
         int num = 0;
         if (AFill != null)
@@ -677,7 +677,7 @@ internal unsafe partial class Module1
     /// are read, and all other input bits are dropped. For example, camSnaps = 1 | 64 gives 1 | 8 =
     /// 9, and camSnaps = 2 gives 512.
     /// </summary>
-    internal static unsafe int ConvertSnapFlags(CadDesignInterface* param0, int camSnaps)
+    internal static unsafe int ConvertSnapFlags(CadDesignInterface* self, int camSnaps)
     {
         int flags = 0;
         // An input of zero yields zero without testing any bit.
@@ -709,9 +709,9 @@ internal unsafe partial class Module1
     /// <summary>
     /// Forces an update on the mapped object and closes it. The result is always 0, found or not.
     /// </summary>
-    internal static unsafe int ClearObjectFlag(CadDesignInterface* param0, UniqueId* id)
+    internal static unsafe int ClearObjectFlag(CadDesignInterface* self, UniqueId* id)
     {
-        MapDesignObj* mapDesignObj = MapDesignObject(param0, id, 1, 1);
+        MapDesignObj* mapDesignObj = MapDesignObject(self, id, 1, 1);
         if (mapDesignObj != null)
         {
             ForceUpdate((AcDbObject*)mapDesignObj, true);
@@ -723,17 +723,17 @@ internal unsafe partial class Module1
     /// Returns 1 only when verification succeeded and an object was found and passed to Erase. In
     /// every other case it returns 0.
     /// </summary>
-    internal static unsafe int EraseDesignObject(CadDesignInterface* param0, UniqueId* objectId)
+    internal static unsafe int EraseDesignObject(CadDesignInterface* self, UniqueId* objectId)
     {
         int num = 0;
-        if (UpdateLabelIDWithVerify(param0, 1) == 0)
+        if (UpdateLabelIDWithVerify(self, 1) == 0)
         {
             num = 0;
         }
         else
         {
             // The final lookup argument here is 0, where the other hooks pass 1.
-            MapDesignObj* mapDesignObj = MapDesignObject(param0, objectId, 1, 0);
+            MapDesignObj* mapDesignObj = MapDesignObject(self, objectId, 1, 0);
             if (mapDesignObj != null)
             {
                 num = 1;
@@ -742,55 +742,55 @@ internal unsafe partial class Module1
             }
             // The ID bracket is closed whenever verification succeeded, including when nothing was
             // found.
-            UpdateLabelIDDone(param0);
+            UpdateLabelIDDone(self);
         }
         return num;
     }
-    internal static unsafe void NoOpMslId(CadMSLInterface* param0, UniqueId* id)
+    internal static unsafe void NoOpMslId(CadMSLInterface* self, UniqueId* id)
     {
     }
-    internal static unsafe void NoOpMslObject(CadMSLInterface* param0, MultipleServiceLineObj* obj)
+    internal static unsafe void NoOpMslObject(CadMSLInterface* self, MultipleServiceLineObj* obj)
     {
     }
-    internal static unsafe int ReturnZeroMsl(CadMSLInterface* param0, UniqueId* id, MapReal* elev, MapReal* angle)
+    internal static unsafe int ReturnZeroMsl(CadMSLInterface* self, UniqueId* id, MapReal* elev, MapReal* angle)
     {
         return 0;
     }
-    internal static unsafe void ClearNativeListEight(NativeListEight* param0)
+    internal static unsafe void ClearNativeListEight(NativeListEight* self)
     {
-        DestroyNativeListEight(param0, 0);
+        DestroyNativeListEight(self, 0);
     }
-    internal static unsafe void ClearNativeListNine(NativeListNine* param0)
+    internal static unsafe void ClearNativeListNine(NativeListNine* self)
     {
-        DestroyNativeListNine(param0, 0);
+        DestroyNativeListNine(self, 0);
     }
-    internal static unsafe void ReleaseTimerRecord(TimerRecord* param0)
+    internal static unsafe void ReleaseTimerRecord(TimerRecord* self)
     {
-        DestroyTimerRecord(param0);
+        DestroyTimerRecord(self);
     }
-    internal static unsafe void ClearNativeListTen(NativeListTen* param0)
+    internal static unsafe void ClearNativeListTen(NativeListTen* self)
     {
-        DestroyNativeListTen(param0, 0);
+        DestroyNativeListTen(self, 0);
     }
 
-    internal static unsafe UniqueId* GetIdAt(UniqueIdArray* param0, int which)
+    internal static unsafe UniqueId* GetIdAt(UniqueIdArray* self, int which)
     {
-        return GetIdSlot(param0, which);
+        return GetIdSlot(self, which);
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool ObjectIdEquals(AcDbObjectId* param0, AcDbObjectId* param1)
+    internal static unsafe bool ObjectIdEquals(AcDbObjectId* self, AcDbObjectId* other)
     {
         // Ids compare equal only when their 64-bit words are identical.
-        return *(long*)param0 == *(long*)param1;
+        return *(long*)self == *(long*)other;
     }
-    internal static unsafe void ClearChannelState(ChannelState* param0)
+    internal static unsafe void ClearChannelState(ChannelState* self)
     {
-        DestroyPickobjs(param0);
+        DestroyPickobjs(self);
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealEqualToValue(MapReal* param0, double other)
+    internal static unsafe bool IsRealEqualToValue(MapReal* self, double other)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         // This is the same band test as IsRealEqual, taking a raw double as the second operand.
         return value == other || (value > other - 0.000000001 && value < other + 0.000000001);
     }
@@ -799,11 +799,11 @@ internal unsafe partial class Module1
     /// Null is ignored, so freeing an unset pointer is harmless. Memory passed here should come
     /// from AllocHeap, since both use acHeapAlloc and acHeapFree with a null heap.
     /// </summary>
-    internal static unsafe void FreeHeap(void* param0)
+    internal static unsafe void FreeHeap(void* p)
     {
-        if (param0 != null)
+        if (p != null)
         {
-            acHeapFree(null, param0);
+            acHeapFree(null, p);
         }
     }
     internal static unsafe void* AllocHeap(ulong size)
@@ -811,183 +811,183 @@ internal unsafe partial class Module1
         return acHeapAlloc(null, size);
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsNullObjectId(AcDbObjectId* param0)
+    internal static unsafe bool IsNullObjectId(AcDbObjectId* self)
     {
-        return *(long*)param0 == 0L;
+        return *(long*)self == 0L;
     }
-    internal static unsafe void ClearUniqueIdArray(UniqueIdArray* param0)
+    internal static unsafe void ClearUniqueIdArray(UniqueIdArray* self)
     {
-        ResetUniqueIdVector(param0);
+        ResetUniqueIdVector(self);
     }
-    internal static unsafe void ClearNativeListTwentyTwo(NativeListTwentyTwo* param0)
+    internal static unsafe void ClearNativeListTwentyTwo(NativeListTwentyTwo* self)
     {
-        DestroyNativeListTwentyTwo(param0, 0);
+        DestroyNativeListTwentyTwo(self, 0);
     }
-    internal static unsafe AnnotMod* GetAnnotModAt(RoutePlan* param0, int param1)
+    internal static unsafe AnnotMod* GetAnnotModAt(RoutePlan* self, int which)
     {
-        return GetAnnotModSlot(param0, param1);
+        return GetAnnotModSlot(self, which);
     }
-    internal static unsafe AcDbObjectId* GetObjectIdAt(SessionRecord* param0, int param1)
+    internal static unsafe AcDbObjectId* GetObjectIdAt(SessionRecord* self, int which)
     {
-        return GetSessionObjectId(param0, param1);
+        return GetSessionObjectId(self, which);
     }
-    internal static unsafe void ClearSessionRecord(SessionRecord* param0)
+    internal static unsafe void ClearSessionRecord(SessionRecord* self)
     {
-        DestroySessionRecord(param0);
+        DestroySessionRecord(self);
     }
-    internal static unsafe void ClearNativeListEleven(NativeListEleven* param0)
+    internal static unsafe void ClearNativeListEleven(NativeListEleven* self)
     {
-        DestroyNativeListEleven(param0, 0);
+        DestroyNativeListEleven(self, 0);
     }
-    internal static unsafe void ClearNativeListTwelve(NativeListTwelve* param0)
+    internal static unsafe void ClearNativeListTwelve(NativeListTwelve* self)
     {
-        DestroyNativeListTwelve(param0, 0);
+        DestroyNativeListTwelve(self, 0);
     }
     /// <summary>
     /// Appends what only when FindEntity, searching from index 0 up to checkupto, returns a
     /// negative index. Returns 1 if it appended and 0 if the entity was already present.
     /// </summary>
-    internal static unsafe int TryRemoveEntity(EntityArray* param0, AcDbEntity* what, int checkupto)
+    internal static unsafe int TryRemoveEntity(EntityArray* self, AcDbEntity* what, int checkupto)
     {
         int result = 0;
-        if (FindEntity(param0, what, 0, checkupto) < 0)
+        if (FindEntity(self, what, 0, checkupto) < 0)
         {
-            AppendEntity(param0, what, -1);
+            AppendEntity(self, what, -1);
             result = 1;
         }
         return result;
     }
-    internal static unsafe AcDbEntity* GetEntityAt(EntityArray* param0, int which)
+    internal static unsafe AcDbEntity* GetEntityAt(EntityArray* self, int which)
     {
-        return GetEntitySlot(param0, which, 0);
+        return GetEntitySlot(self, which, 0);
     }
-    internal static unsafe void ClearNativeListThirteen(NativeListThirteen* param0)
+    internal static unsafe void ClearNativeListThirteen(NativeListThirteen* self)
     {
-        DestroyNativeListThirteen(param0, 0);
+        DestroyNativeListThirteen(self, 0);
     }
-    internal static unsafe void ClearNativeListFourteen(NativeListFourteen* param0)
+    internal static unsafe void ClearNativeListFourteen(NativeListFourteen* self)
     {
-        DestroyNativeListFourteen(param0, 0);
+        DestroyNativeListFourteen(self, 0);
     }
-    internal static unsafe void ClearNativeListFifteen(NativeListFifteen* param0)
+    internal static unsafe void ClearNativeListFifteen(NativeListFifteen* self)
     {
-        DestroyNativeListFifteen(param0, 0);
+        DestroyNativeListFifteen(self, 0);
     }
-    internal static unsafe void ClearNativeListSixteen(NativeListSixteen* param0)
+    internal static unsafe void ClearNativeListSixteen(NativeListSixteen* self)
     {
-        DestroyNativeListSixteen(param0, 0);
+        DestroyNativeListSixteen(self, 0);
     }
     /// <summary>
     /// Same find-then-append rule as TryRemoveEntity. It returns 1 only when the entry was absent
     /// and has been appended.
     /// </summary>
-    internal static unsafe int TryRemoveLayoutInfo(LayoutInfoArray* param0, DisplayableInformationByLayout* what, int checkupto)
+    internal static unsafe int TryRemoveLayoutInfo(LayoutInfoArray* self, DisplayableInformationByLayout* what, int checkupto)
     {
         int num = 0;
-        if (FindLayoutInfo(param0, what, 0, checkupto) < 0)
+        if (FindLayoutInfo(self, what, 0, checkupto) < 0)
         {
-            AppendLayoutInfo(param0, what, -1);
+            AppendLayoutInfo(self, what, -1);
             num = 1;
         }
         return num;
     }
-    internal static unsafe void ClearNativeListSeventeen(NativeListSeventeen* param0)
+    internal static unsafe void ClearNativeListSeventeen(NativeListSeventeen* self)
     {
-        DestroyNativeListSeventeen(param0, 0);
+        DestroyNativeListSeventeen(self, 0);
     }
-    internal static unsafe void ClearNativeListEighteen(NativeListEighteen* param0)
+    internal static unsafe void ClearNativeListEighteen(NativeListEighteen* self)
     {
-        DestroyNativeListEighteen(param0, 0);
+        DestroyNativeListEighteen(self, 0);
     }
-    internal static unsafe Rect3D* GetRectAt(RectArray* param0, int which)
+    internal static unsafe Rect3D* GetRectAt(RectArray* self, int which)
     {
-        return GetRectSlot(param0, which);
+        return GetRectSlot(self, which);
     }
-    internal static unsafe void ClearRectArray(RectArray* param0)
+    internal static unsafe void ClearRectArray(RectArray* self)
     {
-        DestroyRectArray(param0);
+        DestroyRectArray(self);
     }
-    internal static unsafe void ClearNativeListNineteen(NativeListNineteen* param0)
+    internal static unsafe void ClearNativeListNineteen(NativeListNineteen* self)
     {
-        DestroyNativeListNineteen(param0, 0);
+        DestroyNativeListNineteen(self, 0);
     }
-    internal static unsafe ItemStruct* GetItemAt(ItemArray* param0, int which)
+    internal static unsafe ItemStruct* GetItemAt(ItemArray* self, int which)
     {
-        return GetItemSlot(param0, which, 0);
+        return GetItemSlot(self, which, 0);
     }
-    internal static unsafe void ClearNativeListTwenty(NativeListTwenty* param0)
+    internal static unsafe void ClearNativeListTwenty(NativeListTwenty* self)
     {
-        DestroyNativeListTwenty(param0);
+        DestroyNativeListTwenty(self);
     }
     /// <summary>
     /// The array is read as a pointer to its first element, and index is added without any bounds
     /// check.
     /// </summary>
-    internal static unsafe AcDbObjectId* GetObjectIdSlot(ObjectIdArray* param0, int index)
+    internal static unsafe AcDbObjectId* GetObjectIdSlot(ObjectIdArray* self, int index)
     {
-        return *(AcDbObjectId**)param0 + index;
+        return *(AcDbObjectId**)self + index;
     }
-    internal static unsafe AcDbObjectId* GetObjectIdAtIndex(ObjectIdArray* param0, int index)
+    internal static unsafe AcDbObjectId* GetObjectIdAtIndex(ObjectIdArray* self, int index)
     {
-        return *(AcDbObjectId**)param0 + index;
+        return *(AcDbObjectId**)self + index;
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool ContainsObjectId(ObjectIdArray* param0, AcDbObjectId* value, int start)
+    internal static unsafe bool ContainsObjectId(ObjectIdArray* self, AcDbObjectId* value, int start)
     {
         // The search starts at start, so matches before that index are not seen. A result of -1
         // means not found.
-        return IndexOf(param0, value, start) != -1;
+        return IndexOf(self, value, start) != -1;
     }
-    internal static unsafe void ClearHostRecordEleven(HostRecordEleven* param0)
+    internal static unsafe void ClearHostRecordEleven(HostRecordEleven* self)
     {
-        DestroyHostRecordEleven(param0, 0);
+        DestroyHostRecordEleven(self, 0);
     }
     /// <summary>
     /// The first field of the record is read as the base of a pointer array, and index is not
     /// checked.
     /// </summary>
-    internal static unsafe void** GetPointerSlot(HostRecordEleven* param0, int index)
+    internal static unsafe void** GetPointerSlot(HostRecordEleven* self, int index)
     {
-        return *(void***)param0 + index;
+        return *(void***)self + index;
     }
-    internal static unsafe void ClearHostRecordSix(HostRecordSix* param0)
+    internal static unsafe void ClearHostRecordSix(HostRecordSix* self)
     {
-        DestroyHostRecordSix(param0, 0);
+        DestroyHostRecordSix(self, 0);
     }
-    internal static unsafe AcGePoint3d* GetPoint3dAt(HostRecordSix* param0, int index)
+    internal static unsafe AcGePoint3d* GetPoint3dAt(HostRecordSix* self, int index)
     {
-        return *(AcGePoint3d**)param0 + index;
+        return *(AcGePoint3d**)self + index;
     }
-    internal static unsafe void ClearHostRecordTen(HostRecordTen* param0)
+    internal static unsafe void ClearHostRecordTen(HostRecordTen* self)
     {
-        DestroyHostRecordTen(param0, 0);
+        DestroyHostRecordTen(self, 0);
     }
-    internal static unsafe void ClearHostRecordThree(HostRecordThree* param0)
+    internal static unsafe void ClearHostRecordThree(HostRecordThree* self)
     {
-        DestroyHostRecordThree(param0, 0);
+        DestroyHostRecordThree(self, 0);
     }
     /// <summary>
     /// Self-assignment is skipped so the copy never reads from a record it is overwriting.
     /// </summary>
-    internal static unsafe HostRecordThree* AssignHostRecordThree(HostRecordThree* param0, HostRecordThree* param1)
+    internal static unsafe HostRecordThree* AssignHostRecordThree(HostRecordThree* self, HostRecordThree* source)
     {
-        if (param0 != param1)
+        if (self != source)
         {
-            CopyHostRecordThree(param0, param1);
+            CopyHostRecordThree(self, source);
         }
-        return param0;
+        return self;
     }
-    internal static unsafe AcDbDatabase** GetDatabaseSlot(HostRecordThree* param0, int index)
+    internal static unsafe AcDbDatabase** GetDatabaseSlot(HostRecordThree* self, int index)
     {
-        return *(AcDbDatabase***)param0 + index;
+        return *(AcDbDatabase***)self + index;
     }
-    internal static unsafe void ClearHostRecordFive(HostRecordFive* param0)
+    internal static unsafe void ClearHostRecordFive(HostRecordFive* self)
     {
-        DestroyHostRecordFive(param0, 0);
+        DestroyHostRecordFive(self, 0);
     }
-    internal static unsafe AcGePoint2d* GetPoint2dAt(HostRecordFive* param0, int index)
+    internal static unsafe AcGePoint2d* GetPoint2dAt(HostRecordFive* self, int index)
     {
-        return *(AcGePoint2d**)param0 + index;
+        return *(AcGePoint2d**)self + index;
     }
     /// <summary>
     /// The 80 is the buffer length passed to acedGetInput and must not exceed the capacity of
@@ -1001,19 +1001,19 @@ internal unsafe partial class Module1
     /// A zero first field means nothing is open, so Close is skipped. This makes releasing twice on
     /// a zeroed value harmless.
     /// </summary>
-    internal static unsafe void ReleaseLayerRecord(NativeValueFour* param0)
+    internal static unsafe void ReleaseLayerRecord(NativeValueFour* self)
     {
-        if (*(long*)param0 != 0L)
+        if (*(long*)self != 0L)
         {
-            CloseNativeValueFour(param0);
+            CloseNativeValueFour(self);
         }
     }
     /// <summary>
     /// Returns the raw first field, which is null when the value has not been opened.
     /// </summary>
-    internal static unsafe AcDbLayerTableRecord* GetLayerRecord(NativeValueFour* param0)
+    internal static unsafe AcDbLayerTableRecord* GetLayerRecord(NativeValueFour* self)
     {
-        return *(AcDbLayerTableRecord**)param0;
+        return *(AcDbLayerTableRecord**)self;
     }
     internal static unsafe void SwapEntities(AcDbEntity** Swap1, AcDbEntity** Swap2)
     {
@@ -1021,58 +1021,58 @@ internal unsafe partial class Module1
         *Swap1 = *Swap2;
         *Swap2 = temp;
     }
-    internal static unsafe void ReleaseViewportTable(NativeValueEight* param0)
+    internal static unsafe void ReleaseViewportTable(NativeValueEight* self)
     {
-        if (*(long*)param0 != 0L)
+        if (*(long*)self != 0L)
         {
-            CloseNativeValueEight(param0);
+            CloseNativeValueEight(self);
         }
     }
-    internal static unsafe AcDbViewportTable* GetViewportTable(NativeValueEight* param0)
+    internal static unsafe AcDbViewportTable* GetViewportTable(NativeValueEight* self)
     {
-        return *(AcDbViewportTable**)param0;
+        return *(AcDbViewportTable**)self;
     }
-    internal static unsafe void ReleaseTextStyleRecord(NativeValueSeven* param0)
+    internal static unsafe void ReleaseTextStyleRecord(NativeValueSeven* self)
     {
-        if (*(long*)param0 != 0L)
+        if (*(long*)self != 0L)
         {
-            CloseNativeValueSeven(param0);
+            CloseNativeValueSeven(self);
         }
     }
-    internal static unsafe AcDbTextStyleTableRecord* GetTextStyleRecord(NativeValueSeven* param0)
+    internal static unsafe AcDbTextStyleTableRecord* GetTextStyleRecord(NativeValueSeven* self)
     {
-        return *(AcDbTextStyleTableRecord**)param0;
+        return *(AcDbTextStyleTableRecord**)self;
     }
-    internal static unsafe void ReleaseLayout(NativeValueFive* param0)
+    internal static unsafe void ReleaseLayout(NativeValueFive* self)
     {
-        if (*(long*)param0 != 0L)
+        if (*(long*)self != 0L)
         {
-            CloseNativeValueFive(param0);
+            CloseNativeValueFive(self);
         }
     }
-    internal static unsafe AcDbLayout* GetLayout(NativeValueFive* param0)
+    internal static unsafe AcDbLayout* GetLayout(NativeValueFive* self)
     {
-        return *(AcDbLayout**)param0;
+        return *(AcDbLayout**)self;
     }
-    internal static unsafe void ReleaseBlockTableRecord(NativeValueThree* param0)
+    internal static unsafe void ReleaseBlockTableRecord(NativeValueThree* self)
     {
-        if (*(long*)param0 != 0L)
+        if (*(long*)self != 0L)
         {
-            CloseNativeValueThree(param0);
+            CloseNativeValueThree(self);
         }
     }
-    internal static unsafe AcDbBlockTableRecord* GetBlockTableRecord(NativeValueThree* param0)
+    internal static unsafe AcDbBlockTableRecord* GetBlockTableRecord(NativeValueThree* self)
     {
-        return *(AcDbBlockTableRecord**)param0;
+        return *(AcDbBlockTableRecord**)self;
     }
     /// <summary>
     /// The 20 is the character capacity given for the handle text and must match the size of
     /// HandleBuffer.
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool TryGetHandleString(AcDbHandle* param0, NativeBuffers.HandleBuffer* buf)
+    internal static unsafe bool TryGetHandleString(AcDbHandle* self, NativeBuffers.HandleBuffer* buf)
     {
-        return GetIntoAsciiBuffer(param0, (char*)buf, 20uL);
+        return GetIntoAsciiBuffer(self, (char*)buf, 20uL);
     }
     /// <summary>
     /// The byte sizes are element counts times 8, the pointer size on a 64-bit process. For
@@ -1096,11 +1096,11 @@ internal unsafe partial class Module1
             }
         }
     }
-    internal static unsafe void ReleaseNativeValueSix(NativeValueSix* param0)
+    internal static unsafe void ReleaseNativeValueSix(NativeValueSix* self)
     {
-        if (*(long*)param0 != 0L)
+        if (*(long*)self != 0L)
         {
-            CloseNativeValueSix(param0);
+            CloseNativeValueSix(self);
         }
     }
     internal static unsafe void PrepareCopyPointers([MarshalAs(UnmanagedType.U1)] bool bSameBuffer, void** pDest, ulong nBufLen, void** pSource, ulong nCount)
@@ -1191,22 +1191,22 @@ internal unsafe partial class Module1
     {
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsNullHandle(AcDbHandle* param0)
+    internal static unsafe bool IsNullHandle(AcDbHandle* self)
     {
-        return *(long*)param0 == 0L;
+        return *(long*)self == 0L;
     }
     /// <summary>
     /// Stores the stub pointer itself as the id's single word.
     /// </summary>
-    internal static unsafe AcDbObjectId* SetObjectIdFromStub(AcDbObjectId* param0, AcDbStub* param1)
+    internal static unsafe AcDbObjectId* SetObjectIdFromStub(AcDbObjectId* self, AcDbStub* stub)
     {
-        *(AcDbStub**)param0 = param1;
-        return param0;
+        *(AcDbStub**)self = stub;
+        return self;
     }
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsRealNotEqual(MapReal* param0, MapReal* other)
+    internal static unsafe bool IsRealNotEqual(MapReal* self, MapReal* other)
     {
-        double value = *(double*)param0;
+        double value = *(double*)self;
         double otherValue = *(double*)other;
         // This is the exact complement of IsRealEqual. Values differing by 1e-9 or less, or
         // exactly equal, are not unequal.
@@ -1231,45 +1231,45 @@ internal unsafe partial class Module1
     /// <summary>
     /// A handle is one 64-bit word, and zero means a null handle in IsNullHandle.
     /// </summary>
-    internal static unsafe AcDbHandle* SetHandleValue(AcDbHandle* param0, ulong param1)
+    internal static unsafe AcDbHandle* SetHandleValue(AcDbHandle* self, ulong value)
     {
-        *(ulong*)param0 = param1;
-        return param0;
+        *(ulong*)self = value;
+        return self;
     }
-    internal static unsafe Acad.ErrorStatus OpenDatabaseDefault(AcDbDatabase* param0, char* fileName, SecurityParams* pSecParams)
+    internal static unsafe Acad.ErrorStatus OpenDatabaseDefault(AcDbDatabase* self, char* fileName, SecurityParams* pSecParams)
     {
-        return SaveDatabase(param0, fileName, true, AcDb.AcDbDwgVersion.kDHL_CURRENT, pSecParams);
+        return SaveDatabase(self, fileName, true, AcDb.AcDbDwgVersion.kDHL_CURRENT, pSecParams);
     }
-    internal static unsafe void ClearNativeListTwentyOne(NativeListTwentyOne* param0)
+    internal static unsafe void ClearNativeListTwentyOne(NativeListTwentyOne* self)
     {
-        DestroyNativeListTwentyOne(param0, 0);
+        DestroyNativeListTwentyOne(self, 0);
     }
 
-    internal static unsafe Acad.ErrorStatus GetDictionaryObject(AcDbDictionaryIterator* param0, AcDbObject** value, AcDb.OpenMode mode)
+    internal static unsafe Acad.ErrorStatus GetDictionaryObject(AcDbDictionaryIterator* self, AcDbObject** value, AcDb.OpenMode mode)
     {
-        return GetIteratorObject(param0, value, mode);
+        return GetIteratorObject(self, value, mode);
     }
-    internal static unsafe Acad.ErrorStatus OpenTextStyleRecord(AcDbTextStyleTableIterator* param0, AcDbTextStyleTableRecord** entry, AcDb.OpenMode openMode, [MarshalAs(UnmanagedType.U1)] bool openErasedRec)
+    internal static unsafe Acad.ErrorStatus OpenTextStyleRecord(AcDbTextStyleTableIterator* self, AcDbTextStyleTableRecord** entry, AcDb.OpenMode openMode, [MarshalAs(UnmanagedType.U1)] bool openErasedRec)
     {
-        return GetSymbolTableRecord((AcDbSymbolTableIterator*)param0, entry, openMode, openErasedRec);
+        return GetSymbolTableRecord((AcDbSymbolTableIterator*)self, entry, openMode, openErasedRec);
     }
-    internal static unsafe Acad.ErrorStatus OpenTextStyleTable(AcDbDatabase* param0, AcDbTextStyleTable** value, AcDb.OpenMode openMode)
+    internal static unsafe Acad.ErrorStatus OpenTextStyleTable(AcDbDatabase* self, AcDbTextStyleTable** value, AcDb.OpenMode openMode)
     {
-        return GetTextStyleTable(param0, value, openMode);
+        return GetTextStyleTable(self, value, openMode);
     }
-    internal static unsafe AcDbHandle* CopyHandle(AcDbHandle* param0, AcDbHandle* param1)
+    internal static unsafe AcDbHandle* CopyHandle(AcDbHandle* self, AcDbHandle* source)
     {
-        *(long*)param0 = *(long*)param1;
-        return param0;
+        *(long*)self = *(long*)source;
+        return self;
     }
-    internal static unsafe AcDbHandle* ClearHandle(AcDbHandle* param0)
+    internal static unsafe AcDbHandle* ClearHandle(AcDbHandle* self)
     {
-        *(long*)param0 = 0L;
-        return param0;
+        *(long*)self = 0L;
+        return self;
     }
-    internal static unsafe void ClearObjectIdArray(ObjectIdArray* param0)
+    internal static unsafe void ClearObjectIdArray(ObjectIdArray* self)
     {
-        DestroyObjectIdArray(param0, 0);
+        DestroyObjectIdArray(self, 0);
     }
     internal static unsafe void delete(void* pointer, void* place)
     {
