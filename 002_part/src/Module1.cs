@@ -351,7 +351,7 @@ internal unsafe partial class Module1
         double value = *(double*)self;
         long result;
         // The value 2147483647.0 is truncated without the nudge and so maps to int.MaxValue.
-        if (value == 2147483647.0)
+        if (value == int.MaxValue)
         {
             result = (long)value;
         }
@@ -402,7 +402,7 @@ internal unsafe partial class Module1
     {
         double value = *(double*)self;
         // The value 2147483647.0 skips the zero band and is negated directly.
-        if (value == 2147483647.0)
+        if (value == int.MaxValue)
         {
             *(double*)self = -value;
             return self;
