@@ -234,15 +234,15 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int GetDocVarsStatus(CadductService* service)
 	{
-		int num = 0;
+		int result = 0;
 		if (Module1.DocVars != null)
 		{
 			if (Module1.GetDataManagerStatus(Module1.DocVars) != 0)
 			{
-				num = 1;
+				result = 1;
 			}
 		}
-		return num;
+		return result;
 	}
 
 	internal unsafe static void ReleaseOwnedHandle(NativeValueTwo* handle)

@@ -484,12 +484,12 @@ internal unsafe partial class Module1
     /// </summary>
     internal static unsafe int IsBasicCapability(CadDesignInterface* self, int capability)
     {
-        int num = 0;
+        int result = 0;
         if (capability == 1 || capability == 2)
         {
-            num = 1;
+            result = 1;
         }
-        return num;
+        return result;
     }
     internal static unsafe void ClearCutRun(CutRunParams* self)
     {
@@ -664,12 +664,12 @@ internal unsafe partial class Module1
     /// </summary>
     internal static unsafe int PromptForIds(CadDesignInterface* self, UniqueIdArray* idList, char* pPromptText)
     {
-        int num = 0;
+        int result = 0;
         if (AFill != null)
         {
-            num = CADFillPickId(AFill, idList, pPromptText);
+            result = CADFillPickId(AFill, idList, pPromptText);
         }
-        return num;
+        return result;
     }
 
     /// <summary>
@@ -725,10 +725,10 @@ internal unsafe partial class Module1
     /// </summary>
     internal static unsafe int EraseDesignObject(CadDesignInterface* self, UniqueId* objectId)
     {
-        int num = 0;
+        int result = 0;
         if (UpdateLabelIDWithVerify(self, 1) == 0)
         {
-            num = 0;
+            result = 0;
         }
         else
         {
@@ -736,7 +736,7 @@ internal unsafe partial class Module1
             MapDesignObj* mapDesignObj = MapDesignObject(self, objectId, 1, 0);
             if (mapDesignObj != null)
             {
-                num = 1;
+                result = 1;
                 Erase((AcDbObject*)mapDesignObj, true, true);
                 Close((AcDbObject*)mapDesignObj);
             }
@@ -744,7 +744,7 @@ internal unsafe partial class Module1
             // found.
             UpdateLabelIDDone(self);
         }
-        return num;
+        return result;
     }
     internal static unsafe void NoOpMslId(CadMSLInterface* self, UniqueId* id)
     {
@@ -883,13 +883,13 @@ internal unsafe partial class Module1
     /// </summary>
     internal static unsafe int TryRemoveLayoutInfo(LayoutInfoArray* self, DisplayableInformationByLayout* what, int checkupto)
     {
-        int num = 0;
+        int result = 0;
         if (FindLayoutInfo(self, what, 0, checkupto) < 0)
         {
             AppendLayoutInfo(self, what, -1);
-            num = 1;
+            result = 1;
         }
-        return num;
+        return result;
     }
     internal static unsafe void ClearNativeListSeventeen(NativeListSeventeen* self)
     {
