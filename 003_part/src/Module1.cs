@@ -196,20 +196,14 @@ internal partial class Module1 {
         double value = *(double*)self;
         // A value equal to this exact constant is negated as is and skips the near-zero snap
         // below, so it turns into its negative rather than being touched by the tolerance test.
-        if (value == 2.147483647e+09) {
+        if (value == int.MaxValue) {
             *(double*)self = -value;
             return self;
         }
-        int nearZero;
         // Values strictly inside ±1e-9 are written back as exactly 0, so rounding noise never
         // comes out as a tiny opposite-signed number or as negative zero. For example, 5e-10
         // becomes 0, while 3.5 becomes -3.5.
         if (value > -1e-09 && value < 1e-09) {
-            nearZero = 1;
-        } else {
-            nearZero = 0;
-        }
-        if (nearZero != 0) {
             *(double*)self = 0d;
         } else {
             *(double*)self = -value;
@@ -577,13 +571,9 @@ internal partial class Module1 {
         int result = 0;
         ItemStruct* item = GetItemStruct(self, 1);
         if (item != null) {
-            int flag;
-            if (GetItemFirstFlag(item) == 0) {
-                flag = result;
-            } else {
-                flag = 1;
+            if (GetItemFirstFlag(item) != 0) {
+                result = 1;
             }
-            result = flag;
         }
         return result;
     }
@@ -594,13 +584,9 @@ internal partial class Module1 {
         int result = 0;
         ItemStruct* item = GetItemStruct(self, 1);
         if (item != null) {
-            int flag;
-            if (GetItemSecondFlag(item) == 0) {
-                flag = result;
-            } else {
-                flag = 1;
+            if (GetItemSecondFlag(item) != 0) {
+                result = 1;
             }
-            result = flag;
         }
         return result;
     }
@@ -611,13 +597,9 @@ internal partial class Module1 {
         int result = 0;
         ItemStruct* item = GetItemStruct(self, 1);
         if (item != null) {
-            int flag;
-            if (GetItemThirdFlag(item) == 0) {
-                flag = result;
-            } else {
-                flag = 1;
+            if (GetItemThirdFlag(item) != 0) {
+                result = 1;
             }
-            result = flag;
         }
         return result;
     }
@@ -648,13 +630,9 @@ internal partial class Module1 {
         }
         // Reached only when the item is missing or not straight, so result is 0 here.
         if (treatCouplerAsStraight != 0) {
-            int flag;
-            if (HasFirstItemFlag(self) == 0) {
-                flag = result;
-            } else {
-                flag = 1;
+            if (HasFirstItemFlag(self) != 0) {
+                result = 1;
             }
-            result = flag;
         }
         return result;
     }
