@@ -16,7 +16,7 @@ internal partial class Module1 {
         *(long*)self = 0L;
         return self;
     }
-    internal static unsafe void ResetFBlock(OpaqueRecord43* self) {
+    internal static unsafe void ResetOpaqueRecord43(OpaqueRecord43* self) {
         FreeOpaqueRecord43(self, 0);
     }
     /// <summary>
@@ -210,13 +210,13 @@ internal partial class Module1 {
         }
         return self;
     }
-    internal static unsafe void ResetValueSlotA(OpaqueRecord14* self) {
+    internal static unsafe void ResetOpaqueRecord14(OpaqueRecord14* self) {
         FreeOpaqueRecord14(self);
     }
-    internal static unsafe void ResetValueSlotB(OpaqueRecord15* self) {
+    internal static unsafe void ResetOpaqueRecord15(OpaqueRecord15* self) {
         FreeOpaqueRecord15(self);
     }
-    internal static unsafe void ResetValueSlotC(OpaqueRecord20* self) {
+    internal static unsafe void ResetOpaqueRecord20(OpaqueRecord20* self) {
         FreeOpaqueRecord20(self);
     }
     internal static unsafe int GetAnnotModTag(AnnotMod* self) {
@@ -228,7 +228,7 @@ internal partial class Module1 {
     internal static unsafe int GetAnnotationViewTypeTag(AnnotationViewType* self) {
         return 29110402;
     }
-    internal static unsafe void ResetValueSlotD(OpaqueRecord13* self) {
+    internal static unsafe void ResetOpaqueRecord13(OpaqueRecord13* self) {
         FreeOpaqueRecord13(self);
     }
     internal static unsafe int GetAnnotationTag(Annotation* self) {
@@ -307,7 +307,7 @@ internal partial class Module1 {
         AssertReadEnabled((AcDbObject*)self);
         return ObjectDxfOutFields((AcDbObject*)self, pfiler);
     }
-    internal static unsafe void ResetSlotR(OpaqueRecord46* self) {
+    internal static unsafe void ResetOpaqueRecord46(OpaqueRecord46* self) {
         FreeOpaqueRecord46(self, 0);
     }
     /// <summary>
@@ -329,19 +329,19 @@ internal partial class Module1 {
     internal static unsafe bool IsDrawableRangeValid(AcGiDrawable* self, ulong subentId, ulong mouseFlags, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool reset) {
         return false;
     }
-    internal static unsafe void ResetSlotT(OpaqueRecord41* self) {
+    internal static unsafe void ResetOpaqueRecord41(OpaqueRecord41* self) {
         FreeOpaqueRecord41(self, 0);
     }
-    internal static unsafe void ResetSlotS(OpaqueRecord35* self) {
+    internal static unsafe void ResetOpaqueRecord35(OpaqueRecord35* self) {
         FreeOpaqueRecord35(self, 0);
     }
-    internal static unsafe void ResetSlotQ(OpaqueRecord31* self) {
+    internal static unsafe void ResetOpaqueRecord31(OpaqueRecord31* self) {
         FreeOpaqueRecord31(self, 0);
     }
-    internal static unsafe void ResetSlotP(OpaqueRecord37* self) {
+    internal static unsafe void ResetOpaqueRecord37(OpaqueRecord37* self) {
         FreeOpaqueRecord37(self, 0);
     }
-    internal static unsafe void ResetSlotU(OpaqueRecord47* self) {
+    internal static unsafe void ResetOpaqueRecord47(OpaqueRecord47* self) {
         FreeOpaqueRecord47(self, 0);
     }
     internal static unsafe int GetMapsXtraInfoTag(MapsXtraInfo* self) {
@@ -372,7 +372,7 @@ internal partial class Module1 {
         DrawVictaulicLugSide(self, pW, 1);
         return 0;
     }
-    internal static unsafe void ResetSlotCi(OpaqueRecord28* self) {
+    internal static unsafe void ResetOpaqueRecord28(OpaqueRecord28* self) {
         FreeOpaqueRecord28(self, 0);
     }
     internal static unsafe int GetConnDetailFrontStatus(ConnDetail* self, AcGiCommonDraw* pW, DuctEndInfo* info) {
@@ -636,34 +636,34 @@ internal partial class Module1 {
         }
         return result;
     }
-    internal static unsafe void ResetEhBlock(OpaqueRecord38* self) {
+    internal static unsafe void ResetOpaqueRecord38(OpaqueRecord38* self) {
         FreeOpaqueRecord38(self, 0);
     }
-    internal static unsafe void ResetEbBlock(OpaqueRecord50* self) {
+    internal static unsafe void ResetOpaqueRecord50(OpaqueRecord50* self) {
         FreeOpaqueRecord50(self, 0);
     }
-    internal static unsafe void ResetEkBlock(OpaqueRecord27* self) {
+    internal static unsafe void ResetOpaqueRecord27(OpaqueRecord27* self) {
         FreeOpaqueRecord27(self, 0);
     }
-    internal static unsafe void ResetClBlock(OpaqueRecord32* self) {
+    internal static unsafe void ResetOpaqueRecord32(OpaqueRecord32* self) {
         FreeOpaqueRecord32(self, 0);
     }
-    internal static unsafe void ResetElBlock(OpaqueRecord33* self) {
+    internal static unsafe void ResetOpaqueRecord33(OpaqueRecord33* self) {
         FreeOpaqueRecord33(self, 0);
     }
-    internal static unsafe void ResetErBlock(OpaqueRecord34* self) {
+    internal static unsafe void ResetOpaqueRecord34(OpaqueRecord34* self) {
         FreeOpaqueRecord34(self, 0);
     }
-    internal static unsafe void ResetEtBlock(OpaqueRecord19* self) {
+    internal static unsafe void ResetOpaqueRecord19(OpaqueRecord19* self) {
         FreeOpaqueRecord19(self);
     }
-    internal static unsafe void ResetEeBlock(OpaqueRecord22* self) {
+    internal static unsafe void ResetOpaqueRecord22(OpaqueRecord22* self) {
         FreeOpaqueRecord22(self);
     }
-    internal static unsafe void ResetDxBlock(SlotDx* self) {
+    internal static unsafe void ResetSlotDx(SlotDx* self) {
         FreeSlotDx(self, 0);
     }
-    internal static unsafe void ResetEzBlock(HeaderBlock24* self) {
+    internal static unsafe void ResetHeaderBlock24(HeaderBlock24* self) {
         FreeHeaderBlock24(self);
     }
     internal static unsafe MapsContainer* IdentityMapsContainer(MapsContainer* self) {
@@ -734,16 +734,16 @@ internal partial class Module1 {
     internal static unsafe Acad.ErrorStatus FindViewportRecord(AcDbViewportTable* self, char* entryName, AcDbObjectId* recordId, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool getErasedRecord) {
         return SymbolTableGetAt((AcDbSymbolTable*)self, entryName, recordId, getErasedRecord);
     }
-    internal static unsafe void ResetDaBlock(DataBlock24* self) {
+    internal static unsafe void ResetDataBlock24(DataBlock24* self) {
         FreeDataBlock24(self);
     }
-    internal static unsafe void ResetCuBlock(OpaqueRecord18* self) {
+    internal static unsafe void ResetOpaqueRecord18(OpaqueRecord18* self) {
         FreeOpaqueRecord18(self);
     }
     internal static unsafe void ResetIdListBlock(IdListBlock* self) {
         FreeIdListBlock(self, 0);
     }
-    internal static unsafe void ResetEfBlock(OpaqueRecord26* self) {
+    internal static unsafe void ResetOpaqueRecord26(OpaqueRecord26* self) {
         FreeOpaqueRecord26(self, 0);
     }
     internal static unsafe int GetMapsCadInfoTag(MapsCadInfo* self) {
@@ -855,10 +855,10 @@ internal partial class Module1 {
         }
         return result;
     }
-    internal static unsafe void ResetFuBlock(OpaqueRecord39* self) {
+    internal static unsafe void ResetOpaqueRecord39(OpaqueRecord39* self) {
         FreeOpaqueRecord39(self, 0);
     }
-    internal static unsafe void ResetFwBlock(OpaqueRecord16* self) {
+    internal static unsafe void ResetOpaqueRecord16(OpaqueRecord16* self) {
         FreeOpaqueRecord16(self);
     }
     internal static unsafe MapDesignObj* IdentityMapDesignObj(MapDesignObj* self) {
