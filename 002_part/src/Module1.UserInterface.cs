@@ -136,7 +136,7 @@ internal partial class Module1
 		return *(AcDbStub**)objectId;
 	}
 
-	internal unsafe static bool ObjectIdsEqual(AcDbObjectId* left, AcDbObjectId* right)
+	internal unsafe static bool ObjectIdsDiffer(AcDbObjectId* left, AcDbObjectId* right)
 	{
 		// Returns true when the two ids differ, not when they match: the 8-byte values are
 		// compared and the result is set on inequality. Callers must not read a true result as

@@ -847,7 +847,7 @@ internal unsafe partial class Module1
     /// Appends what only when FindEntity, searching from index 0 up to checkupto, returns a
     /// negative index. Returns 1 if it appended and 0 if the entity was already present.
     /// </summary>
-    internal static unsafe int TryRemoveEntity(EntityArray* self, AcDbEntity* what, int checkupto)
+    internal static unsafe int AppendEntityIfAbsent(EntityArray* self, AcDbEntity* what, int checkupto)
     {
         int result = 0;
         if (FindEntity(self, what, 0, checkupto) < 0)
@@ -878,10 +878,10 @@ internal unsafe partial class Module1
         DestroyNativeListSixteen(self, 0);
     }
     /// <summary>
-    /// Same find-then-append rule as TryRemoveEntity. It returns 1 only when the entry was absent
+    /// Same find-then-append rule as AppendEntityIfAbsent. It returns 1 only when the entry was absent
     /// and has been appended.
     /// </summary>
-    internal static unsafe int TryRemoveLayoutInfo(LayoutInfoArray* self, DisplayableInformationByLayout* what, int checkupto)
+    internal static unsafe int AppendLayoutInfoIfAbsent(LayoutInfoArray* self, DisplayableInformationByLayout* what, int checkupto)
     {
         int result = 0;
         if (FindLayoutInfo(self, what, 0, checkupto) < 0)
@@ -1236,7 +1236,7 @@ internal unsafe partial class Module1
         *(ulong*)self = value;
         return self;
     }
-    internal static unsafe Acad.ErrorStatus OpenDatabaseDefault(AcDbDatabase* self, char* fileName, SecurityParams* pSecParams)
+    internal static unsafe Acad.ErrorStatus SaveDatabaseAs(AcDbDatabase* self, char* fileName, SecurityParams* pSecParams)
     {
         return SaveDatabase(self, fileName, true, AcDb.AcDbDwgVersion.kDHL_CURRENT, pSecParams);
     }

@@ -209,19 +209,19 @@ public unsafe class DesignTests : IDisposable
     }
 
     [Fact]
-    public void TryRemoveAppendsOnlyWhenAbsent()
+    public void AppendsOnlyWhenAbsent()
     {
         EntityArray ents = default(EntityArray);
         AcDbEntity e1, e2;
-        Assert.Equal(1, Module1.TryRemoveEntity(&ents, &e1, 0));
-        Assert.Equal(0, Module1.TryRemoveEntity(&ents, &e1, 1));
-        Assert.Equal(1, Module1.TryRemoveEntity(&ents, &e2, 1));
+        Assert.Equal(1, Module1.AppendEntityIfAbsent(&ents, &e1, 0));
+        Assert.Equal(0, Module1.AppendEntityIfAbsent(&ents, &e1, 1));
+        Assert.Equal(1, Module1.AppendEntityIfAbsent(&ents, &e2, 1));
         Assert.True(Module1.GetEntityAt(&ents, 1) == &e2);
         Module1.ClearEntities(&ents);
         LayoutInfoArray infos = default(LayoutInfoArray);
         DisplayableInformationByLayout info;
-        Assert.Equal(1, Module1.TryRemoveLayoutInfo(&infos, &info, 0));
-        Assert.Equal(0, Module1.TryRemoveLayoutInfo(&infos, &info, 1));
+        Assert.Equal(1, Module1.AppendLayoutInfoIfAbsent(&infos, &info, 0));
+        Assert.Equal(0, Module1.AppendLayoutInfoIfAbsent(&infos, &info, 1));
         Module1.delete(infos.Data);
     }
 }

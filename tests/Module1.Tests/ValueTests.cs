@@ -86,8 +86,8 @@ public unsafe class ValueTests
         AcDbObjectId a = new AcDbObjectId { Word = 42 }, b = new AcDbObjectId { Word = 42 }, c = new AcDbObjectId { Word = 7 };
         Assert.True(Module1.ObjectIdEquals(&a, &b));
         Assert.False(Module1.ObjectIdEquals(&a, &c));
-        Assert.False(Module1.ObjectIdsEqual(&a, &b));
-        Assert.True(Module1.ObjectIdsEqual(&a, &c));
+        Assert.False(Module1.ObjectIdsDiffer(&a, &b));
+        Assert.True(Module1.ObjectIdsDiffer(&a, &c));
         Assert.Equal(42, Module1.CopyObjectId(&c, &a)->Word);
         Assert.True(Module1.IsNullObjectId(Module1.ClearObjectId(&c)));
         Assert.Equal(0, Module1.ZeroObjectId(&a)->Word);
