@@ -3,7 +3,6 @@ using System.Runtime.CompilerServices;
 using Microsoft.VisualC;
 using d;
 using c;
-using _Acad;
 using System.Security;
 
 internal partial class Module1
@@ -20,16 +19,14 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int CopyBytesChecked(void* _Destination, ulong _DestinationSize, void* _Source, ulong _SourceSize)
 	{
-		bool flag = _SourceSize == 0UL;
 		int result;
-		if (flag)
+		if (_SourceSize == 0UL)
 		{
 			result = 0;
 		}
 		else
 		{
-			bool flag2 = _Destination == null;
-			if (flag2)
+			if (_Destination == null)
 			{
 				*Module1._errno() = 22;
 				Module1._invalid_parameter_noinfo();
@@ -37,8 +34,7 @@ internal partial class Module1
 			}
 			else
 			{
-				bool flag3 = _Source == null;
-				if (flag3)
+				if (_Source == null)
 				{
 					*Module1._errno() = 22;
 					Module1._invalid_parameter_noinfo();
@@ -48,8 +44,7 @@ internal partial class Module1
 				{
 					// Both sizes are in bytes. A destination of 16 bytes with a 24-byte source is
 					// refused, and nothing is written.
-					bool flag4 = _DestinationSize < _SourceSize;
-					if (flag4)
+					if (_DestinationSize < _SourceSize)
 					{
 						*Module1._errno() = 34;
 						Module1._invalid_parameter_noinfo();
@@ -74,19 +69,17 @@ internal partial class Module1
 	internal unsafe static void MoveObjectIds(AcDbObjectId* pDest, ulong nBufLen, AcDbObjectId* pSource, ulong nCount, bool bSameBuffer)
 	{
 		Module1.PrepareObjectIdMove(bSameBuffer, pDest, nBufLen, pSource, nCount);
-		bool flag = nCount > 0UL;
-		if (flag)
+		if (nCount > 0UL)
 		{
-			bool flag2 = bSameBuffer;
 			// When source and destination share one buffer, the overlap-tolerant checked copy is
 			// used. The return code of that copy is ignored here.
-			if (flag2)
+			if (bSameBuffer)
 			{
-				Module1.CopyBytesChecked((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.CopyBytesChecked((void*)pDest, nBufLen * 8UL, (void*)pSource, nCount * 8UL);
 			}
 			else
 			{
-				Module1.iaw((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.memcpy_s((void*)pDest, nBufLen * 8UL, (void*)pSource, nCount * 8UL);
 			}
 		}
 	}
@@ -96,9 +89,9 @@ internal partial class Module1
 		return Module1.kme((AcDbSymbolTable*)blockTable, recordId, (AcDbSymbolTableRecord*)pRecord);
 	}
 
-	internal unsafe static MapText* GetMapTextAt(bq* texts, int which)
+	internal unsafe static MapText* GetMapTextAt(MapTextArray* texts, int which)
 	{
-		return Module1.ibe(texts, which);
+		return Module1.GetMapTextSlot(texts, which);
 	}
 
 	/// <summary>
@@ -119,7 +112,7 @@ internal partial class Module1
 
 	internal unsafe static Acad.ErrorStatus LookUpViewportRecord(AcDbViewportTable* viewportTable, char* entryName, AcDbObjectId* recordId, bool getErasedRecord)
 	{
-		return Module1.kmf((AcDbSymbolTable*)viewportTable, entryName, recordId, getErasedRecord);
+		return Module1.SymbolTableGetAt((AcDbSymbolTable*)viewportTable, entryName, recordId, getErasedRecord);
 	}
 
 	internal unsafe static void ResetStateDefault(cl* state)
@@ -143,12 +136,12 @@ internal partial class Module1
 		return *(AcDbStub**)objectId;
 	}
 
-	internal unsafe static bool ObjectIdsEqual(AcDbObjectId* left, AcDbObjectId* right)
+	internal unsafe static bool ObjectIdsDiffer(AcDbObjectId* left, AcDbObjectId* right)
 	{
 		// Returns true when the two ids differ, not when they match: the 8-byte values are
 		// compared and the result is set on inequality. Callers must not read a true result as
 		// "equal".
-		return (*(long*)left != *(long*)right) ? 1 != 0 : 0 != 0;
+		return *(long*)left != *(long*)right;
 	}
 
 	internal unsafe static AcDbHardPointerId* ClearObjectId(AcDbHardPointerId* objectId)
@@ -178,29 +171,27 @@ internal partial class Module1
 	internal unsafe static Storable* CreateItemTextInfo()
 	{
 		// Allocates 560 bytes and constructs the text info in place. If the constructor throws,
-		// flag stays false and the finally block frees the raw block, so no memory leaks. A failed
+		// completed stays false and the finally block frees the raw block, so no memory leaks. A failed
 		// allocation returns null without constructing anything.
 		ItemTextInfo* ptr = (ItemTextInfo*)Module1.@new(560UL);
-		bool flag = false;
+		bool completed = false;
 		Storable* result;
 		try
 		{
-			bool flag2 = ptr != null;
-			if (flag2)
+			if (ptr != null)
 			{
-				result = (Storable*)Module1.imc(ptr);
-				flag = true;
+				result = (Storable*)Module1.ConstructItemTextInfo(ptr);
+				completed = true;
 			}
 			else
 			{
 				result = null;
-				flag = true;
+				completed = true;
 			}
 		}
 		finally
 		{
-			bool flag3 = !flag;
-			if (flag3)
+			if (!completed)
 			{
 				Module1.delete((void*)ptr, 560UL);
 			}
@@ -220,7 +211,7 @@ internal partial class Module1
 
 	internal unsafe static void ShutdownService(CadductService* service)
 	{
-		Module1.knz((AcRxService*)service);
+		Module1.DestroyRxService((AcRxService*)service);
 	}
 
 	internal unsafe static Filler* GetFiller(CadductService* service)
@@ -230,45 +221,35 @@ internal partial class Module1
 
 	internal unsafe static void SetDocVarsFlag(CadductService* service, int flag)
 	{
-		// Both the document variables and their entry from gxk must exist before the flag is
-		// written. gxk is called twice, once to test and once to use.
-		bool flag2 = Module1.DocVars != null && Module1.gxk(Module1.DocVars, 0L, 0, 0) != null;
-		if (flag2)
+		// Both the document variables and their entry from GetDocData must exist before the flag is
+		// written. GetDocData is called twice, once to test and once to use.
+		if (Module1.DocVars != null && Module1.GetDocData(Module1.DocVars, 0L, 0, 0) != null)
 		{
-			Module1.idj(Module1.gxk(Module1.DocVars, 0L, 0, 0), flag);
+			Module1.SetDocDataFlag(Module1.GetDocData(Module1.DocVars, 0L, 0, 0), flag);
 		}
 	}
 
 	/// <summary>
-	/// Returns 1 only when DocVars exists and gxl reports nonzero. Otherwise it returns 0.
+	/// Returns 1 only when DocVars exists and GetDataManagerStatus reports nonzero. Otherwise it returns 0.
 	/// </summary>
 	internal unsafe static int GetDocVarsStatus(CadductService* service)
 	{
-		int num = 0;
-		bool flag = Module1.DocVars != null;
-		if (flag)
+		int result = 0;
+		if (Module1.DocVars != null)
 		{
-			int num2;
-			bool flag2 = Module1.gxl(Module1.DocVars) == 0;
-			if (flag2)
+			if (Module1.GetDataManagerStatus(Module1.DocVars) != 0)
 			{
-				num2 = num;
+				result = 1;
 			}
-			else
-			{
-				num2 = 1;
-			}
-			num = num2;
 		}
-		return num;
+		return result;
 	}
 
 	internal unsafe static void ReleaseOwnedHandle(NativeValueTwo* handle)
 	{
-		bool flag = *(long*)handle != 0L;
-		if (flag)
+		if (*(long*)handle != 0L)
 		{
-			Module1.iem((NativeValueNine*)handle);
+			Module1.CloseNativeValueNine((NativeValueNine*)handle);
 		}
 	}
 
@@ -285,7 +266,7 @@ internal partial class Module1
 	{
 	}
 
-	internal unsafe static bool IsNestedEntitySelectable(CursorMonitor* monitor, bn* nestedEntity, int gsSelectionMark)
+	internal unsafe static bool IsNestedEntitySelectable(CursorMonitor* monitor, ObjectIdArray* nestedEntity, int gsSelectionMark)
 	{
 		return false;
 	}
@@ -294,12 +275,12 @@ internal partial class Module1
 	{
 	}
 
-	internal unsafe static bool ShouldSkipInputPoint(AcEdInputPointMonitor* monitor, bn* entity, long marker)
+	internal unsafe static bool ShouldSkipInputPoint(AcEdInputPointMonitor* monitor, ObjectIdArray* entity, long marker)
 	{
 		return false;
 	}
 
-	internal unsafe static Acad.ErrorStatus ProcessInputPoint(AcEdInputPointMonitor* monitor, bool* appendToTooltip, char** additionalTooltip, AcGiViewportDraw* drawContext, AcApDocument* document, bool pointComputed, int history, AcGePoint3d* lastPoint, AcGePoint3d* rawPoint, AcGePoint3d* grippedPoint, AcGePoint3d* cartesianSnappedPoint, AcGePoint3d* osnappedPoint, AcDb.OsnapMask osnapMask, HostRecordTwo* customOsnapModes, AcDb.OsnapMask osnapOverrides, HostRecordTwo* customOsnapOverrides, bn* apertureEntities, HostRecordOne* nestedApertureEntities, HostRecordNine* gsSelectionMarks, bn* keyPointEntities, HostRecordOne* nestedKeyPointEntities, HostRecordNine* keyPointGsSelectionMarks, HostRecordFour* alignmentPaths, AcGePoint3d* computedPoint, char* tooltipString)
+	internal unsafe static Acad.ErrorStatus ProcessInputPoint(AcEdInputPointMonitor* monitor, bool* appendToTooltip, char** additionalTooltip, AcGiViewportDraw* drawContext, AcApDocument* document, bool pointComputed, int history, AcGePoint3d* lastPoint, AcGePoint3d* rawPoint, AcGePoint3d* grippedPoint, AcGePoint3d* cartesianSnappedPoint, AcGePoint3d* osnappedPoint, AcDb.OsnapMask osnapMask, HostRecordTwo* customOsnapModes, AcDb.OsnapMask osnapOverrides, HostRecordTwo* customOsnapOverrides, ObjectIdArray* apertureEntities, HostRecordOne* nestedApertureEntities, HostRecordNine* gsSelectionMarks, ObjectIdArray* keyPointEntities, HostRecordOne* nestedKeyPointEntities, HostRecordNine* keyPointGsSelectionMarks, HostRecordFour* alignmentPaths, AcGePoint3d* computedPoint, char* tooltipString)
 	{
 		return Acad.ErrorStatus.eOk;
 	}
@@ -310,8 +291,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static void OpenRun()
 	{
-		bool flag = Module1.GotLicense() != 0;
-		if (flag)
+		if (Module1.GotLicense() != 0)
 		{
 			Module1.OpenRun(0L, 0L, -1);
 		}
@@ -333,15 +313,14 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// The object is always destroyed through kgn. Its 112-byte storage is freed only when bit 0 of
+	/// The object is always destroyed through DestroyFace3D. Its 112-byte storage is freed only when bit 0 of
 	/// flags is set. The original pointer is returned either way, so after a freeing call the
 	/// caller must not dereference it.
 	/// </summary>
 	internal unsafe static void* ReleaseFace3D(Face3D* face, uint flags)
 	{
-		Module1.kgn(face);
-		bool flag = (flags & 1u) != 0u;
-		if (flag)
+		Module1.DestroyFace3D(face);
+		if ((flags & 1u) != 0u)
 		{
 			Module1.delete((void*)face, 112UL);
 		}
@@ -364,19 +343,18 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static LineSection* GetFirstLineSection(DesignLineJig* jig)
 	{
-		LineNode* lineNode = Module1.iib(jig);
+		LineNode* lineNode = Module1.GetJigLineNode(jig);
 		LineSection* result = null;
-		bool flag = lineNode != null && Module1.kts(lineNode) > 0;
-		if (flag)
+		if (lineNode != null && Module1.GetLineSectionCount(lineNode) > 0)
 		{
-			result = Module1.ktr(lineNode, 0);
+			result = Module1.GetLineSection(lineNode, 0);
 		}
 		return result;
 	}
 
 	internal unsafe static void DisposeCircArc(AcGeCircArc3d* arc)
 	{
-		Module1.ktx((AcGeEntity3d*)arc);
+		Module1.DestroyGeEntity3d((AcGeEntity3d*)arc);
 	}
 
 	internal unsafe static void OnEditorClosed(EditorReactor* reactor)
@@ -388,12 +366,11 @@ internal partial class Module1
 	{
 	}
 
-	internal unsafe static void ReleaseLc(NativeValueThirteen* value)
+	internal unsafe static void ReleaseNativeValueThirteen(NativeValueThirteen* value)
 	{
-		bool flag = *(long*)value != 0L;
-		if (flag)
+		if (*(long*)value != 0L)
 		{
-			Module1.hyg((NativeValueFour*)value);
+			Module1.CloseNativeValueFour((NativeValueFour*)value);
 		}
 	}
 
@@ -483,8 +460,7 @@ internal partial class Module1
 	/// </summary>
 	internal static void PolyFill()
 	{
-		bool flag = Module1.GotLicense() != 0;
-		if (flag)
+		if (Module1.GotLicense() != 0)
 		{
 			Module1.PlyFill(0);
 		}
@@ -492,8 +468,7 @@ internal partial class Module1
 
 	internal static void ESTFill()
 	{
-		bool flag = Module1.GotLicense() != 0;
-		if (flag)
+		if (Module1.GotLicense() != 0)
 		{
 			Module1.PlyFill(1);
 		}
@@ -527,12 +502,10 @@ internal partial class Module1
 	internal unsafe static int GetTypeOfItem(MapsContainer* cont)
 	{
 		int result = 0;
-		bool flag = Module1.AFill != null && cont != null;
-		if (flag)
+		if (Module1.AFill != null && cont != null)
 		{
-			ItemStruct* item = Module1.jyg(cont, 1);
-			bool flag2 = item != null;
-			if (flag2)
+			ItemStruct* item = Module1.GetItemStruct(cont, 1);
+			if (item != null)
 			{
 				int value = Module1.ink(Module1.AFill, item);
 				result = Module1.inh(Module1.AFill, value);
@@ -554,10 +527,9 @@ internal partial class Module1
 	internal unsafe static FabricationJob* GetCurrentPMJob()
 	{
 		FabricationJob* result = null;
-		bool flag = Module1.DocVars != null && Module1.gxk(Module1.DocVars, 0L, 0, 0) != null;
-		if (flag)
+		if (Module1.DocVars != null && Module1.GetDocData(Module1.DocVars, 0L, 0, 0) != null)
 		{
-			result = Module1.idh(Module1.gxk(Module1.DocVars, 0L, 0, 0));
+			result = Module1.GetDocDataJob(Module1.GetDocData(Module1.DocVars, 0L, 0, 0));
 		}
 		return result;
 	}
@@ -567,8 +539,8 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int IsGfnParamsSet(GFNParams* parameters)
 	{
-		ulong num = (ulong)(*(long*)parameters);
-		return (num != 0UL && Module1.kza(num) != 0) ? 1 : 0;
+		ulong handle = (ulong)(*(long*)parameters);
+		return (handle != 0UL && Module1.kza(handle) != 0) ? 1 : 0;
 	}
 
 	internal unsafe static void ResetPositionDialog(PositionDlg* dialog)
@@ -663,11 +635,11 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int HandleFillStartCommand(FillStartDlg* dialog, CommandEvt* ev)
 	{
-		int num = Module1.kyd(ev);
+		int commandId = Module1.GetCommandId(ev);
 		int result;
-		if (num != 768)
+		if (commandId != 768)
 		{
-			if (num == 769)
+			if (commandId == 769)
 			{
 				Module1.CloseFillStartDialog(dialog);
 			}
@@ -747,7 +719,7 @@ internal partial class Module1
 
 	internal unsafe static void ReleaseKernelDescriptor(AcGsKernelDescriptor* descriptor)
 	{
-		Module1.iza((HostRecordEight*)descriptor, 0);
+		Module1.DestroyHostRecordEight((HostRecordEight*)descriptor, 0);
 	}
 
 	internal unsafe static void PrepareUniqueStringMove(bool bSameBuffer, AcUniqueString** pDest, ulong nBufLen, AcUniqueString** pSource, ulong nCount)
@@ -756,16 +728,14 @@ internal partial class Module1
 
 	internal unsafe static int CopyUniqueStringsChecked(void* _Destination, ulong _DestinationSize, void* _Source, ulong _SourceSize)
 	{
-		bool flag = _SourceSize == 0UL;
 		int result;
-		if (flag)
+		if (_SourceSize == 0UL)
 		{
 			result = 0;
 		}
 		else
 		{
-			bool flag2 = _Destination == null;
-			if (flag2)
+			if (_Destination == null)
 			{
 				*Module1._errno() = 22;
 				Module1._invalid_parameter_noinfo();
@@ -773,8 +743,7 @@ internal partial class Module1
 			}
 			else
 			{
-				bool flag3 = _Source == null;
-				if (flag3)
+				if (_Source == null)
 				{
 					*Module1._errno() = 22;
 					Module1._invalid_parameter_noinfo();
@@ -782,8 +751,7 @@ internal partial class Module1
 				}
 				else
 				{
-					bool flag4 = _DestinationSize < _SourceSize;
-					if (flag4)
+					if (_DestinationSize < _SourceSize)
 					{
 						*Module1._errno() = 34;
 						Module1._invalid_parameter_noinfo();
@@ -807,17 +775,15 @@ internal partial class Module1
 	internal unsafe static void MoveUniqueStrings(AcUniqueString** pDest, ulong nBufLen, AcUniqueString** pSource, ulong nCount, bool bSameBuffer)
 	{
 		Module1.PrepareUniqueStringMove(bSameBuffer, pDest, nBufLen, pSource, nCount);
-		bool flag = nCount > 0UL;
-		if (flag)
+		if (nCount > 0UL)
 		{
-			bool flag2 = bSameBuffer;
-			if (flag2)
+			if (bSameBuffer)
 			{
-				Module1.CopyUniqueStringsChecked((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.CopyUniqueStringsChecked((void*)pDest, nBufLen * 8UL, (void*)pSource, nCount * 8UL);
 			}
 			else
 			{
-				Module1.iyy((void*)pDest, nBufLen * (ulong)8, (void*)pSource, nCount * (ulong)8);
+				Module1.memcpy_s((void*)pDest, nBufLen * 8UL, (void*)pSource, nCount * 8UL);
 			}
 		}
 	}
@@ -833,7 +799,7 @@ internal partial class Module1
 
 	internal unsafe static bool IsOrbitGadgetSelectable(OrbitGadget* gadget)
 	{
-		return 0 != 0;
+		return false;
 	}
 
 	internal unsafe static AcGiDrawable.DrawableType GetDrawableType(AcGiDrawable* drawable)
@@ -843,17 +809,17 @@ internal partial class Module1
 
 	internal unsafe static bool IsDrawableSubentityHit(AcGiDrawable* drawable, ulong first, ulong second, bool flag)
 	{
-		return 0 != 0;
+		return false;
 	}
 
 	internal unsafe static bool TryGetDrawableExtents(AcGiDrawable* drawable, AcDbExtents* extents)
 	{
-		return 0 != 0;
+		return false;
 	}
 
 	internal unsafe static bool ShouldWorldDraw(OrbitGadget* gadget, AcGiWorldDraw* wd)
 	{
-		return 0 != 0;
+		return false;
 	}
 
 	internal unsafe static uint GetViewportDrawFlags(AcGiDrawable* drawable, AcGiViewportDraw* vd)
@@ -875,7 +841,7 @@ internal partial class Module1
 
 	internal unsafe static void DisposePlane(AcGePlane* plane)
 	{
-		Module1.ktx((AcGeEntity3d*)plane);
+		Module1.DestroyGeEntity3d((AcGeEntity3d*)plane);
 	}
 
 	internal unsafe static void ResetPlState(pl* state)
@@ -883,9 +849,9 @@ internal partial class Module1
 		Module1.jax(state, 0);
 	}
 
-	internal unsafe static void ResetPkState(HostRecordSeven* state)
+	internal unsafe static void ClearHostRecordSeven(HostRecordSeven* state)
 	{
-		Module1.jba(state, 0);
+		Module1.DestroyHostRecordSeven(state, 0);
 	}
 
 	/// <summary>
@@ -895,17 +861,15 @@ internal partial class Module1
 	internal unsafe static void MoveVector3dArray(AcGeVector3d* pDest, ulong nBufLen, AcGeVector3d* pSource, ulong nCount, bool bSameBuffer)
 	{
 		Module1.PrepareVector3dMove(bSameBuffer, pDest, nBufLen, pSource, nCount);
-		bool flag = nCount > 0UL;
-		if (flag)
+		if (nCount > 0UL)
 		{
-			bool flag2 = bSameBuffer;
-			if (flag2)
+			if (bSameBuffer)
 			{
-				Module1.CopyVector3dChecked((void*)pDest, nBufLen * (ulong)24, (void*)pSource, nCount * (ulong)24);
+				Module1.CopyVector3dChecked((void*)pDest, nBufLen * 24UL, (void*)pSource, nCount * 24UL);
 			}
 			else
 			{
-				Module1.jbg((void*)pDest, nBufLen * (ulong)24, (void*)pSource, nCount * (ulong)24);
+				Module1.memcpy_s((void*)pDest, nBufLen * 24UL, (void*)pSource, nCount * 24UL);
 			}
 		}
 	}
@@ -916,16 +880,14 @@ internal partial class Module1
 
 	internal unsafe static int CopyVector3dChecked(void* _Destination, ulong _DestinationSize, void* _Source, ulong _SourceSize)
 	{
-		bool flag = _SourceSize == 0UL;
 		int result;
-		if (flag)
+		if (_SourceSize == 0UL)
 		{
 			result = 0;
 		}
 		else
 		{
-			bool flag2 = _Destination == null;
-			if (flag2)
+			if (_Destination == null)
 			{
 				*Module1._errno() = 22;
 				Module1._invalid_parameter_noinfo();
@@ -933,8 +895,7 @@ internal partial class Module1
 			}
 			else
 			{
-				bool flag3 = _Source == null;
-				if (flag3)
+				if (_Source == null)
 				{
 					*Module1._errno() = 22;
 					Module1._invalid_parameter_noinfo();
@@ -942,8 +903,7 @@ internal partial class Module1
 				}
 				else
 				{
-					bool flag4 = _DestinationSize < _SourceSize;
-					if (flag4)
+					if (_DestinationSize < _SourceSize)
 					{
 						*Module1._errno() = 34;
 						Module1._invalid_parameter_noinfo();
@@ -979,7 +939,7 @@ internal partial class Module1
 
 	internal unsafe static void DisposeWrappedPane(WrappedPane* pane)
 	{
-		Module1.lct((Pane*)pane);
+		Module1.DestroyPane((Pane*)pane);
 	}
 
 	internal unsafe static int HandleOleTreeExpand(OleTreeView* view, CommandEvt* ev)
@@ -1004,7 +964,7 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetMapControlBarMessageMap(MapControlBar* bar)
 	{
-		return Module1.jcu();
+		return Module1.MapControlBarMessageMap();
 	}
 
 	internal unsafe static bool IsMapControlBarVisible(MapControlBar* bar)
@@ -1014,7 +974,7 @@ internal partial class Module1
 
 	internal unsafe static int CreateMapControlBar(MapControlBar* bar, tagCREATESTRUCTW* lpCreateStruct)
 	{
-		return Module1.lgs((CAdUiDockControlBar*)bar, lpCreateStruct);
+		return Module1.DockControlBarOnCreate((CAdUiDockControlBar*)bar, lpCreateStruct);
 	}
 
 	internal unsafe static CRuntimeClass* GetDockBarRuntimeClass()
@@ -1024,7 +984,7 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetItemToolBarMessageMap(ItemToolBar* bar)
 	{
-		return Module1.jdi();
+		return Module1.ItemToolBarMessageMap();
 	}
 
 	internal unsafe static CRuntimeClass* GetToolBarRuntimeClass()
@@ -1034,7 +994,7 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetFillToolBarMessageMap(FillToolBar* bar)
 	{
-		return Module1.jdw();
+		return Module1.FillToolBarMessageMap();
 	}
 
 	internal unsafe static int CreateFillToolBar(FillToolBar* bar)
@@ -1054,12 +1014,12 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetIconToolBarMessageMap(IconToolBar* bar)
 	{
-		return Module1.jei();
+		return Module1.IconToolBarMessageMap();
 	}
 
 	internal unsafe static int OnIconToolBarCreate(IconToolBar* bar, tagCREATESTRUCTW* lpCreateStruct)
 	{
-		Module1.jcy((MapControlBar*)bar, lpCreateStruct);
+		Module1.MapControlBarOnCreate((MapControlBar*)bar, lpCreateStruct);
 		return 0;
 	}
 
@@ -1080,7 +1040,7 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetControlToolBarMessageMap(ControlToolBar* bar)
 	{
-		return Module1.jeu();
+		return Module1.ControlToolBarMessageMap();
 	}
 
 	internal unsafe static int CreateControlToolBar(ControlToolBar* bar, tagCREATESTRUCTW* lpCreateStruct)
@@ -1091,11 +1051,10 @@ internal partial class Module1
 	internal unsafe static int CreateControlToolBarChecked(ControlToolBar* bar, tagCREATESTRUCTW* lpCreateStruct)
 	{
 		int result = -1;
-		bool flag = Module1.jcy((MapControlBar*)bar, lpCreateStruct) != -1;
-		if (flag)
+		if (Module1.MapControlBarOnCreate((MapControlBar*)bar, lpCreateStruct) != -1)
 		{
 			// Bitwise complement of -1 is 0, so a successful create returns 0 and a failed one
-			// (jcy returned -1) keeps -1.
+			// (MapControlBarOnCreate returned -1) keeps -1.
 			result = ~result;
 		}
 		return result;
@@ -1108,17 +1067,17 @@ internal partial class Module1
 
 	internal unsafe static AFX_MSGMAP* GetPositionBarMessageMap(PositionDlgBar* bar)
 	{
-		return Module1.jff();
+		return Module1.PositionBarMessageMap();
 	}
 
 	internal unsafe static int HandleWrappedPaneCommand(WrappedPane* pane, CommandEvt* ev)
 	{
-		return Module1.lho((Window*)pane, ev);
+		return Module1.HandleWindowCommand((Window*)pane, ev);
 	}
 
 	internal unsafe static int HandleWrappedPanePopup(WrappedPane* pane, PopupEvt* ev)
 	{
-		return Module1.lfm((Window*)pane, ev);
+		return Module1.HandleWindowPopup((Window*)pane, ev);
 	}
 
 	internal unsafe static int HandleWrappedPaneClick(WrappedPane* pane, MouseClickEvt* ev)
@@ -1133,21 +1092,20 @@ internal partial class Module1
 
 	internal unsafe static int HandleWrappedPaneMouseMove(WrappedPane* pane, MouseMoveEvt* ev)
 	{
-		return Module1.lhl((Window*)pane, ev);
+		return Module1.HandleWindowMouseMove((Window*)pane, ev);
 	}
 
-	internal unsafe static void ReleaseLhHandle(NativeValueFourteen* handle)
+	internal unsafe static void ReleaseNativeValueFourteen(NativeValueFourteen* handle)
 	{
-		bool flag = *(long*)handle != 0L;
-		if (flag)
+		if (*(long*)handle != 0L)
 		{
-			Module1.hyi((NativeValueSeven*)handle);
+			Module1.CloseNativeValueSeven((NativeValueSeven*)handle);
 		}
 	}
 
 	internal unsafe static bool CanTextJigContinue(MapsTextJig* jig)
 	{
-		return 1 != 0;
+		return true;
 	}
 
 	internal unsafe static void SwapStorables(Storable** Swap1, Storable** Swap2)
@@ -1159,14 +1117,13 @@ internal partial class Module1
 
 	internal unsafe static void DisposeLine3d(AcGeLine3d* line)
 	{
-		Module1.ktx((AcGeEntity3d*)line);
+		Module1.DestroyGeEntity3d((AcGeEntity3d*)line);
 	}
 
 	internal unsafe static int HandleNewFillSize(NewFillDlg* dialog, SizeEvt* ev)
 	{
 		int result = 0;
-		bool flag = ev != null;
-		if (flag)
+		if (ev != null)
 		{
 			result = Module1.jia(dialog);
 		}
@@ -1180,8 +1137,7 @@ internal partial class Module1
 	internal unsafe static int HandleNewFillEvent(NewFillDlg* dialog, int eventId, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventId == 1076;
-		if (flag)
+		if (eventId == 1076)
 		{
 			result = Module1.jid(dialog, eventData);
 		}
@@ -1191,8 +1147,7 @@ internal partial class Module1
 	internal unsafe static int DispatchNewFillUpdate(NewFillDlg* dialog, int eventId, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventId == 1076;
-		if (flag)
+		if (eventId == 1076)
 		{
 			result = Module1.HandleNewFillValueChanged(dialog, eventData);
 		}
@@ -1206,12 +1161,10 @@ internal partial class Module1
 	internal unsafe static int HandleNewFillValueChanged(NewFillDlg* dialog, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventData != null;
-		if (flag)
+		if (eventData != null)
 		{
 			result = 0;
-			bool flag2 = Module1.AFill != null;
-			if (flag2)
+			if (Module1.AFill != null)
 			{
 				Module1.imv(Module1.AFill, *(int*)eventData, 1, 0L);
 			}
@@ -1222,8 +1175,7 @@ internal partial class Module1
 	internal unsafe static int DispatchNewFillNotify(NewFillDlg* dialog, int eventId, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventId == 1076;
-		if (flag)
+		if (eventId == 1076)
 		{
 			result = Module1.jir(dialog, eventData);
 		}
@@ -1233,8 +1185,7 @@ internal partial class Module1
 	internal unsafe static int DispatchNewFillCommand(NewFillDlg* dialog, int eventId, void* eventData)
 	{
 		int result = -1;
-		bool flag = eventId == 1076;
-		if (flag)
+		if (eventId == 1076)
 		{
 			result = Module1.jiw(dialog, eventData);
 		}
@@ -1243,23 +1194,23 @@ internal partial class Module1
 
 	internal unsafe static int HandleNewFillCommand(NewFillDlg* dialog, CommandEvt* ev)
 	{
-		return Module1.lho((Window*)dialog, ev);
+		return Module1.HandleWindowCommand((Window*)dialog, ev);
 	}
 
 	internal unsafe static int ReleaseFittingInserter(DesignFittingInserter* inserter)
 	{
 		// Reads the first 8 bytes of the inserter as a handle. It returns 1 only when a handle was
-		// present and passed to kht; it returns 0 when there was nothing to release. The field is
+		// present and passed to ReleaseInserterHandle; it returns 0 when there was nothing to release. The field is
 		// not cleared here.
-		ulong num = (ulong)(*(long*)inserter);
+		ulong handle = (ulong)(*(long*)inserter);
 		int result;
-		if (num == 0UL)
+		if (handle == 0UL)
 		{
 			result = 0;
 		}
 		else
 		{
-			Module1.kht(num);
+			Module1.ReleaseInserterHandle(handle);
 			result = 1;
 		}
 		return result;
@@ -1274,8 +1225,7 @@ internal partial class Module1
 	{
 		// Activation acts only when the list has exactly one entry, entry 0 exists, and a drawing
 		// view is open.
-		bool flag = Module1.ldk((ListView*)view) == 1 && Module1.llv((ListView*)view, 0) != null && Module1.acedGetAcadDwgView() != null;
-		if (flag)
+		if (Module1.GetListViewCount((ListView*)view) == 1 && Module1.GetListViewEntry((ListView*)view, 0) != null && Module1.acedGetAcadDwgView() != null)
 		{
 			Module1.jkl(view, 0L);
 		}
@@ -1339,10 +1289,9 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static int getApplication(IDispatch** pVal)
 	{
-		IDispatch* ptr = Module1.lqe((CCmdTarget*)Module1.acedGetAcadWinApp(), 1);
-		bool flag = ptr == null;
+		IDispatch* ptr = Module1.GetIDispatch((CCmdTarget*)Module1.acedGetAcadWinApp(), 1);
 		int result;
-		if (flag)
+		if (ptr == null)
 		{
 			result = 0;
 		}
@@ -1360,8 +1309,7 @@ internal partial class Module1
 	/// </summary>
 	internal static void UpdateUserInterface(int doToolBar)
 	{
-		bool flag = doToolBar != 0;
-		if (flag)
+		if (doToolBar != 0)
 		{
 			Module1.CleanUpToolbars();
 			Module1.CleanUpMenus();
@@ -1381,11 +1329,10 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static void ReleaseBstr(_bstr_t* bstr)
 	{
-		ulong num = (ulong)(*(long*)bstr);
-		bool flag = num != 0UL;
-		if (flag)
+		ulong data = (ulong)(*(long*)bstr);
+		if (data != 0UL)
 		{
-			Module1.jpr(num);
+			Module1.ReleaseBstrData(data);
 			*(long*)bstr = 0L;
 		}
 	}
@@ -1429,7 +1376,7 @@ internal partial class Module1
 	[SecuritySafeCritical]
 	internal unsafe static bool IsNativeStartupPending()
 	{
-		return ((Module1.jqb() && !Module1.gtw) || (Module1.jqc() && !Module1.guc && Module1.__scrt_current_native_startup_state == Module1.__scrt_native_startup_state.uninitialized)) ? true : false;
+		return (Module1.jqb() && !Module1.gtw) || (Module1.jqc() && !Module1.guc && Module1.__scrt_current_native_startup_state == Module1.__scrt_native_startup_state.uninitialized);
 	}
 
 	internal static bool IsNativeInitialized()
