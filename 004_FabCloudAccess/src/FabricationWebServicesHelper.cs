@@ -241,10 +241,10 @@ namespace FabCloudAccess
             {
             var downloaded = false;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -262,7 +262,7 @@ namespace FabCloudAccess
                     var resource = "api/v1/user/" + signId + "/job/" + jobId + "/download";
 
                     HttpResponseMessage response = null;
-                    var uri = new Uri(elb);
+                    var uri = new Uri(endPoint);
 
                     CloudNestResponse errorResponse = null;
 
@@ -339,10 +339,10 @@ namespace FabCloudAccess
             {
             var cancelled = false;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -354,7 +354,7 @@ namespace FabCloudAccess
                 var resource = "api/v1/user/" + signId + "/job/" + jobId + "/cancel";
 
                 HttpResponseMessage response = null;
-                var uri = new Uri(elb);
+                var uri = new Uri(endPoint);
 
                 CloudNestResponse errorResponse = null;
 
@@ -417,10 +417,10 @@ namespace FabCloudAccess
             {
             var marked = false;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -432,7 +432,7 @@ namespace FabCloudAccess
                 var resource = "api/v1/user/" + signId + "/job/" + jobId + "/delete";
 
                 HttpResponseMessage response = null;
-                var uri = new Uri(elb);
+                var uri = new Uri(endPoint);
 
                 CloudNestResponse errorResponse = null;
 
@@ -487,11 +487,11 @@ namespace FabCloudAccess
             {
             var submitted = false;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
             jobId = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -508,7 +508,7 @@ namespace FabCloudAccess
                     var resource = "api/v1/user/" + signId + "/jobs";
 
                     HttpResponseMessage response = null;
-                    var uri = new Uri(elb);
+                    var uri = new Uri(endPoint);
 
                     MultipartFormDataContent form = new MultipartFormDataContent();
 
@@ -576,10 +576,10 @@ namespace FabCloudAccess
             // anything other than 200, or the body does not parse.
             var returnStatus = 0;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -591,7 +591,7 @@ namespace FabCloudAccess
                 var resource = "api/v1/user/" + signId + "/job/" + jobId + "/state";
 
                 HttpResponseMessage response = null;
-                var uri = new Uri(elb);
+                var uri = new Uri(endPoint);
 
                 CloudNestResponse errorResponse = null;
 
