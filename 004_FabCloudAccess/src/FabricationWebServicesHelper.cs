@@ -264,7 +264,7 @@ namespace FabCloudAccess
                     HttpResponseMessage response = null;
                     var uri = new Uri(endPoint);
 
-                    CloudNestResponse errorResponse = null;
+                    CloudNestResponse cloudNestResponse = null;
 
                     using (var client = new HttpClient())
                         {
@@ -311,10 +311,10 @@ namespace FabCloudAccess
                                 {
                                 try
                                     {
-                                    errorResponse = ParseResponseMessage(response);
-                                    if (errorResponse != null)
+                                    cloudNestResponse = ParseResponseMessage(response);
+                                    if (cloudNestResponse != null)
                                         {
-                                        returnMessage = errorResponse.ResponseMessage;
+                                        returnMessage = cloudNestResponse.ResponseMessage;
                                         }
                                     // The generic text for the status code is used only when the
                                     // service sent no message of its own.
@@ -356,7 +356,7 @@ namespace FabCloudAccess
                 HttpResponseMessage response = null;
                 var uri = new Uri(endPoint);
 
-                CloudNestResponse errorResponse = null;
+                CloudNestResponse cloudNestResponse = null;
 
                 using (var client = new HttpClient())
                     {
@@ -372,10 +372,10 @@ namespace FabCloudAccess
                             {
                             // A 200 counts as cancelled even when the body has no readable
                             // message.
-                            errorResponse = ParseResponseMessage(response);
-                            if (errorResponse != null)
+                            cloudNestResponse = ParseResponseMessage(response);
+                            if (cloudNestResponse != null)
                                 {
-                                returnMessage = errorResponse.ResponseMessage;
+                                returnMessage = cloudNestResponse.ResponseMessage;
                                 }
 
                             cancelled = true;
@@ -392,10 +392,10 @@ namespace FabCloudAccess
                             {
                             try
                                 {
-                                errorResponse = ParseResponseMessage(response);
-                                if (errorResponse != null)
+                                cloudNestResponse = ParseResponseMessage(response);
+                                if (cloudNestResponse != null)
                                     {
-                                    returnMessage = errorResponse.ResponseMessage;
+                                    returnMessage = cloudNestResponse.ResponseMessage;
                                     }
                                 if (string.IsNullOrEmpty(returnMessage))
                                     {
@@ -434,7 +434,7 @@ namespace FabCloudAccess
                 HttpResponseMessage response = null;
                 var uri = new Uri(endPoint);
 
-                CloudNestResponse errorResponse = null;
+                CloudNestResponse cloudNestResponse = null;
 
                 using (var client = new HttpClient())
                     {
@@ -448,10 +448,10 @@ namespace FabCloudAccess
                         {
                         case HttpStatusCode.OK:
                             {
-                            errorResponse = ParseResponseMessage(response);
-                            if (errorResponse != null)
+                            cloudNestResponse = ParseResponseMessage(response);
+                            if (cloudNestResponse != null)
                                 {
-                                returnMessage = errorResponse.ResponseMessage;
+                                returnMessage = cloudNestResponse.ResponseMessage;
                                 }
                             // As with cancel, a 200 counts as success even if the body does not
                             // parse.
@@ -462,10 +462,10 @@ namespace FabCloudAccess
                             {
                             try
                                 {
-                                errorResponse = ParseResponseMessage(response);
-                                if (errorResponse != null)
+                                cloudNestResponse = ParseResponseMessage(response);
+                                if (cloudNestResponse != null)
                                     {
-                                    returnMessage = errorResponse.ResponseMessage;
+                                    returnMessage = cloudNestResponse.ResponseMessage;
                                     }
                                 if (string.IsNullOrEmpty(returnMessage))
                                     {
@@ -512,7 +512,7 @@ namespace FabCloudAccess
 
                     MultipartFormDataContent form = new MultipartFormDataContent();
 
-                    CloudNestResponse errorResponse = null;
+                    CloudNestResponse cloudNestResponse = null;
 
                     // The whole file is read into memory and sent as one part named "file",
                     // carrying the original file name.
@@ -532,14 +532,14 @@ namespace FabCloudAccess
                             {
                             case HttpStatusCode.OK: //NSJ and ESJs will return 200
                                 {
-                                errorResponse = ParseResponseMessage(response);
-                                if (errorResponse != null)
+                                cloudNestResponse = ParseResponseMessage(response);
+                                if (cloudNestResponse != null)
                                     {
-                                    returnMessage = errorResponse.ResponseMessage;
+                                    returnMessage = cloudNestResponse.ResponseMessage;
                                     // On a 200, AdditionalData carries the new job id. If the body
                                     // does not parse, submitted is still true but jobId stays
                                     // empty.
-                                    jobId = errorResponse.AdditionalData;
+                                    jobId = cloudNestResponse.AdditionalData;
                                     }
                                 submitted = true;
                                 break;
@@ -548,10 +548,10 @@ namespace FabCloudAccess
                                 {
                                 try
                                     {
-                                    errorResponse = ParseResponseMessage(response);
-                                    if (errorResponse != null)
+                                    cloudNestResponse = ParseResponseMessage(response);
+                                    if (cloudNestResponse != null)
                                         {
-                                        returnMessage = errorResponse.ResponseMessage;
+                                        returnMessage = cloudNestResponse.ResponseMessage;
                                         }
                                     if (string.IsNullOrEmpty(returnMessage))
                                         {
@@ -593,7 +593,7 @@ namespace FabCloudAccess
                 HttpResponseMessage response = null;
                 var uri = new Uri(endPoint);
 
-                CloudNestResponse errorResponse = null;
+                CloudNestResponse cloudNestResponse = null;
 
                 using (var client = new HttpClient())
                     {
@@ -606,14 +606,14 @@ namespace FabCloudAccess
                         {
                         case HttpStatusCode.OK:
                             {
-                            errorResponse = ParseResponseMessage(response);
-                            if (errorResponse != null)
+                            cloudNestResponse = ParseResponseMessage(response);
+                            if (cloudNestResponse != null)
                                 {
-                                returnMessage = errorResponse.ResponseMessage;
+                                returnMessage = cloudNestResponse.ResponseMessage;
                                 // Here AdditionalData carries the job state as an integer string.
                                 // This parse is not inside a try, so a null or non-numeric value
                                 // throws to the caller.
-                                returnStatus = int.Parse(errorResponse.AdditionalData);
+                                returnStatus = int.Parse(cloudNestResponse.AdditionalData);
                                 }
                             break;
                             }
@@ -621,10 +621,10 @@ namespace FabCloudAccess
                             {
                             try
                                 {
-                                errorResponse = ParseResponseMessage(response);
-                                if (errorResponse != null)
+                                cloudNestResponse = ParseResponseMessage(response);
+                                if (cloudNestResponse != null)
                                     {
-                                    returnMessage = errorResponse.ResponseMessage;
+                                    returnMessage = cloudNestResponse.ResponseMessage;
                                     }
                                 if (string.IsNullOrEmpty(returnMessage))
                                     {
@@ -763,16 +763,16 @@ namespace FabCloudAccess
         /// </summary>
         public static CloudNestResponse ParseResponseMessage(HttpResponseMessage response)
             {
-            CloudNestResponse errorResponse = null;
+            CloudNestResponse cloudNestResponse = null;
             try
                 {
                 string content = response.Content.ReadAsStringAsync().Result.ToString();
-                errorResponse = JsonConvert.DeserializeObject<CloudNestResponse>(content);
+                cloudNestResponse = JsonConvert.DeserializeObject<CloudNestResponse>(content);
                 }
             catch (Exception)
                 {
                 }
-            return errorResponse;
+            return cloudNestResponse;
             }
         }
 
