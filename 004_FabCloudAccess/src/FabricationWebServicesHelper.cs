@@ -79,8 +79,8 @@ namespace FabCloudAccess
                 return;
                 }
 
-            var callingAssembly = Assembly.GetCallingAssembly().Location;
-            var callingDir = Path.GetDirectoryName(callingAssembly);
+            var callingAssemblyPath = Assembly.GetCallingAssembly().Location;
+            var callingDir = Path.GetDirectoryName(callingAssemblyPath);
 
             // Login is tried only once. Signing at the SignRequest call below needs an active
             // session, so a failed login stops here.
@@ -97,7 +97,7 @@ namespace FabCloudAccess
             string addinFileName = "BIM360GlueFabricationAddin.addin";
             string gluePath = Path.Combine("Autodesk", "Fabrication", "Addins", versionYear, addinFileName);
 
-            var gluePathDll = string.Empty;
+            var manifestPath = string.Empty;
 
             var addinType = "BIM360GlueFabricationAddin.GlueFabricationAddin";
             var glueMethod = "GlueIt";
@@ -111,14 +111,14 @@ namespace FabCloudAccess
             // install takes precedence.
             if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath)))
                 {
-                gluePathDll = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath);
+                manifestPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath);
                 }
             else if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath)))
                 {
-                gluePathDll = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath);
+                manifestPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath);
                 }
 
-            if (string.IsNullOrEmpty(gluePathDll))
+            if (string.IsNullOrEmpty(manifestPath))
                 {
                 // versionYear must parse as an integer. This is outside any try, so a non-numeric
                 // year throws. With "2020" missing, the "2019" folder is tried next.
@@ -126,19 +126,19 @@ namespace FabCloudAccess
                 gluePath = Path.Combine("Autodesk", "Fabrication", "Addins", oneYearEarlier.ToString(), addinFileName);
                 if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath)))
                     {
-                    gluePathDll = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath);
+                    manifestPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath);
                     }
                 else if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath)))
                     {
-                    gluePathDll = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath);
+                    manifestPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath);
                     }
                 }    
 
-            if (!string.IsNullOrEmpty(gluePathDll))
+            if (!string.IsNullOrEmpty(manifestPath))
                 {
                 try
                     {
-                    var addins = XDocument.Load(gluePathDll).Descendants(XName.Get("AddIn")).ToList();
+                    var addins = XDocument.Load(manifestPath).Descendants(XName.Get("AddIn")).ToList();
 
                     var fullclassname = addins.FirstOrDefault(x => x.Name == XName.Get("FullClassName") && x.Value == addinType);
                     foreach (var addin in addins)
@@ -149,7 +149,7 @@ namespace FabCloudAccess
                             // The assembly path is the manifest path with the .addin file name
                             // replaced by the manifest's Assembly value, so the DLL must sit
                             // beside the manifest.
-                            addinFile = gluePathDll.Replace(addinFileName, addin.Descendants(XName.Get("Assembly")).FirstOrDefault().Value);
+                            addinFile = manifestPath.Replace(addinFileName, addin.Descendants(XName.Get("Assembly")).FirstOrDefault().Value);
                             if (File.Exists(addinFile))
                                 {
                                 inited = true;
@@ -177,31 +177,31 @@ namespace FabCloudAccess
                 {
                 try
                     {
-                    var module = Assembly.LoadFrom(addinFile);
-                    var type = module.GetType(addinType);
-                    var o = Activator.CreateInstance(type);
+                    var assembly = Assembly.LoadFrom(addinFile);
+                    var type = assembly.GetType(addinType);
+                    var addinInstance = Activator.CreateInstance(type);
 
                     // The three reflection calls must run in this order: get the endpoint, pass
                     // the signed request, then run GlueIt. The add-in receives its credentials
                     // only through SetSignRequest.
-                    var test = type.GetMethod(endpointMethod);
-                    if (test != null)
+                    var endpointMethodInfo = type.GetMethod(endpointMethod);
+                    if (endpointMethodInfo != null)
                         {
-                        var endpoint = test.Invoke(o, null).ToString();
+                        var endpoint = endpointMethodInfo.Invoke(addinInstance, null).ToString();
                         if (!string.IsNullOrEmpty(endpoint))
                             {
-                            var invoker = type.GetMethod(signMethod);                            
-                            if (invoker != null)
+                            var signMethodInfo = type.GetMethod(signMethod);                            
+                            if (signMethodInfo != null)
                                 {
                                 // SetSignRequest is invoked with exactly two arguments, the signed
                                 // request and the login user name, so its signature must accept
                                 // them in that order.
                                 object[] objects = new object[] { WebServicesManager.Instance.SignRequest(string.Format("https://{0}api", endpoint), Autodesk.WebServicesMgd.HttpMethod.Get, ParsingMode.Json), WebServicesManager.Instance.LoginUserName };
-                                invoker.Invoke(o, objects);
+                                signMethodInfo.Invoke(addinInstance, objects);
 
-                                var mymethod = type.GetMethod(glueMethod);
+                                var glueMethodInfo = type.GetMethod(glueMethod);
                                 object[] parameters = new object[] { modelPath };
-                                mymethod.Invoke(o, parameters);
+                                glueMethodInfo.Invoke(addinInstance, parameters);
                                 }
                             else
                                 {
