@@ -766,7 +766,7 @@ namespace FabCloudAccess
             CloudNestResponse cloudNestResponse = null;
             try
                 {
-                string content = response.Content.ReadAsStringAsync().Result.ToString();
+                string content = response.Content.ReadAsStringAsync().Result;
                 cloudNestResponse = JsonConvert.DeserializeObject<CloudNestResponse>(content);
                 }
             catch (Exception)
