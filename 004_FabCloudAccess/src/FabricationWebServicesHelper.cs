@@ -79,8 +79,8 @@ namespace FabCloudAccess
                 return;
                 }
 
-            var callingAssembly = Assembly.GetCallingAssembly().Location;
-            var callingDir = Path.GetDirectoryName(callingAssembly);
+            var callingAssemblyPath = Assembly.GetCallingAssembly().Location;
+            var callingDir = Path.GetDirectoryName(callingAssemblyPath);
 
             // Login is tried only once. Signing at the SignRequest call below needs an active
             // session, so a failed login stops here.
@@ -97,7 +97,7 @@ namespace FabCloudAccess
             string addinFileName = "BIM360GlueFabricationAddin.addin";
             string gluePath = Path.Combine("Autodesk", "Fabrication", "Addins", versionYear, addinFileName);
 
-            var gluePathDll = string.Empty;
+            var manifestPath = string.Empty;
 
             var addinType = "BIM360GlueFabricationAddin.GlueFabricationAddin";
             var glueMethod = "GlueIt";
@@ -111,14 +111,14 @@ namespace FabCloudAccess
             // install takes precedence.
             if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath)))
                 {
-                gluePathDll = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath);
+                manifestPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath);
                 }
             else if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath)))
                 {
-                gluePathDll = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath);
+                manifestPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath);
                 }
 
-            if (string.IsNullOrEmpty(gluePathDll))
+            if (string.IsNullOrEmpty(manifestPath))
                 {
                 // versionYear must parse as an integer. This is outside any try, so a non-numeric
                 // year throws. With "2020" missing, the "2019" folder is tried next.
@@ -126,19 +126,19 @@ namespace FabCloudAccess
                 gluePath = Path.Combine("Autodesk", "Fabrication", "Addins", oneYearEarlier.ToString(), addinFileName);
                 if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath)))
                     {
-                    gluePathDll = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath);
+                    manifestPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gluePath);
                     }
                 else if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath)))
                     {
-                    gluePathDll = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath);
+                    manifestPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), gluePath);
                     }
                 }    
 
-            if (!string.IsNullOrEmpty(gluePathDll))
+            if (!string.IsNullOrEmpty(manifestPath))
                 {
                 try
                     {
-                    var addins = XDocument.Load(gluePathDll).Descendants(XName.Get("AddIn")).ToList();
+                    var addins = XDocument.Load(manifestPath).Descendants(XName.Get("AddIn")).ToList();
 
                     var fullclassname = addins.FirstOrDefault(x => x.Name == XName.Get("FullClassName") && x.Value == addinType);
                     foreach (var addin in addins)
@@ -149,7 +149,7 @@ namespace FabCloudAccess
                             // The assembly path is the manifest path with the .addin file name
                             // replaced by the manifest's Assembly value, so the DLL must sit
                             // beside the manifest.
-                            addinFile = gluePathDll.Replace(addinFileName, addin.Descendants(XName.Get("Assembly")).FirstOrDefault().Value);
+                            addinFile = manifestPath.Replace(addinFileName, addin.Descendants(XName.Get("Assembly")).FirstOrDefault().Value);
                             if (File.Exists(addinFile))
                                 {
                                 inited = true;
@@ -177,31 +177,31 @@ namespace FabCloudAccess
                 {
                 try
                     {
-                    var module = Assembly.LoadFrom(addinFile);
-                    var type = module.GetType(addinType);
-                    var o = Activator.CreateInstance(type);
+                    var assembly = Assembly.LoadFrom(addinFile);
+                    var type = assembly.GetType(addinType);
+                    var addinInstance = Activator.CreateInstance(type);
 
                     // The three reflection calls must run in this order: get the endpoint, pass
                     // the signed request, then run GlueIt. The add-in receives its credentials
                     // only through SetSignRequest.
-                    var test = type.GetMethod(endpointMethod);
-                    if (test != null)
+                    var endpointMethodInfo = type.GetMethod(endpointMethod);
+                    if (endpointMethodInfo != null)
                         {
-                        var endpoint = test.Invoke(o, null).ToString();
+                        var endpoint = endpointMethodInfo.Invoke(addinInstance, null).ToString();
                         if (!string.IsNullOrEmpty(endpoint))
                             {
-                            var invoker = type.GetMethod(signMethod);                            
-                            if (invoker != null)
+                            var signMethodInfo = type.GetMethod(signMethod);                            
+                            if (signMethodInfo != null)
                                 {
                                 // SetSignRequest is invoked with exactly two arguments, the signed
                                 // request and the login user name, so its signature must accept
                                 // them in that order.
                                 object[] objects = new object[] { WebServicesManager.Instance.SignRequest(string.Format("https://{0}api", endpoint), Autodesk.WebServicesMgd.HttpMethod.Get, ParsingMode.Json), WebServicesManager.Instance.LoginUserName };
-                                invoker.Invoke(o, objects);
+                                signMethodInfo.Invoke(addinInstance, objects);
 
-                                var mymethod = type.GetMethod(glueMethod);
+                                var glueMethodInfo = type.GetMethod(glueMethod);
                                 object[] parameters = new object[] { modelPath };
-                                mymethod.Invoke(o, parameters);
+                                glueMethodInfo.Invoke(addinInstance, parameters);
                                 }
                             else
                                 {
@@ -241,10 +241,10 @@ namespace FabCloudAccess
             {
             var downloaded = false;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -262,9 +262,9 @@ namespace FabCloudAccess
                     var resource = "api/v1/user/" + signId + "/job/" + jobId + "/download";
 
                     HttpResponseMessage response = null;
-                    var uri = new Uri(elb);
+                    var uri = new Uri(endPoint);
 
-                    CloudNestResponse errorResponse = null;
+                    CloudNestResponse cloudNestResponse = null;
 
                     using (var client = new HttpClient())
                         {
@@ -311,10 +311,10 @@ namespace FabCloudAccess
                                 {
                                 try
                                     {
-                                    errorResponse = ParseResponseMessage(response);
-                                    if (errorResponse != null)
+                                    cloudNestResponse = ParseResponseMessage(response);
+                                    if (cloudNestResponse != null)
                                         {
-                                        returnMessage = errorResponse.ResponseMessage;
+                                        returnMessage = cloudNestResponse.ResponseMessage;
                                         }
                                     // The generic text for the status code is used only when the
                                     // service sent no message of its own.
@@ -339,10 +339,10 @@ namespace FabCloudAccess
             {
             var cancelled = false;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -354,9 +354,9 @@ namespace FabCloudAccess
                 var resource = "api/v1/user/" + signId + "/job/" + jobId + "/cancel";
 
                 HttpResponseMessage response = null;
-                var uri = new Uri(elb);
+                var uri = new Uri(endPoint);
 
-                CloudNestResponse errorResponse = null;
+                CloudNestResponse cloudNestResponse = null;
 
                 using (var client = new HttpClient())
                     {
@@ -372,10 +372,10 @@ namespace FabCloudAccess
                             {
                             // A 200 counts as cancelled even when the body has no readable
                             // message.
-                            errorResponse = ParseResponseMessage(response);
-                            if (errorResponse != null)
+                            cloudNestResponse = ParseResponseMessage(response);
+                            if (cloudNestResponse != null)
                                 {
-                                returnMessage = errorResponse.ResponseMessage;
+                                returnMessage = cloudNestResponse.ResponseMessage;
                                 }
 
                             cancelled = true;
@@ -392,10 +392,10 @@ namespace FabCloudAccess
                             {
                             try
                                 {
-                                errorResponse = ParseResponseMessage(response);
-                                if (errorResponse != null)
+                                cloudNestResponse = ParseResponseMessage(response);
+                                if (cloudNestResponse != null)
                                     {
-                                    returnMessage = errorResponse.ResponseMessage;
+                                    returnMessage = cloudNestResponse.ResponseMessage;
                                     }
                                 if (string.IsNullOrEmpty(returnMessage))
                                     {
@@ -417,10 +417,10 @@ namespace FabCloudAccess
             {
             var marked = false;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -432,9 +432,9 @@ namespace FabCloudAccess
                 var resource = "api/v1/user/" + signId + "/job/" + jobId + "/delete";
 
                 HttpResponseMessage response = null;
-                var uri = new Uri(elb);
+                var uri = new Uri(endPoint);
 
-                CloudNestResponse errorResponse = null;
+                CloudNestResponse cloudNestResponse = null;
 
                 using (var client = new HttpClient())
                     {
@@ -448,10 +448,10 @@ namespace FabCloudAccess
                         {
                         case HttpStatusCode.OK:
                             {
-                            errorResponse = ParseResponseMessage(response);
-                            if (errorResponse != null)
+                            cloudNestResponse = ParseResponseMessage(response);
+                            if (cloudNestResponse != null)
                                 {
-                                returnMessage = errorResponse.ResponseMessage;
+                                returnMessage = cloudNestResponse.ResponseMessage;
                                 }
                             // As with cancel, a 200 counts as success even if the body does not
                             // parse.
@@ -462,10 +462,10 @@ namespace FabCloudAccess
                             {
                             try
                                 {
-                                errorResponse = ParseResponseMessage(response);
-                                if (errorResponse != null)
+                                cloudNestResponse = ParseResponseMessage(response);
+                                if (cloudNestResponse != null)
                                     {
-                                    returnMessage = errorResponse.ResponseMessage;
+                                    returnMessage = cloudNestResponse.ResponseMessage;
                                     }
                                 if (string.IsNullOrEmpty(returnMessage))
                                     {
@@ -487,11 +487,11 @@ namespace FabCloudAccess
             {
             var submitted = false;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
             jobId = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -508,11 +508,11 @@ namespace FabCloudAccess
                     var resource = "api/v1/user/" + signId + "/jobs";
 
                     HttpResponseMessage response = null;
-                    var uri = new Uri(elb);
+                    var uri = new Uri(endPoint);
 
                     MultipartFormDataContent form = new MultipartFormDataContent();
 
-                    CloudNestResponse errorResponse = null;
+                    CloudNestResponse cloudNestResponse = null;
 
                     // The whole file is read into memory and sent as one part named "file",
                     // carrying the original file name.
@@ -532,14 +532,14 @@ namespace FabCloudAccess
                             {
                             case HttpStatusCode.OK: //NSJ and ESJs will return 200
                                 {
-                                errorResponse = ParseResponseMessage(response);
-                                if (errorResponse != null)
+                                cloudNestResponse = ParseResponseMessage(response);
+                                if (cloudNestResponse != null)
                                     {
-                                    returnMessage = errorResponse.ResponseMessage;
+                                    returnMessage = cloudNestResponse.ResponseMessage;
                                     // On a 200, AdditionalData carries the new job id. If the body
                                     // does not parse, submitted is still true but jobId stays
                                     // empty.
-                                    jobId = errorResponse.AdditionalData;
+                                    jobId = cloudNestResponse.AdditionalData;
                                     }
                                 submitted = true;
                                 break;
@@ -548,10 +548,10 @@ namespace FabCloudAccess
                                 {
                                 try
                                     {
-                                    errorResponse = ParseResponseMessage(response);
-                                    if (errorResponse != null)
+                                    cloudNestResponse = ParseResponseMessage(response);
+                                    if (cloudNestResponse != null)
                                         {
-                                        returnMessage = errorResponse.ResponseMessage;
+                                        returnMessage = cloudNestResponse.ResponseMessage;
                                         }
                                     if (string.IsNullOrEmpty(returnMessage))
                                         {
@@ -576,10 +576,10 @@ namespace FabCloudAccess
             // anything other than 200, or the body does not parse.
             var returnStatus = 0;
             HttpStatusCode httpStatus;
-            var elb = GetHealthyEndPoint(out httpStatus);
+            var endPoint = GetHealthyEndPoint(out httpStatus);
             returnMessage = string.Empty;
 
-            if (string.IsNullOrEmpty(elb))
+            if (string.IsNullOrEmpty(endPoint))
                 {
                 returnMessage = ProcessGenericHttpCodes(httpStatus);
                 }
@@ -591,9 +591,9 @@ namespace FabCloudAccess
                 var resource = "api/v1/user/" + signId + "/job/" + jobId + "/state";
 
                 HttpResponseMessage response = null;
-                var uri = new Uri(elb);
+                var uri = new Uri(endPoint);
 
-                CloudNestResponse errorResponse = null;
+                CloudNestResponse cloudNestResponse = null;
 
                 using (var client = new HttpClient())
                     {
@@ -606,14 +606,14 @@ namespace FabCloudAccess
                         {
                         case HttpStatusCode.OK:
                             {
-                            errorResponse = ParseResponseMessage(response);
-                            if (errorResponse != null)
+                            cloudNestResponse = ParseResponseMessage(response);
+                            if (cloudNestResponse != null)
                                 {
-                                returnMessage = errorResponse.ResponseMessage;
+                                returnMessage = cloudNestResponse.ResponseMessage;
                                 // Here AdditionalData carries the job state as an integer string.
                                 // This parse is not inside a try, so a null or non-numeric value
                                 // throws to the caller.
-                                returnStatus = int.Parse(errorResponse.AdditionalData);
+                                returnStatus = int.Parse(cloudNestResponse.AdditionalData);
                                 }
                             break;
                             }
@@ -621,10 +621,10 @@ namespace FabCloudAccess
                             {
                             try
                                 {
-                                errorResponse = ParseResponseMessage(response);
-                                if (errorResponse != null)
+                                cloudNestResponse = ParseResponseMessage(response);
+                                if (cloudNestResponse != null)
                                     {
-                                    returnMessage = errorResponse.ResponseMessage;
+                                    returnMessage = cloudNestResponse.ResponseMessage;
                                     }
                                 if (string.IsNullOrEmpty(returnMessage))
                                     {
@@ -763,16 +763,16 @@ namespace FabCloudAccess
         /// </summary>
         public static CloudNestResponse ParseResponseMessage(HttpResponseMessage response)
             {
-            CloudNestResponse errorResponse = null;
+            CloudNestResponse cloudNestResponse = null;
             try
                 {
-                string content = response.Content.ReadAsStringAsync().Result.ToString();
-                errorResponse = JsonConvert.DeserializeObject<CloudNestResponse>(content);
+                string content = response.Content.ReadAsStringAsync().Result;
+                cloudNestResponse = JsonConvert.DeserializeObject<CloudNestResponse>(content);
                 }
             catch (Exception)
                 {
                 }
-            return errorResponse;
+            return cloudNestResponse;
             }
         }
 
