@@ -85,7 +85,7 @@ Public Class frmWebConnect
             'If the command line arguments include the XML File
             If cmdArgs.FirstOrDefault(Function(x As String) x.StartsWith("-xml=")) IsNot Nothing Then
 
-                xmlFileName = cmdArgs.First(Function(x As String) x.StartsWith("-xml=")).Replace("-xml=", "").ToString
+                xmlFileName = cmdArgs.First(Function(x As String) x.StartsWith("-xml=")).Replace("-xml=", "")
                 hasCmdParams = True
 
             Else
@@ -124,19 +124,9 @@ Public Class frmWebConnect
 
         Dim acsKeywords As New AutoCompleteStringCollection
 
-        Dim toolTipAdvSearch As New ToolTip
-
         Dim toolTipSearch As New ToolTip
 
-        Dim toolTipDownload As New ToolTip
-
-        Dim toolTipAdd As New ToolTip
-
         Dim dtMans As New DataTable
-
-        Dim acsMateials As New AutoCompleteStringCollection
-
-        Dim acsDimension As New AutoCompleteStringCollection
 
         Try
 
@@ -266,7 +256,7 @@ Public Class frmWebConnect
 
                 If Not Directory.Exists(imagesDirectory) Then
 
-                    Dim di As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(imagesDirectory)
+                    System.IO.Directory.CreateDirectory(imagesDirectory)
 
                 End If
 
@@ -312,7 +302,7 @@ Public Class frmWebConnect
 
                 If Not Directory.Exists(imagesDirectory) Then
 
-                    Dim di As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(imagesDirectory)
+                    System.IO.Directory.CreateDirectory(imagesDirectory)
 
                 End If
 
@@ -577,8 +567,6 @@ Public Class frmWebConnect
 
     Private Sub DataRepeater1_DrawItem(sender As Object, e As DataRepeaterItemEventArgs) Handles DataRepeater1.DrawItem
 
-        Dim toolTipAdd As New ToolTip
-
         Dim myImagePoint As New Point
 
         Dim currentItemIndex As Integer = e.DataRepeaterItem.ItemIndex
@@ -681,8 +669,6 @@ Public Class frmWebConnect
         Dim itemID As String
 
         Dim itemValue As String = String.Empty
-
-        Dim singleItemDT As New DataTable
 
         Dim toolTipBack As New ToolTip
 
@@ -1049,8 +1035,6 @@ Public Class frmWebConnect
 
         Dim attDocuments As String = String.Empty
 
-        Dim downloadDocs As String = String.Empty
-
         Dim modelTitle As String = dtSearch.Rows(DataRepeater1.CurrentItemIndex).Item("ModelDescription").ToString
 
         Dim docBaseURL As String = Me.siteAddress & "Documents/"
@@ -1156,7 +1140,7 @@ Public Class frmWebConnect
 
                     If Not Directory.Exists(webconnectIEZPackageLoc) Then
 
-                        Dim di As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(webconnectIEZPackageLoc)
+                        System.IO.Directory.CreateDirectory(webconnectIEZPackageLoc)
 
                     End If
 
@@ -1206,10 +1190,6 @@ Public Class frmWebConnect
 
             'Downloads ITM and IEZ files from web service and records them in the import XML
 
-            Dim downloadClient As New System.Net.WebClient
-
-            Dim eachrow As DataRow
-
             Dim downLoadCount As Integer
 
             Dim target1 As String = String.Empty
@@ -1217,8 +1197,6 @@ Public Class frmWebConnect
             Dim target2 As String = String.Empty
 
             Dim target3 As String = String.Empty
-
-            Dim filepath As New Collection
 
             Dim modelID As String = String.Empty
 
@@ -1527,7 +1505,7 @@ Public Class frmWebConnect
 
                         If Not Directory.Exists(webconnectIEZPackageLoc) Then
 
-                            Dim di As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(webconnectIEZPackageLoc)
+                            System.IO.Directory.CreateDirectory(webconnectIEZPackageLoc)
 
                         End If
 
@@ -1630,7 +1608,7 @@ Public Class frmWebConnect
 
             If Not Directory.Exists(iezExtractPath) Then
 
-                Dim di As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(iezExtractPath)
+                System.IO.Directory.CreateDirectory(iezExtractPath)
 
             End If
 

@@ -118,8 +118,7 @@ Public Class webconnect_functions
     ''' </summary>
     Public Shared Function getData() As DataTable
 
-        Dim dt As New DataTable
-        Return dt
+        Return New DataTable
 
     End Function
 
