@@ -974,7 +974,7 @@ Public Class frmWebConnect
 
         Dim tempNotes As String = String.Empty
 
-        Dim imgLocation As String = String.Empty
+        Dim notesPage As String = String.Empty
 
         Dim viewDocuments As String = String.Empty
 
@@ -1004,14 +1004,14 @@ Public Class frmWebConnect
 
             Next
 
-            imgLocation = "<html><head><style type=" & Chr(34) & "text/css" & Chr(34) & ">p{font-family: Tahoma,verdana,helvetica,arial,sans-serif; font-size: 11px;}table{width: 100%; cellpadding:0px; cellspacing:0px; border-spacing:0px; border: solid 1px #dcdcdc;}td{border: solid 1px #dcdcdc; padding: 5px; margin: 0px}</style></head><body><table cellspacing=" & Chr(34) + "0" + Chr(34) & "><tr><td><p><b>Notes</b></p></td></tr>" + showNotes + "</table>"
+            notesPage = "<html><head><style type=" & Chr(34) & "text/css" & Chr(34) & ">p{font-family: Tahoma,verdana,helvetica,arial,sans-serif; font-size: 11px;}table{width: 100%; cellpadding:0px; cellspacing:0px; border-spacing:0px; border: solid 1px #dcdcdc;}td{border: solid 1px #dcdcdc; padding: 5px; margin: 0px}</style></head><body><table cellspacing=" & Chr(34) + "0" + Chr(34) & "><tr><td><p><b>Notes</b></p></td></tr>" + showNotes + "</table>"
 
             viewDocuments = modelDocs()
 
 
             Dim modelNotesFrm As New frmModelNotes
 
-            modelNotesFrm.WebBrowser1.DocumentText = imgLocation & viewDocuments + "</body></html>"
+            modelNotesFrm.WebBrowser1.DocumentText = notesPage & viewDocuments + "</body></html>"
 
             modelNotesFrm.Text = modelTitle
 
@@ -1192,17 +1192,15 @@ Public Class frmWebConnect
 
             Dim downLoadCount As Integer
 
-            Dim target1 As String = String.Empty
+            Dim modelFileUrl As String = String.Empty
 
-            Dim target2 As String = String.Empty
-
-            Dim target3 As String = String.Empty
+            Dim modelImageUrl As String = String.Empty
 
             Dim modelID As String = String.Empty
 
             Dim modelTitle As String = String.Empty
 
-            Dim filename1 As String = String.Empty
+            Dim modelFileName As String = String.Empty
 
             Dim datesubmitted As String = String.Empty
 
@@ -1210,11 +1208,11 @@ Public Class frmWebConnect
 
             Dim modelLevel As String = String.Empty
 
-            Dim modelOGfilename1 As String = String.Empty
+            Dim modelOriginalFileName As String = String.Empty
 
-            Dim modelOGfilename2 As String = String.Empty
+            Dim imageOriginalFileName As String = String.Empty
 
-            Dim filename2 As String = String.Empty
+            Dim imageFileName As String = String.Empty
 
             Dim downloadedModels As String = "The following model files have been downloaded" & Environment.NewLine & Environment.NewLine
 
@@ -1224,9 +1222,7 @@ Public Class frmWebConnect
 
             Dim xmlWriter As New XmlTextWriter(exeWorkingDir & "\" & xmlFileName, System.Text.Encoding.UTF8)
 
-            Dim removedString As String = String.Empty
-
-            Dim modelID1 As String = String.Empty
+            Dim docFolder As String = String.Empty
 
             Dim arr() As String
 
@@ -1260,40 +1256,40 @@ Public Class frmWebConnect
                 Try
 
                     modelTitle = dtDownload.Rows(x).Item("ModelDescription")
-                    target1 = dtDownload.Rows(x).Item("ModelDefaultPath")
-                    filename1 = dtDownload.Rows(x).Item("ModelFileName").ToString.Remove(0, (dtDownload.Rows(x).Item("ModelFileName").LastIndexOf("/") + 1))
+                    modelDefaultPath = dtDownload.Rows(x).Item("ModelDefaultPath")
+                    modelFileName = dtDownload.Rows(x).Item("ModelFileName").ToString.Remove(0, (dtDownload.Rows(x).Item("ModelFileName").LastIndexOf("/") + 1))
                     datesubmitted = dtDownload.Rows(x).Item("DateSubmitted")
                     usersubmitted = dtDownload.Rows(x).Item("Username")
                     modelLevel = dtDownload.Rows(x).Item("ModelType")
-                    filename2 = dtDownload.Rows(x).Item("ModelImageFileName").ToString.Remove(0, (dtDownload.Rows(x).Item("ModelImageFileName").LastIndexOf("/") + 1))
-                    modelOGfilename1 = dtDownload.Rows(x).Item("ModelOriginalFileName")
-                    modelOGfilename2 = dtDownload.Rows(x).Item("ModelImageOriginalFileName")
-                    modelID1 = dtDownload.Rows(x).Item("ModelID")
+                    imageFileName = dtDownload.Rows(x).Item("ModelImageFileName").ToString.Remove(0, (dtDownload.Rows(x).Item("ModelImageFileName").LastIndexOf("/") + 1))
+                    modelOriginalFileName = dtDownload.Rows(x).Item("ModelOriginalFileName")
+                    imageOriginalFileName = dtDownload.Rows(x).Item("ModelImageOriginalFileName")
+                    modelID = dtDownload.Rows(x).Item("ModelID")
                     productDocs = dtDownload.Rows(x).Item("ModelDocs")
-                    target2 = siteAddress & dtDownload.Rows(x).Item("ModelFileName")
-                    target3 = siteAddress & "Models" & "/" & modelLevel & "/" & "Images" & "/" & filename2
+                    modelFileUrl = siteAddress & dtDownload.Rows(x).Item("ModelFileName")
+                    modelImageUrl = siteAddress & "Models" & "/" & modelLevel & "/" & "Images" & "/" & imageFileName
 
                     Me.pbar.PerformStep()
 
                     Me.Cursor = Cursors.WaitCursor
 
-                    If IsWithinFolder(exeWorkingDir, filename1) AndAlso IsWithinFolder(exeWorkingDir, filename2) AndAlso (Download(target2, exeWorkingDir, "File") = True And Download(target3, exeWorkingDir, "Image") = True) Then
+                    If IsWithinFolder(exeWorkingDir, modelFileName) AndAlso IsWithinFolder(exeWorkingDir, imageFileName) AndAlso (Download(modelFileUrl, exeWorkingDir, "File") = True And Download(modelImageUrl, exeWorkingDir, "Image") = True) Then
 
                         If operation = ContentOperation.CreatePackage Then
 
-                            lstDocsForPackage.Add(filename1)
-                            lstDocsForPackage.Add(filename2)
+                            lstDocsForPackage.Add(modelFileName)
+                            lstDocsForPackage.Add(imageFileName)
 
                         End If
 
 
-                        recordDownload(modelID1)
+                        recordDownload(modelID)
 
                         downloadedModels = downloadedModels & modelTitle & Environment.NewLine
 
                         'Extracts ITM files from current IEZ
 
-                        If Path.GetExtension(filename1).ToLower = ".iez" AndAlso Not String.IsNullOrEmpty(productDocs) Then
+                        If Path.GetExtension(modelFileName).ToLower = ".iez" AndAlso Not String.IsNullOrEmpty(productDocs) Then
 
                             For Each prodDoc As String In productDocs.Split(",")
 
@@ -1305,9 +1301,9 @@ Public Class frmWebConnect
 
                                         If arr(1) = "produpdate" Or arr(1) = "priceupdate" Then
 
-                                            removedString = "documents/"
+                                            docFolder = "documents/"
 
-                                            If IsWithinFolder(exeWorkingDir, arr(0).Trim) AndAlso Download(siteAddress & removedString & arr(0).Trim, exeWorkingDir, "") Then
+                                            If IsWithinFolder(exeWorkingDir, arr(0).Trim) AndAlso Download(siteAddress & docFolder & arr(0).Trim, exeWorkingDir, "") Then
 
                                                 If operation = ContentOperation.CreatePackage Then
 
@@ -1315,7 +1311,7 @@ Public Class frmWebConnect
 
                                                 End If
 
-                                                If Not ExtractITM(xmlWriter, filename1, arr(0), datesubmitted, usersubmitted, downLoadCount, arr(1), lstDocsForPackage, filename2, modelOGfilename2) Then
+                                                If Not ExtractITM(xmlWriter, modelFileName, arr(0), datesubmitted, usersubmitted, downLoadCount, arr(1), lstDocsForPackage, imageFileName, imageOriginalFileName) Then
 
                                                     MessageBox.Show("Error Extracting Items from " & modelTitle, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
@@ -1348,15 +1344,15 @@ Public Class frmWebConnect
 
                         xmlWriter.WriteAttributeString("usersubmitted", usersubmitted)
 
-                        xmlWriter.WriteAttributeString("path", target1)
+                        xmlWriter.WriteAttributeString("path", modelDefaultPath)
 
                         xmlWriter.WriteStartElement("file")
 
                         xmlWriter.WriteAttributeString("type", "object")
 
-                        xmlWriter.WriteAttributeString("originalfilename", modelOGfilename1)
+                        xmlWriter.WriteAttributeString("originalfilename", modelOriginalFileName)
 
-                        xmlWriter.WriteString(filename1)
+                        xmlWriter.WriteString(modelFileName)
 
                         xmlWriter.WriteEndElement()
 
@@ -1364,9 +1360,9 @@ Public Class frmWebConnect
 
                         xmlWriter.WriteAttributeString("type", "image")
 
-                        xmlWriter.WriteAttributeString("originalfilename", modelOGfilename2)
+                        xmlWriter.WriteAttributeString("originalfilename", imageOriginalFileName)
 
-                        xmlWriter.WriteString(filename2)
+                        xmlWriter.WriteString(imageFileName)
 
                         xmlWriter.WriteEndElement()
 
@@ -1383,15 +1379,15 @@ Public Class frmWebConnect
 
                                         If arr(1) = "pricelist" Then
 
-                                            removedString = "pricelists/"
+                                            docFolder = "pricelists/"
 
                                         Else
 
-                                            removedString = "documents/"
+                                            docFolder = "documents/"
 
                                         End If
 
-                                        If IsWithinFolder(exeWorkingDir, arr(0).Trim) AndAlso Download(siteAddress & removedString & arr(0).Trim, exeWorkingDir, "") Then
+                                        If IsWithinFolder(exeWorkingDir, arr(0).Trim) AndAlso Download(siteAddress & docFolder & arr(0).Trim, exeWorkingDir, "") Then
 
                                             If operation = ContentOperation.CreatePackage Then
 
@@ -1453,9 +1449,9 @@ Public Class frmWebConnect
 
                         xmlWriter.WriteAttributeString("type", "object")
 
-                        xmlWriter.WriteAttributeString("originalfilename", modelOGfilename1)
+                        xmlWriter.WriteAttributeString("originalfilename", modelOriginalFileName)
 
-                        xmlWriter.WriteString(filename1)
+                        xmlWriter.WriteString(modelFileName)
 
                         xmlWriter.WriteEndElement()
 
@@ -1463,9 +1459,9 @@ Public Class frmWebConnect
 
                         xmlWriter.WriteAttributeString("type", "image")
 
-                        xmlWriter.WriteAttributeString("originalfilename", modelOGfilename2)
+                        xmlWriter.WriteAttributeString("originalfilename", imageOriginalFileName)
 
-                        xmlWriter.WriteString(filename2)
+                        xmlWriter.WriteString(imageFileName)
 
                         xmlWriter.WriteEndElement()
 
