@@ -59,15 +59,15 @@ namespace RVTFabExchange.Export
         {
             bXMLWriter.SetTextAttribute(slx_root, (int)XmlTags.SLX_GUID, this.guid);
 
-            IntPtr bxml_categories = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_NAME);
+            IntPtr bxml_name = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_NAME);
             // A blank type2 leaves type1 alone; otherwise "Duct" and "Elbow" give "Duct_Elbow".
             string strCombined = type1;
             if (type2.Trim() != String.Empty)
                 strCombined = strCombined  + "_" + type2;
-            bXMLWriter.SetText(bxml_categories, strCombined);
+            bXMLWriter.SetText(bxml_name, strCombined);
 
             //Service combined string
-            IntPtr bxml_problems = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SERVICES);
+            IntPtr bxml_services = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SERVICES);
             string strService = string.Empty;
             // service_names, when set, must have at least as many entries as service_types,
             // because it is read at the same index.
@@ -81,8 +81,8 @@ namespace RVTFabExchange.Export
             if (string.IsNullOrEmpty(strService))
                 strService = "Not_Set";
 
-            IntPtr bxml_statuses = bXMLWriter.AddChildElement(bxml_problems, (int)XmlTags.SLX_SERVICE);
-            bXMLWriter.SetText(bxml_statuses, strService);
+            IntPtr bxml_service = bXMLWriter.AddChildElement(bxml_services, (int)XmlTags.SLX_SERVICE);
+            bXMLWriter.SetText(bxml_service, strService);
 
             // Insulation takes precedence, so when both thicknesses are positive only the
             // insulation is written, as "Outside".
@@ -102,19 +102,19 @@ namespace RVTFabExchange.Export
                     dblValue = LiningThickness;
                 }
 
-                IntPtr bxml_sheet_number = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_INSULATION);
-                IntPtr bxml_sheet_number_string = bXMLWriter.AddChildElement(bxml_sheet_number, (int)XmlTags.SLX_TYPE);
-                bXMLWriter.SetText(bxml_sheet_number_string, strValue);
+                IntPtr bxml_insulation = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_INSULATION);
+                IntPtr bxml_insulation_type = bXMLWriter.AddChildElement(bxml_insulation, (int)XmlTags.SLX_TYPE);
+                bXMLWriter.SetText(bxml_insulation_type, strValue);
 
-                IntPtr bxml_sheet_name = bXMLWriter.AddChildElement(bxml_sheet_number, (int)XmlTags.SLX_GAUGE);
-                bXMLWriter.SetReal(bxml_sheet_name, dblValue);
+                IntPtr bxml_gauge = bXMLWriter.AddChildElement(bxml_insulation, (int)XmlTags.SLX_GAUGE);
+                bXMLWriter.SetReal(bxml_gauge, dblValue);
             }
 
             if (!string.IsNullOrEmpty(this.Level))
             {
-                IntPtr bxml_site_address = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SECTION);
-                IntPtr bxml_site_address_string = bXMLWriter.AddChildElement(bxml_site_address, (int)XmlTags.SLX_NAME);
-                bXMLWriter.SetText(bxml_site_address_string, this.Level);
+                IntPtr bxml_section = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_SECTION);
+                IntPtr bxml_section_name = bXMLWriter.AddChildElement(bxml_section, (int)XmlTags.SLX_NAME);
+                bXMLWriter.SetText(bxml_section_name, this.Level);
             }
 
             // matrix must hold at least 16 values, since 16 are read through the pointer.
@@ -125,8 +125,7 @@ namespace RVTFabExchange.Export
                 // pointer.
                 fixed (double* pMatrix = matrix)
                 {
-                    double* pMatrix16 = pMatrix;
-                    bXMLWriter.SetRealArray(bxml_matrix_16, pMatrix16, 16);
+                    bXMLWriter.SetRealArray(bxml_matrix_16, pMatrix, 16);
                 }
             }
 
@@ -137,14 +136,14 @@ namespace RVTFabExchange.Export
                 IntPtr bxml_controls_list = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_VERTICES);
                 bXMLWriter.SetAttribute(bxml_controls_list, "key", "Flex spline controls");
 
-                fixed (double* pMatrix = splineControls)
+                fixed (double* pControls = splineControls)
                 {
-                    double* pMatrixControls = pMatrix;
+                    double* pControl = pControls;
                     for (int i = 0; i < splineControlCount; i++)
                     {
                         IntPtr bxml_control = bXMLWriter.AddChildElement(bxml_controls_list, (int)XmlTags.SLX_XYZ);
-                        bXMLWriter.SetRealArray(bxml_control, pMatrixControls, 3);
-                        pMatrixControls += 3;
+                        bXMLWriter.SetRealArray(bxml_control, pControl, 3);
+                        pControl += 3;
                     }
                 }
             }
@@ -224,10 +223,9 @@ namespace RVTFabExchange.Export
                 pts[0] = Location.X;
                 pts[1] = Location.Y;
                 pts[2] = Location.Z;
-                fixed (double* pMatrix = pts)
+                fixed (double* pPts = pts)
                 {
-                    double* pMatrix3 = pMatrix;
-                    bXMLWriter.SetRealArray(bxml_location, pMatrix3, 3);
+                    bXMLWriter.SetRealArray(bxml_location, pPts, 3);
                 }
             }
 
@@ -240,10 +238,9 @@ namespace RVTFabExchange.Export
                     pts[0] = ProjectedOrigin.X;
                     pts[1] = ProjectedOrigin.Y;
                     pts[2] = ProjectedOrigin.Z;
-                    fixed (double* pMatrix = pts)
+                    fixed (double* pPts = pts)
                     {
-                        double* pMatrix3 = pMatrix;
-                        bXMLWriter.SetRealArray(bxml_projectedorigin, pMatrix3, 3);
+                        bXMLWriter.SetRealArray(bxml_projectedorigin, pPts, 3);
                     }
                 }
             }
@@ -255,23 +252,21 @@ namespace RVTFabExchange.Export
                 pts[0] = NormalVector.X;
                 pts[1] = NormalVector.Y;
                 pts[2] = NormalVector.Z;
-                fixed (double* pMatrix = pts)
+                fixed (double* pPts = pts)
                 {
-                    double* pMatrix3 = pMatrix;
-                    bXMLWriter.SetRealArray(bxml_normal, pMatrix3, 3);
+                    bXMLWriter.SetRealArray(bxml_normal, pPts, 3);
                 }
             }
 
-            IntPtr bxml_heightvector = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_RIGHT);
-            bXMLWriter.SetTextAttribute(bxml_heightvector, (int)XmlTags.SLX_TYPE, "real[3]");
+            IntPtr bxml_widthvector = bXMLWriter.AddChildElement(bxml_port, (int)XmlTags.SLX_RIGHT);
+            bXMLWriter.SetTextAttribute(bxml_widthvector, (int)XmlTags.SLX_TYPE, "real[3]");
             {
                 pts[0] = WidthVector.X;
                 pts[1] = WidthVector.Y;
                 pts[2] = WidthVector.Z;
-                fixed (double* pMatrix = pts)
+                fixed (double* pPts = pts)
                 {
-                    double* pMatrix3 = pMatrix;
-                    bXMLWriter.SetRealArray(bxml_heightvector, pMatrix3, 3);
+                    bXMLWriter.SetRealArray(bxml_widthvector, pPts, 3);
                 }
             }
         }
