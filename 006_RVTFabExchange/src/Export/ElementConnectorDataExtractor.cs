@@ -42,8 +42,8 @@ namespace RVTFabExchange.Export
 
             // Revit works in feet internally, so this factor turns feet into inches (12) or
             // millimetres (25.4 * 12 = 304.8). For example, 0.5 ft becomes 6 in or 152.4 mm.
-            if (UseMetric) { conversionFactor = 25.4 * 12.0; }
-            else { conversionFactor = 12.0; }
+            if (UseMetric) { conversionFactor = 25.4 * Constants.FeetToInches; }
+            else { conversionFactor = Constants.FeetToInches; }
 
             // Only ".RIF" turns on the bXML path. With any other format, xml stays false and
             // ExtractData writes plain text instead.
@@ -319,14 +319,12 @@ namespace RVTFabExchange.Export
                 if (RevitUtils.IsPhysicalConnector(connector.ConnectorType)
                     || RevitUtils.IsEndConnector(connector.ConnectorType))
                 {
-                    // The out arguments are passed in swapped order compared with GetSystemData's
-                    // parameter names. The list names below follow that swapped order.
                     string sName, sType;
                     bool fType = false;
                     bool fName = false;
                     bool fConnected = connector.IsConnected;
 
-                    if (RevitUtils.IsCableTrayDomain(connector.Domain) && GetSystemData(connector.Owner, out sType, out sName))
+                    if (RevitUtils.IsCableTrayDomain(connector.Domain) && GetSystemData(connector.Owner, out sName, out sType))
                     {
                         fType = true;
                         fName = true;
@@ -337,37 +335,37 @@ namespace RVTFabExchange.Export
                     {
                         // Undefined system types record only a type, so they never claim the front
                         // slot.
-                        sName = "Undefined";
-                        sType = string.Empty;
+                        sType = "Undefined";
+                        sName = string.Empty;
                         fType = true;
                         fName = false;
                     }
-                    else if (GetSystemData(connector.MEPSystem, out sType, out sName))
+                    else if (GetSystemData(connector.MEPSystem, out sName, out sType))
                     {
                         fType = true;
                         fName = true;
                     }
 
                     // Duplicates are checked against names only, so two connectors with the same
-                    // type but different names add just one entry.
-                    if (fType && !names.Contains(sType))
+                    // name but different types add just one entry.
+                    if (fType && !names.Contains(sName))
                     {
                         if (fConnected && fName && highestConnectionStatus < 2)
                         {
-                            names.Insert(0, sType);
-                            types.Insert(0, sName);
+                            names.Insert(0, sName);
+                            types.Insert(0, sType);
                             highestConnectionStatus = 2;
                         }
                         else if (fName && !fConnected && highestConnectionStatus < 1)
                         {
-                            names.Insert(0, sType);
-                            types.Insert(0, sName);
+                            names.Insert(0, sName);
+                            types.Insert(0, sType);
                             highestConnectionStatus = 1;
                         }
                         else
                         {
-                            names.Add(sType);
-                            types.Add(sName);
+                            names.Add(sName);
+                            types.Add(sType);
                         }
                     }
                 }
@@ -513,8 +511,7 @@ namespace RVTFabExchange.Export
 
             if (xml)
             {
-                // The number 36 is passed to the bXML writer as-is.
-                bXMLWriter = new bXMLManaged.bXMLWrapper(fileLocation, 36);
+                bXMLWriter = new bXMLManaged.bXMLWrapper(fileLocation, (int)XmlTags.NO_OF_TAGS);
             }
             else
             {
@@ -582,7 +579,7 @@ namespace RVTFabExchange.Export
                         data.type2 = (familyInstance).Name;
 
                         Level level = cmdData.Application.ActiveUIDocument.Document.GetElement(
-                            (familyInstance).LevelId) as Level; ;
+                            (familyInstance).LevelId) as Level;
                         if (level != null)
                         {
                             data.Level = level.Name;
