@@ -40,8 +40,8 @@ namespace RVTFabExchange.Export
             options.DetailLevel = detail;
             bXMLWriter = writer;
 
-            if (useMetric) { conversionFactor = 25.4 * 12.0; }
-            else { conversionFactor = 12.0; }
+            if (useMetric) { conversionFactor = 25.4 * Constants.FeetToInches; }
+            else { conversionFactor = Constants.FeetToInches; }
         }
 
         /// <summary>

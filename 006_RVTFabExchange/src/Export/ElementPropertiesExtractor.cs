@@ -28,12 +28,12 @@ namespace RVTFabExchange.Export
             if (UseMetric)
             {
                 altConversionFactor = 25.4;
-                conversionFactor = 25.4 * 12.0;
+                conversionFactor = 25.4 * Constants.FeetToInches;
             }
             else
             {
                 altConversionFactor = 1.0;
-                conversionFactor = 12.0;
+                conversionFactor = Constants.FeetToInches;
             }
         }
 
@@ -55,11 +55,11 @@ namespace RVTFabExchange.Export
                         double fValue = (parameter.AsDouble() * GetConversionFactor(definition.ParameterType));
                         string mname = parameter.Definition.Name;
 
-                        IntPtr slx_metadata = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_PROPERTY);
+                        IntPtr slx_property = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_PROPERTY);
 
-                        bXMLWriter.SetTextAttribute(slx_metadata, (int)XmlTags.SLX_NAME, mname);
-                        bXMLWriter.SetTextAttribute(slx_metadata, (int)XmlTags.SLX_TYPE, "real");
-                        bXMLWriter.SetReal(slx_metadata, fValue);
+                        bXMLWriter.SetTextAttribute(slx_property, (int)XmlTags.SLX_NAME, mname);
+                        bXMLWriter.SetTextAttribute(slx_property, (int)XmlTags.SLX_TYPE, "real");
+                        bXMLWriter.SetReal(slx_property, fValue);
                     }
                 }
             }
@@ -72,12 +72,12 @@ namespace RVTFabExchange.Export
         public bool Write(Element element, IntPtr slx_root)
         {
             ParameterSet instanceParameters = element.Parameters;
-            IntPtr slx_metadata_prop = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_PROPERTIES);
-            bXMLWriter.SetTextAttribute(slx_metadata_prop, (int)XmlTags.SLX_GROUP, "Dimensions");
+            IntPtr slx_properties = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_PROPERTIES);
+            bXMLWriter.SetTextAttribute(slx_properties, (int)XmlTags.SLX_GROUP, "Dimensions");
 
             if (!instanceParameters.IsEmpty)
             {
-                WritePropertySet(instanceParameters, slx_metadata_prop);
+                WritePropertySet(instanceParameters, slx_properties);
             }
 
             ParameterSet typeParameters = null;
@@ -91,7 +91,7 @@ namespace RVTFabExchange.Export
 
             if (typeParameters != null && !typeParameters.IsEmpty)
             {
-                WritePropertySet(typeParameters, slx_metadata_prop);
+                WritePropertySet(typeParameters, slx_properties);
             }
 
             return true;
