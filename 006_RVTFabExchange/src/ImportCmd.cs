@@ -31,7 +31,7 @@ namespace RVTFabExchange
 
         public static Import.MappingServiceSystem ImpServiceSystem { get; set; }
 
-        public static Transaction importTransaction { get; set; }
+        public static Transaction ImportTransaction { get; set; }
 
         /// <summary>
         /// Collects the first outgoing supply-air HVAC connector of the selected mechanical
@@ -114,7 +114,7 @@ namespace RVTFabExchange
             // The transaction is created here but started only after the user confirms the
             // mappings. Cancelling the file pickers or the mapping dialog leaves the model
             // untouched.
-            importTransaction = new Transaction(ActiveDocument, "ImportFAB");
+            ImportTransaction = new Transaction(ActiveDocument, "ImportFAB");
 
             try
             {
@@ -141,7 +141,7 @@ namespace RVTFabExchange
                                 // Items are read while the transaction is open because creating
                                 // elements needs one. Regenerate brings the model up to date before
                                 // the commit.
-                                importTransaction.Start();
+                                ImportTransaction.Start();
                                 riffile.ReadItems();
                                 ActiveDocument.Regenerate();
                                 complete = true;
@@ -153,14 +153,14 @@ namespace RVTFabExchange
             {
                 // Only a started transaction may be committed or rolled back. It has not started when
                 // any dialog was cancelled, and it is rolled back when reading the items throws.
-                if (importTransaction.HasStarted())
+                if (ImportTransaction.HasStarted())
                     if (complete)
                     {
                         // An exception raised by the commit is shown to the user instead of leaving
                         // the command, and the command fails.
                         try
                         {
-                            importTransaction.Commit();
+                            ImportTransaction.Commit();
                         }
                         catch (Exception)
                         {
@@ -169,7 +169,7 @@ namespace RVTFabExchange
                         }
                     }
                     else
-                        importTransaction.RollBack();
+                        ImportTransaction.RollBack();
 
                 // Clearing these stops a document reference from outliving the command.
                 ActiveDocument = null;
@@ -185,7 +185,7 @@ namespace RVTFabExchange
         /// Converts millimetres to feet, Revit's internal length unit. For example, 1000 mm is
         /// about 3.281 ft.
         /// </summary>
-        public static double DrawingFeetFactor = 1.0 / 304.8;
+        public static double DrawingFeetFactor = Constants.MillimetersToFeet;
 
     }
 }

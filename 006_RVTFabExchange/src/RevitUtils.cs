@@ -234,7 +234,7 @@ namespace RVTFabExchange
         /// whose element fits faceBasedType. It returns that element and a planar face of it whose
         /// normal matches the hit face. Returns null with face null when no such face is found.
         /// </summary>
-        public static Element lookForHostObject(out Face face, HostFaceType faceBasedType, XYZ location, XYZ dir, XYZ widthVector, XYZ heighVector)
+        public static Element lookForHostObject(out Face face, HostFaceType faceBasedType, XYZ location, XYZ dir, XYZ widthVector, XYZ heightVector)
         {
             face = null;
             List<ReferenceWithContext> refList = new List<ReferenceWithContext>();
@@ -307,7 +307,7 @@ namespace RVTFabExchange
                                 // The hit face is assumed to be planar. Its normal is the only
                                 // thing used to pick the face returned from the host's full
                                 // geometry.
-                                XYZ ReferencefaceNormal = planFace.FaceNormal;
+                                XYZ referenceFaceNormal = planFace.FaceNormal;
 
                                 Options options = new Options();
                                 // References must be computed so the returned face can later serve
@@ -322,7 +322,7 @@ namespace RVTFabExchange
                                         // parallel to the hit face is returned. On a host with
                                         // several parallel faces this may not be the face the ray
                                         // actually struck.
-                                        if (!planarFace.FaceNormal.IsAlmostEqualTo(ReferencefaceNormal))
+                                        if (!planarFace.FaceNormal.IsAlmostEqualTo(referenceFaceNormal))
                                         {
                                             continue;
                                         }
@@ -335,7 +335,7 @@ namespace RVTFabExchange
                                         foreach (Face current2 in solid.Faces)
                                         {
                                             Autodesk.Revit.DB.PlanarFace planarFace2 = current2 as Autodesk.Revit.DB.PlanarFace;
-                                            if (null != planarFace2 && planarFace2.FaceNormal.IsAlmostEqualTo(ReferencefaceNormal))
+                                            if (null != planarFace2 && planarFace2.FaceNormal.IsAlmostEqualTo(referenceFaceNormal))
                                             {
                                                 face = planarFace2;
                                                 break;
@@ -452,7 +452,7 @@ namespace RVTFabExchange
             Transaction tr = null;
             // When the import transaction is already open, a sub-transaction is needed, because a
             // second transaction cannot start inside it.
-            bool subTrans = ImportCmd.importTransaction.HasStarted();
+            bool subTrans = ImportCmd.ImportTransaction.HasStarted();
             if (subTrans)
             {
                 subTr = new SubTransaction(ImportCmd.ActiveDocument);
@@ -687,13 +687,13 @@ namespace RVTFabExchange
         /// </summary>
         public static double GetParameterValue(Parameter param)
         {
-            double width = 0.0;
+            double value = 0.0;
 
             if (null != param && param.StorageType == StorageType.Double)
             {
-                width = param.AsDouble();
+                value = param.AsDouble();
             }
-            return width;
+            return value;
         }
 
         /// <summary>
@@ -908,8 +908,8 @@ namespace RVTFabExchange
         {
             Element element = connector.Owner;
             FamilyInstance familyInstance = element as FamilyInstance;
-            MEPCurve duct = element as MEPCurve;
-            bool hasCurve = duct != null;
+            MEPCurve curve = element as MEPCurve;
+            bool hasCurve = curve != null;
             if (!hasCurve)
             {
                 if (null != familyInstance)
@@ -941,7 +941,7 @@ namespace RVTFabExchange
             RoutingPreferenceRuleGroupType routingPreferenceRuleGroup;
             if (domain == Domain.DomainHvac)
             {
-                Duct hvacDuct = duct as Duct;
+                Duct hvacDuct = curve as Duct;
                 if (null != hvacDuct)
                 {
                     manager = hvacDuct.DuctType.RoutingPreferenceManager;
@@ -949,7 +949,7 @@ namespace RVTFabExchange
             }
             else if (domain == Domain.DomainPiping)
             {
-                Pipe pipe = duct as Pipe;
+                Pipe pipe = curve as Pipe;
                 if (null != pipe)
                 {
                     manager = pipe.PipeType.RoutingPreferenceManager;
@@ -1003,7 +1003,7 @@ namespace RVTFabExchange
             // set wins.
             if (domain == Domain.DomainCableTrayConduit)
             {
-                CableTray cableTray = duct as CableTray;
+                CableTray cableTray = curve as CableTray;
                 if (null != cableTray)
                 {
                     ElementId trayTypeId = cableTray.GetTypeId();
@@ -1073,10 +1073,10 @@ namespace RVTFabExchange
         public static string GetElementName(ElementId id)
         {
             Element element = ImportCmd.ActiveDocument.GetElement(id);
-            MEPCurve duct = element as MEPCurve;
+            MEPCurve curve = element as MEPCurve;
             FamilyInstance fitting = element as FamilyInstance;
 
-            if (null != duct)
+            if (null != curve)
             {
                 return "Duct or Pipe";
             }
@@ -1106,8 +1106,7 @@ namespace RVTFabExchange
         {
             // Any domain other than electrical, HVAC, piping or undefined counts as cable tray or
             // conduit.
-            bool rtn = (domain != Domain.DomainElectrical && domain != Domain.DomainHvac && domain != Domain.DomainPiping && domain != Domain.DomainUndefined);
-            return rtn;
+            return (domain != Domain.DomainElectrical && domain != Domain.DomainHvac && domain != Domain.DomainPiping && domain != Domain.DomainUndefined);
         }
 
         public static bool IsTakeOff(PartType partType)
@@ -1312,7 +1311,7 @@ namespace RVTFabExchange
             ProjectPosition pp = current.GetProjectPosition(point);
             // Internal lengths are in feet, and 304.8 turns them into millimetres. For example, 10
             // ft north-south shows as 3048.
-            TaskDialog.Show("Project Position", "Angle: " + (pp.Angle * 57.295779513082323) + "\nNorth South: " + (pp.NorthSouth * 304.8) + "\nEast West: " + (pp.EastWest * 304.8) + "\nElevation: " + (pp.Elevation * 304.8));
+            TaskDialog.Show("Project Position", "Angle: " + (pp.Angle * 57.295779513082323) + "\nNorth South: " + (pp.NorthSouth * Constants.FeetToMillimeters) + "\nEast West: " + (pp.EastWest * Constants.FeetToMillimeters) + "\nElevation: " + (pp.Elevation * Constants.FeetToMillimeters));
 
             return current;
         }
