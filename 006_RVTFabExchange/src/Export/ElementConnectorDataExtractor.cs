@@ -497,10 +497,10 @@ namespace RVTFabExchange.Export
         /// </summary>
         public void ExtractData(bool useSharedCoords)
         {
-            StreamWriter xmlWriter = null;
+            StreamWriter textWriter = null;
             bXMLManaged.bXMLWrapper bXMLWriter = null;
             ElementGraphicsExtractor graphicsExtractor = null;
-            ElementPropertiesExtractor dataExtractor = null;
+            ElementPropertiesExtractor propertiesExtractor = null;
             IntPtr slx_root = IntPtr.Zero;
 
             bool orientationMismatch = false;
@@ -515,7 +515,7 @@ namespace RVTFabExchange.Export
             }
             else
             {
-                xmlWriter = new StreamWriter(fileLocation);
+                textWriter = new StreamWriter(fileLocation);
             }
 
             if (useSharedCoords)
@@ -534,7 +534,7 @@ namespace RVTFabExchange.Export
                     IntPtr slx_root_graph = bXMLWriter.AddRootElement((int)XmlTags.SLX_DOC);
                     slx_root = bXMLWriter.AddChildElement(slx_root_graph, (int)XmlTags.SLX_OBJECTS);
 
-                    dataExtractor = new ElementPropertiesExtractor(cmdData, bXMLWriter, isMetric);
+                    propertiesExtractor = new ElementPropertiesExtractor(cmdData, bXMLWriter, isMetric);
 
                 }
                 // Design elements come first, followed by graphics-only elements not already
@@ -737,7 +737,7 @@ namespace RVTFabExchange.Export
 
                             IntPtr slx_component = bXMLWriter.AddChildElement(slx_root, (int)XmlTags.SLX_OBJECT);
                             data.WriteXml(bXMLWriter, slx_component);
-                            dataExtractor.Write(element, slx_component);
+                            propertiesExtractor.Write(element, slx_component);
 
                             if (graphicsElements.Contains(element))
                             {
@@ -752,7 +752,7 @@ namespace RVTFabExchange.Export
                             // data.connectors is assigned only when the manager has connectors.
                             if (data.connectors.Count > 0)
                             {
-                                data.Write(xmlWriter);
+                                data.Write(textWriter);
                             }
                         }
                     }
@@ -773,8 +773,8 @@ namespace RVTFabExchange.Export
                 }
                 else
                 {
-                    xmlWriter.Flush();
-                    xmlWriter.Close();
+                    textWriter.Flush();
+                    textWriter.Close();
                 }
 
                 if (progressForm != null) { progressForm.Close(); }
