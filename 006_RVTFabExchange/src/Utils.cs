@@ -125,7 +125,7 @@ namespace RVTFabExchange
 
         public const string ShapeRectangular = "Rectangular";
         public const string ShapeRound = "Round";
-        public const string ShapeRound2 = "Circular";
+        public const string ShapeCircular = "Circular";
         public const string ShapeOval = "Oval";
         public const string ShapeInvalid = "Invalid";
         public const string ShapeUnknown = "Unknown";
