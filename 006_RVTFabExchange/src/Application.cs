@@ -125,13 +125,13 @@ namespace RVTFabExchange
 
         #region Private Methods
         /// <summary>
-        /// filePath is a manifest resource name, which is the default namespace plus the folder and
+        /// resourceName is a manifest resource name, which is the default namespace plus the folder and
         /// file joined by dots. Returns null when no resource has that name, so the button just
         /// shows no image.
         /// </summary>
-        private BitmapSource getBitmapSource(string filePath)
+        private BitmapSource getBitmapSource(string resourceName)
         {
-            var s = GetType().Assembly.GetManifestResourceStream(filePath);
+            var s = GetType().Assembly.GetManifestResourceStream(resourceName);
             if (s == null)
             {
                 return null;

@@ -66,7 +66,7 @@ namespace RVTFabExchange.Export
         }
 
         /// <summary>
-        /// Instance parameters and type parameters both go into the same "Dimensions" augment node.
+        /// Instance parameters and type parameters both go into the same "Dimensions" properties node.
         /// Always returns true.
         /// </summary>
         public bool Write(Element element, IntPtr slx_root)

@@ -25,9 +25,9 @@ namespace RVTFabExchange.Export
         }
 
         // function that takes a string to lookup as a parameter and returns a string from the lookup table
-        public String Lookup(String mString)
+        public String Lookup(String name)
         {
-            mString = mString.Trim();
+            name = name.Trim();
             // Read must run first; until then lookupTable is null. The first key whose pattern
             // matches the trimmed input wins.
             foreach (KeyValuePair<String, String> kp in lookupTable)
@@ -36,7 +36,7 @@ namespace RVTFabExchange.Export
                 try
                 {
                     // A key that fails to parse as a pattern is skipped and the search goes on.
-                    if (Regex.Match(mString, key).Success)
+                    if (Regex.Match(name, key).Success)
                         return kp.Value;
                 }
                 catch (ArgumentException /*ex*/ )
