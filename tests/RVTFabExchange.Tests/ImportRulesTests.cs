@@ -25,9 +25,9 @@ namespace RVTFabExchange.Tests
             terminal.HostFaceType = HostFaceType.Wall;
             terminal.Flip = true;
             terminal.HandOriented = false;
-            terminal.itemDimensionMappings.Add(Dim("Neck Diameter", "Neck Diameter", DimType.Dimension));
-            terminal.itemDimensionMappings.Add(Dim("Fan Power", "7.5", DimType.Constant, 7.5));
-            terminal.itemDimensionMappings.Add(Dim("Width", "Width*2", DimType.Calculation, formula: "Width*2"));
+            terminal.ItemDimensionMappings.Add(Dim("Neck Diameter", "Neck Diameter", DimType.Dimension));
+            terminal.ItemDimensionMappings.Add(Dim("Fan Power", "7.5", DimType.Constant, 7.5));
+            terminal.ItemDimensionMappings.Add(Dim("Width", "Width*2", DimType.Calculation, formula: "Width*2"));
             written.DimensionMappings("Round Duct", "Round Duct", "MEPCurveType").Add(Dim("Diameter", "Diameter", DimType.Dimension));
             written.MappingFamily("Unmapped");
             string path = Path.Combine(Repo.TempDir(), "rules.MAP");
@@ -42,8 +42,8 @@ namespace RVTFabExchange.Tests
             MappingFamily t = read["Air Terminal_Standard"];
             Assert.Equal(new object[] { "Air Terminal", "Standard", HostFaceType.Wall, true, false }, new object[] { t.FamilyName, t.FamilyType, t.HostFaceType, t.Flip, t.HandOriented });
             Assert.Equal(new[] { "Neck Diameter Dimension Neck Diameter ", "Fan Power Constant 7.5 7.5", "Width Calculation Width*2 Width*2" },
-                t.itemDimensionMappings.Select(d => string.Join(" ", d.RevitDimName, d.DimTypeItem, d.ImpDimName, d.DimTypeItem == DimType.Constant ? d.ConstValue.ToString() : d.Formula)));
-            Assert.Equal(new[] { "Round Duct", "MEPCurveType", "Diameter" }, new[] { read["Round Duct"].FamilyName, read["Round Duct"].FamilyType, read["Round Duct"].itemDimensionMappings.Single().ImpDimName });
+                t.ItemDimensionMappings.Select(d => string.Join(" ", d.RevitDimName, d.DimTypeItem, d.ImpDimName, d.DimTypeItem == DimType.Constant ? d.ConstValue.ToString() : d.Formula)));
+            Assert.Equal(new[] { "Round Duct", "MEPCurveType", "Diameter" }, new[] { read["Round Duct"].FamilyName, read["Round Duct"].FamilyType, read["Round Duct"].ItemDimensionMappings.Single().ImpDimName });
         }
 
         [Fact]

@@ -10,7 +10,7 @@ namespace RVTFabExchange.Import
         /// <summary>
         /// Status of created connector
         /// </summary>
-        public enum State { NotRquiredYet, RequieredByFitting, SecondTimeRequiered }
+        public enum State { NotRequiredYet, RequiredByFitting, SecondTimeRequired }
         /// <summary>
         /// Which type of family created and owns this created connector
         /// </summary>
@@ -36,21 +36,21 @@ namespace RVTFabExchange.Import
         /// <param name="type">Which type of family created and owns this created connector</param>
         public CreatedConnector(Connector connector, ModelType type)
         {
-            // Status starts at NotRquiredYet regardless of the connector's state in the model.
+            // Status starts at NotRequiredYet regardless of the connector's state in the model.
             Connector = connector;
-            Status = State.NotRquiredYet;
+            Status = State.NotRequiredYet;
             Type = type;
         }
 
         /// <summary>
-        /// Require this connector and set Status to RequieredByFitting
+        /// Require this connector and set Status to RequiredByFitting
         /// </summary>
         /// <returns>Connector</returns>
         public Connector RequireConnector()
         {
-            // Sets RequieredByFitting even when the status was already SecondTimeRequiered.
-            // Nothing here moves a connector to SecondTimeRequiered; only the Status setter can.
-            Status = State.RequieredByFitting;
+            // Sets RequiredByFitting even when the status was already SecondTimeRequired.
+            // Nothing here moves a connector to SecondTimeRequired; only the Status setter can.
+            Status = State.RequiredByFitting;
             return Connector;
         }
     }

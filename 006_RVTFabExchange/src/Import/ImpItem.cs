@@ -57,7 +57,7 @@ namespace RVTFabExchange.Import
         public Object FamilySymbol { get; set; }
         public HostFaceType HostFaceType { get; set; }
         public Boolean Flip { get; set; }
-        public Boolean Handoriented { get; set; }
+        public Boolean HandOriented { get; set; }
         public ImpItem(string itemName, MappingFamilyDictionary itemFamilyDict)
         {
             // -1 is outside the defined profile values and marks "shape not yet known".
@@ -67,7 +67,7 @@ namespace RVTFabExchange.Import
             this.itemDimensions = new List<ImpDimension>();
             this.HostFaceType = HostFaceType.None;
             this.Flip = false;
-            this.Handoriented = true;
+            this.HandOriented = true;
         }
 
         /// <summary>

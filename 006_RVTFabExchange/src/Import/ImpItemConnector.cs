@@ -30,7 +30,7 @@ namespace RVTFabExchange.Import
         public double Width;
         public ImpConnectorConnection Connection;
         public ConnectorProfileType Shape;
-        public string MEPSytemName;
+        public string MEPSystemName;
 
         public ImpConnector() { }
     }

@@ -17,11 +17,11 @@ namespace RVTFabExchange.Import
 
         public HostFaceType HostFaceType { get; set; }
 
-        public MappingDimensions itemDimensionMappings { get; set; }
+        public MappingDimensions ItemDimensionMappings { get; set; }
 
         public MappingFamily()
         {
-            itemDimensionMappings = new MappingDimensions();
+            ItemDimensionMappings = new MappingDimensions();
             this.HostFaceType = HostFaceType.None;
             this.Flip = false;
             this.HandOriented = true;
@@ -34,7 +34,7 @@ namespace RVTFabExchange.Import
             Flip = false;
             this.HostFaceType = HostFaceType.None;
             // After Clear the dimension list is null; reuse needs a new MappingDimensions first.
-            itemDimensionMappings = null;
+            ItemDimensionMappings = null;
         }
     }
 }

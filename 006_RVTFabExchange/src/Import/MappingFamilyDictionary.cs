@@ -42,15 +42,15 @@ namespace RVTFabExchange.Import
 
             if (NeedsReset)
             {
-                mf.itemDimensionMappings.Clear();
+                mf.ItemDimensionMappings.Clear();
                 mf.HostFaceType = HostFaceType.None;
             }
-            return mf.itemDimensionMappings;
+            return mf.ItemDimensionMappings;
         }
 
         public MappingDimensions DimensionMappings(string itemName)
         {
-            return MappingFamily(itemName).itemDimensionMappings;
+            return MappingFamily(itemName).ItemDimensionMappings;
         }
 
         /// <summary>
@@ -61,7 +61,7 @@ namespace RVTFabExchange.Import
         {
             foreach (var item in this)
             {
-                item.Value.itemDimensionMappings = null;
+                item.Value.ItemDimensionMappings = null;
             }
             base.Clear();
         }
@@ -157,7 +157,7 @@ namespace RVTFabExchange.Import
                         }
 
                         // Locked nodes are unlocked in the reverse of the order they were locked.
-                        mf.itemDimensionMappings.ReadXml(bXMLReader, item);
+                        mf.ItemDimensionMappings.ReadXml(bXMLReader, item);
                         bXMLReader.Unlock(item, false);
                     }
                     bXMLReader.Unlock(trash, false);
@@ -185,7 +185,7 @@ namespace RVTFabExchange.Import
                     bXMLWriter.SetTextAttribute(item, (int)XmlTags.SLX_REVITFLIP, kvp.Value.Flip ? TrueFalseType.True.ToString() : TrueFalseType.False.ToString());
                     bXMLWriter.SetTextAttribute(item, (int)XmlTags.SLX_REVITHANDORIENTED, kvp.Value.HandOriented? TrueFalseType.True.ToString() : TrueFalseType.False.ToString());
                     bXMLWriter.SetText(item, kvp.Key);
-                    kvp.Value.itemDimensionMappings.WriteXml(bXMLWriter, item);
+                    kvp.Value.ItemDimensionMappings.WriteXml(bXMLWriter, item);
                     // Compresses each item once all of its children are added.
                     bXMLWriter.bXMLElement_Compress(item);
                 }

@@ -117,7 +117,7 @@ namespace RVTFabExchange.Import
                     {
                         itemList.ForEach(delegate (ImpItem x) { x.HostFaceType = kvp.Value.HostFaceType; });
                         itemList.ForEach(delegate (ImpItem x) { x.Flip         = kvp.Value.Flip;         });
-                        itemList.ForEach(delegate (ImpItem x) { x.Handoriented = kvp.Value.HandOriented; });
+                        itemList.ForEach(delegate (ImpItem x) { x.HandOriented = kvp.Value.HandOriented; });
                     }
                 }
             } 
@@ -165,7 +165,7 @@ namespace RVTFabExchange.Import
         private void checkFamilyControlEnablings(ImpItem ImpItem)
         {
             flipCheckBox.Checked = ImpItem.Flip;
-            handorientedCheckBox.Checked = ImpItem.Handoriented;
+            handorientedCheckBox.Checked = ImpItem.HandOriented;
 
             // The value "MEPCurveType" in FamilySymbolName marks a duct or pipe type mapping. Such
             // a mapping has no family symbol to look up, so the lookup runs only for family
@@ -216,7 +216,7 @@ namespace RVTFabExchange.Import
             }
 
             flipCheckBox.Checked = importItem.Flip;
-            handorientedCheckBox.Checked = importItem.Handoriented;
+            handorientedCheckBox.Checked = importItem.HandOriented;
 
         }
 
@@ -448,10 +448,10 @@ namespace RVTFabExchange.Import
             ImpItem impItem = importedFamilyItemList.SelectedItem as ImpItem;
             // Same guard as for Flip. Setting the box from the item's value does not write back to
             // the dictionary.
-            if (impItem.Handoriented != handorientedCheckBox.Checked)
+            if (impItem.HandOriented != handorientedCheckBox.Checked)
             {
-                impItem.Handoriented = handorientedCheckBox.Checked;
-                RIFFile.MappingFamilyDictionary[impItem.Name].HandOriented = impItem.Handoriented;
+                impItem.HandOriented = handorientedCheckBox.Checked;
+                RIFFile.MappingFamilyDictionary[impItem.Name].HandOriented = impItem.HandOriented;
             }
         }
 
@@ -558,7 +558,7 @@ namespace RVTFabExchange.Import
             findFamilyOrCurve(importItem, out selectedFamily, out family);
             if (selectedFamily != null && family != null)
             {
-                MappingDimensions mappingDimensions = family.itemDimensionMappings;
+                MappingDimensions mappingDimensions = family.ItemDimensionMappings;
                 // The mapping list is passed by reference to the editor. The grid is rebuilt after
                 // the dialog closes, whatever its result.
                 DimMappingUI dm = new DimMappingUI(ref mappingDimensions, importItem.ItemDimensions);
@@ -877,7 +877,7 @@ namespace RVTFabExchange.Import
             {
                 family = RIFFile.MappingFamilyDictionary.MappingFamily(selectedItem.Name);
 
-                MappingDimensions mappingDimensions = family.itemDimensionMappings;
+                MappingDimensions mappingDimensions = family.ItemDimensionMappings;
                 UpdateDimensions(selectedElement, ref mappingDimensions, selectedItem.ItemDimensions);
 
             }

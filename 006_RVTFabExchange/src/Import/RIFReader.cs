@@ -1031,7 +1031,7 @@ namespace RVTFabExchange.Import
                                 // connections.
                                 if (isFitting == false
                                   && foundImpConnector != null
-                                  && foundImpConnector.MEPSytemName != null)
+                                  && foundImpConnector.MEPSystemName != null)
                                 {
                                     if (connector2.Domain == Domain.DomainHvac
                                       || connector2.Domain == Domain.DomainPiping)
@@ -1045,7 +1045,7 @@ namespace RVTFabExchange.Import
                                                 // name, and duct or pipe system type. The same name
                                                 // with a different system type makes a separate
                                                 // candidate.
-                                                if (impSystemCandidate.Domain == connector2.Domain && impSystemCandidate.Name.Equals(foundImpConnector.MEPSytemName, StringComparison.OrdinalIgnoreCase))
+                                                if (impSystemCandidate.Domain == connector2.Domain && impSystemCandidate.Name.Equals(foundImpConnector.MEPSystemName, StringComparison.OrdinalIgnoreCase))
                                                 {
                                                     if ((impSystemCandidate.Domain == Domain.DomainHvac && impSystemCandidate.DuctSystemType == connector2.DuctSystemType)
                                                       || (impSystemCandidate.Domain == Domain.DomainPiping && impSystemCandidate.PipeSystemType == connector2.PipeSystemType))
@@ -1057,7 +1057,7 @@ namespace RVTFabExchange.Import
                                             }
                                             if (systemCandidate == null)
                                             {
-                                                systemCandidate = new ImpSystemCandidate(foundImpConnector.MEPSytemName, connector2);
+                                                systemCandidate = new ImpSystemCandidate(foundImpConnector.MEPSystemName, connector2);
                                                 this.impSystemCandidates.Add(systemCandidate);
                                             }
                                             systemCandidate.AddConnector(connector2);
@@ -1484,7 +1484,7 @@ namespace RVTFabExchange.Import
                 System.IntPtr sys_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_SERVICE);
                 if (sys_xml != System.IntPtr.Zero)
                 {
-                    impConnector.MEPSytemName = this.bXMLReader.GetTextData(sys_xml);
+                    impConnector.MEPSystemName = this.bXMLReader.GetTextData(sys_xml);
                 }
 
                 System.IntPtr conn_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_CONNECTION);
@@ -2177,7 +2177,7 @@ namespace RVTFabExchange.Import
                 this.alignToConnector(familyInstance, hostObject, alignConnector.Value, alignConnector.Key);
                 if (alignConnectors.Count == 1)
                 {
-                    if (impItem.Handoriented)
+                    if (impItem.HandOriented)
                     {
                         this.alignToFamilyHandOrientation(familyInstance, alignConnectors.First().Key, impTransform);
                     }
