@@ -20,7 +20,7 @@ namespace RVTFabExchange.Import
         readonly string xmlPath;
         string loadedMessage;
         string missingMessage;
-        string bixfamilyMappingFile;
+        string reportFileName;
         public List<FamilyLoaderItem> FamilyLoaderItems { get; set; }
         /// <summary>
         /// Parameterless constructor is required by XmlSerializer; it leaves FamilyLoaderItems null
@@ -36,7 +36,7 @@ namespace RVTFabExchange.Import
             this.missingMessage = null;
             // The report file sits beside the config with a .log extension, e.g.
             // "C:\cfg\FamilyLoaderConfig.xml" gives "C:\cfg\FamilyLoaderConfig.log".
-            this.bixfamilyMappingFile = Path.ChangeExtension(xmlPath, "log");
+            this.reportFileName = Path.ChangeExtension(xmlPath, "log");
             // Load if available from file
             FamilyLoader.Deserialize(this);
         }
@@ -58,7 +58,7 @@ namespace RVTFabExchange.Import
                 out missingFamilyTypes))
             {
                 // reset the messages
-                Reports reports = new Reports(this.bixfamilyMappingFile);
+                Reports reports = new Reports(this.reportFileName);
                 reports.Add("Following families are not found:");
                 int iLoadedCount = 0;
                 int iMissingCount = 0;
@@ -115,7 +115,7 @@ namespace RVTFabExchange.Import
             {
                 // Opens the report with the shell's default handler for .log files before showing
                 // the message box.
-                Process.Start(bixfamilyMappingFile);
+                Process.Start(reportFileName);
                 MessageBox.Show(missingMessage, "Missing loaded Families");
             }
         }

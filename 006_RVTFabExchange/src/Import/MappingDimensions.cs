@@ -36,14 +36,14 @@ namespace RVTFabExchange.Import
         {
             // Replaces any existing mappings.
             Clear();
-            IntPtr trash = bXMLReader.GetChildByTag(item_xml, (int)XmlTags.SLX_REVITPARAMETERS);
-            if (trash != IntPtr.Zero)
+            IntPtr parameters = bXMLReader.GetChildByTag(item_xml, (int)XmlTags.SLX_REVITPARAMETERS);
+            if (parameters != IntPtr.Zero)
             {
-                bXMLReader.Lock(trash);
-                int count = bXMLReader.ChildCount(trash);
+                bXMLReader.Lock(parameters);
+                int count = bXMLReader.ChildCount(parameters);
                 for (int index = 0; index < count; index++)
                 {
-                    IntPtr mapping = bXMLReader.GetChildByIndex(trash, index);
+                    IntPtr mapping = bXMLReader.GetChildByIndex(parameters, index);
                     bXMLReader.Lock(mapping);
 
                     string revitDimName = (bXMLReader.GetTextData(mapping));
@@ -94,15 +94,15 @@ namespace RVTFabExchange.Import
                     dim.ImpDimName = impDimName;
                     bXMLReader.Unlock(mapping, false);
                 }
-                bXMLReader.Unlock(trash, false);
+                bXMLReader.Unlock(parameters, false);
             }
         }
         public void WriteXml(bXMLWrapper bXMLWriter, IntPtr slx_item)
         {
-            IntPtr trash = bXMLWriter.AddChildElement(slx_item, (int)XmlTags.SLX_REVITPARAMETERS);
+            IntPtr parameters = bXMLWriter.AddChildElement(slx_item, (int)XmlTags.SLX_REVITPARAMETERS);
             foreach (MappingDimension dim in this)
             {
-                IntPtr m = bXMLWriter.AddChildElement(trash, (int)XmlTags.SLX_REVITPARAMETER);
+                IntPtr m = bXMLWriter.AddChildElement(parameters, (int)XmlTags.SLX_REVITPARAMETER);
                 bXMLWriter.SetText(m, dim.RevitDimName);
                 bXMLWriter.SetTextAttribute(m, (int)XmlTags.SLX_MAPTYPE, dim.DimTypeItem.ToString());
                 // The attribute written depends on the map type and matches what ReadXml expects:

@@ -114,14 +114,14 @@ namespace RVTFabExchange.Import
             if (doc != IntPtr.Zero)
             {
                 bXMLReader.Lock(doc);
-                IntPtr trash = bXMLReader.GetChildByTag(doc, (int)XmlTags.SLX_ITEMS);
-                if (trash != IntPtr.Zero)
+                IntPtr items = bXMLReader.GetChildByTag(doc, (int)XmlTags.SLX_ITEMS);
+                if (items != IntPtr.Zero)
                 {
-                    bXMLReader.Lock(trash);
-                    int count = bXMLReader.ChildCount(trash);
+                    bXMLReader.Lock(items);
+                    int count = bXMLReader.ChildCount(items);
                     for (int index = 0; index < count; index++)
                     {
-                        IntPtr item = bXMLReader.GetChildByIndex(trash, index);
+                        IntPtr item = bXMLReader.GetChildByIndex(items, index);
                         bXMLReader.Lock(item);
 
                         string family_Name = bXMLReader.GetTextAttribute(item, (int)XmlTags.SLX_REVITFAMILYNAME);
@@ -160,7 +160,7 @@ namespace RVTFabExchange.Import
                         mf.ItemDimensionMappings.ReadXml(bXMLReader, item);
                         bXMLReader.Unlock(item, false);
                     }
-                    bXMLReader.Unlock(trash, false);
+                    bXMLReader.Unlock(items, false);
                 }
                 bXMLReader.Unlock(doc, false);
             }

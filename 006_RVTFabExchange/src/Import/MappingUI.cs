@@ -161,22 +161,22 @@ namespace RVTFabExchange.Import
         /// This method applies search operations to read the selected item information 
         /// from the mapping BIX dictionary and sets the control elements values accordingly.
         /// </summary>
-        /// <param name="ImpItem"></param>
-        private void checkFamilyControlEnablings(ImpItem ImpItem)
+        /// <param name="impItem"></param>
+        private void checkFamilyControlEnablings(ImpItem impItem)
         {
-            flipCheckBox.Checked = ImpItem.Flip;
-            handorientedCheckBox.Checked = ImpItem.HandOriented;
+            flipCheckBox.Checked = impItem.Flip;
+            handorientedCheckBox.Checked = impItem.HandOriented;
 
             // The value "MEPCurveType" in FamilySymbolName marks a duct or pipe type mapping. Such
             // a mapping has no family symbol to look up, so the lookup runs only for family
             // mappings whose symbol is still unresolved.
-            if (ImpItem.Family != null && ImpItem.FamilySymbolName != null &&
-                (ImpItem.FamilySymbolName != "MEPCurveType") && (ImpItem.FamilySymbol == null))
+            if (impItem.Family != null && impItem.FamilySymbolName != null &&
+                (impItem.FamilySymbolName != "MEPCurveType") && (impItem.FamilySymbol == null))
             {
-                RevitUtils.lookForFamilySymbol(ImpItem);
+                RevitUtils.lookForFamilySymbol(impItem);
             }
 
-            bool NeedsHostObject = ImpItem.FamilySymbol != null ? RevitUtils.elementNeedsHostObject(ImpItem.FamilySymbol as FamilySymbol) : false;
+            bool NeedsHostObject = impItem.FamilySymbol != null ? RevitUtils.elementNeedsHostObject(impItem.FamilySymbol as FamilySymbol) : false;
 
             ceilingBasedCheckBox.Enabled = NeedsHostObject;
             wallBasedCheckBox.Enabled = NeedsHostObject;
@@ -187,7 +187,7 @@ namespace RVTFabExchange.Import
             // writes the item's host face from the boxes as they are at that moment.
             if (NeedsHostObject)
             {
-                HostFaceType hostFaceType = ImpItem.HostFaceType;
+                HostFaceType hostFaceType = impItem.HostFaceType;
                 ceilingBasedCheckBox.Checked = hostFaceType == HostFaceType.Ceiling || hostFaceType == HostFaceType.WallOrCeiling;
                 wallBasedCheckBox.Checked    = hostFaceType == HostFaceType.Wall    || hostFaceType == HostFaceType.WallOrCeiling;
                 mepCurveBasedCheckBox.Checked = hostFaceType == HostFaceType.MEPCurve;

@@ -84,7 +84,7 @@ namespace RVTFabExchange.Import
         /// Returns the connector manager of a curve or a family instance, or null for any other
         /// element type.
         /// </summary>
-        private ConnectorManager GetConnectionManger(ElementId id)
+        private ConnectorManager GetConnectorManager(ElementId id)
         {
             Element element = ImportCmd.ActiveDocument.GetElement(id);
             ConnectorManager connMgr = null;
@@ -149,7 +149,7 @@ namespace RVTFabExchange.Import
         {
             if (impConnector.Connection == null)
                 return;
-            ConnectorManager containerConnMgr = this.GetConnectionManger(kvp.Value.Id);
+            ConnectorManager containerConnMgr = this.GetConnectorManager(kvp.Value.Id);
             if (containerConnMgr == null)
                 return;
             Connector connector = this.FindConnector(containerConnMgr, impConnector);
@@ -163,7 +163,7 @@ namespace RVTFabExchange.Import
                 if (connectedItem.Connectors == null)
                     return;
                 string connectedItemName = RevitUtils.GetElementName(connectedItem.Id);
-                ConnectorManager connectedConnMgr = this.GetConnectionManger(connectedItem.Id);
+                ConnectorManager connectedConnMgr = this.GetConnectorManager(connectedItem.Id);
                 if (connectedConnMgr == null)
                     return;
 
@@ -376,9 +376,9 @@ namespace RVTFabExchange.Import
                 {
                     System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                     string idName = this.bXMLReader.GetTextData(idName_xml);
-                    System.IntPtr matrix_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
-                    System.IntPtr matrixData_xml = this.bXMLReader.GetChildByIndex(matrix_xml, 0);
-                    string matrixInts = this.bXMLReader.GetTextData(matrixData_xml);
+                    System.IntPtr services_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
+                    System.IntPtr service_xml = this.bXMLReader.GetChildByIndex(services_xml, 0);
+                    string serviceName = this.bXMLReader.GetTextData(service_xml);
 
                     foreach (ImpItem impItem in this.ImpFamilyItemMapping)
                     {
@@ -414,60 +414,60 @@ namespace RVTFabExchange.Import
                             t1.Start();
 
                             bool isFlexCurve = false;
-                            MEPCurve cableCurveCreated = null;
+                            MEPCurve curveCreated = null;
 
                             try
                             {
-                                MEPCurveType cableCurveType;
-                                if (RevitUtils.lookForMepCurveType(impItem, out cableCurveType))
+                                MEPCurveType curveType;
+                                if (RevitUtils.lookForMepCurveType(impItem, out curveType))
                                 {
-                                    if (cableCurveType is DuctType)
+                                    if (curveType is DuctType)
                                     {
-                                        cableCurveCreated = Duct.Create(
+                                        curveCreated = Duct.Create(
                                           ImportCmd.ActiveDocument,
                                           /* systemTypeId */ null,
-                                          cableCurveType.Id,
-                                          cableCurveType.LevelId,
+                                          curveType.Id,
+                                          curveType.LevelId,
                                           c1xyz,
                                           c2xyz);
                                     }
-                                    else if (cableCurveType is FlexDuctType)
+                                    else if (curveType is FlexDuctType)
                                     {
                                         // For flex types the end points are not used directly.
                                         // CreateFlexCurve builds the curve from spline points or
                                         // from temporary stubs, so the moving step below treats
                                         // flex curves differently.
-                                        cableCurveCreated = CreateFlexCurve(
+                                        curveCreated = CreateFlexCurve(
                                           object_xml,
                                           impItem,
-                                          (FlexDuctType)cableCurveType,
+                                          (FlexDuctType)curveType,
                                           impConnectors);
                                         isFlexCurve = true;
                                     }
-                                    else if (cableCurveType is PipeType)
+                                    else if (curveType is PipeType)
                                     {
-                                        cableCurveCreated = Pipe.Create(
+                                        curveCreated = Pipe.Create(
                                           ImportCmd.ActiveDocument,
                                           /* systemTypeId */ null,
-                                          cableCurveType.Id,
-                                          cableCurveType.LevelId,
+                                          curveType.Id,
+                                          curveType.LevelId,
                                           c1xyz,
                                           c2xyz);
                                     }
-                                    else if (cableCurveType is FlexPipeType)
+                                    else if (curveType is FlexPipeType)
                                     {
-                                        cableCurveCreated = CreateFlexCurve(
+                                        curveCreated = CreateFlexCurve(
                                           object_xml,
                                           impItem,
-                                          (FlexPipeType)cableCurveType,
+                                          (FlexPipeType)curveType,
                                           impConnectors);
                                         isFlexCurve = true;
                                     }
-                                    else if (cableCurveType is Autodesk.Revit.DB.Electrical.CableTrayType)
+                                    else if (curveType is Autodesk.Revit.DB.Electrical.CableTrayType)
                                     {
-                                        cableCurveCreated = Autodesk.Revit.DB.Electrical.CableTray.Create(
+                                        curveCreated = Autodesk.Revit.DB.Electrical.CableTray.Create(
                                           ImportCmd.ActiveDocument,
-                                          cableCurveType.Id,
+                                          curveType.Id,
                                           c1xyz,
                                           c2xyz,
                                           ElementId.InvalidElementId);
@@ -476,7 +476,7 @@ namespace RVTFabExchange.Import
                                         // match the file's width vector. Only those vertical trays
                                         // return an id, and only those are collected for
                                         // checkAndRotateConnectedCableTray.
-                                        ElementId cableTrayId = this.checkAndRotateCableTray((Autodesk.Revit.DB.Electrical.CableTray)cableCurveCreated, impConnectors);
+                                        ElementId cableTrayId = this.checkAndRotateCableTray((Autodesk.Revit.DB.Electrical.CableTray)curveCreated, impConnectors);
                                         if (cableTrayId != null)
                                         {
                                             if (this.lstCableTrayCheck == null)
@@ -496,21 +496,21 @@ namespace RVTFabExchange.Import
                             {
                                 ImportCmd.Reports.AddError(false, impItem,
                                   string.Format("MEPCurve creation failed, exception: {0}", ex.Message));
-                                cableCurveCreated = null;
+                                curveCreated = null;
                             }
                             finally
                             {
-                                // Runs even when creation failed, so cableCurveCreated may be null
+                                // Runs even when creation failed, so curveCreated may be null
                                 // here. Every object therefore still reaches the service-system
-                                // mapping with its matrix text.
-                                ImportCmd.ImpServiceSystem.addElementToFinalMapping(cableCurveCreated, matrixInts);
+                                // mapping with its service name.
+                                ImportCmd.ImpServiceSystem.addElementToFinalMapping(curveCreated, serviceName);
                             }
 
-                            if (cableCurveCreated == null)
+                            if (curveCreated == null)
                             {
                                 // The condition is always false inside this branch, so the error
                                 // is always reported before the rollback.
-                                ImportCmd.Reports.AddError(cableCurveCreated != null, impItem, "MEPCurve creation failed");
+                                ImportCmd.Reports.AddError(curveCreated != null, impItem, "MEPCurve creation failed");
                                 t1.RollBack();
                                 continue;
                             }
@@ -520,7 +520,7 @@ namespace RVTFabExchange.Import
                             // Width and height are then swapped when set, so the section comes out
                             // the same.
                             bool swap = false;
-                            foreach (Connector connector in cableCurveCreated.ConnectorManager.Connectors)
+                            foreach (Connector connector in curveCreated.ConnectorManager.Connectors)
                             {
                                 if (connector.CoordinateSystem.BasisZ.IsCodirectionalTo(impConnectors[0].OutVec))
                                 {
@@ -528,7 +528,7 @@ namespace RVTFabExchange.Import
                                     break;
                                 }
                             }
-                            this.setCurveConnectorParameter(cableCurveCreated, impItem, impConnectors[0], swap);
+                            this.setCurveConnectorParameter(curveCreated, impItem, impConnectors[0], swap);
 
                             try
                             {
@@ -537,7 +537,7 @@ namespace RVTFabExchange.Import
                                 // decides a single move toward the nearer requested point. Once
                                 // moveVector is non-zero it is not recomputed for rigid curves.
                                 XYZ moveVector = XYZ.Zero;
-                                foreach (Connector connector in cableCurveCreated.ConnectorManager.Connectors)
+                                foreach (Connector connector in curveCreated.ConnectorManager.Connectors)
                                 {
                                     if (isFlexCurve)
                                     {
@@ -582,7 +582,7 @@ namespace RVTFabExchange.Import
                                 {
                                     ElementTransformUtils.MoveElement(
                                       ImportCmd.ActiveDocument,
-                                      cableCurveCreated.Id,
+                                      curveCreated.Id,
                                       moveVector);
                                 }
                             }
@@ -594,11 +594,11 @@ namespace RVTFabExchange.Import
                             // Keeps the requested end points, not the possibly moved curve.
                             // GetVirtualPOrigin and take-off placement search against these
                             // segments.
-                            this.createdCurveSegments.Add(new CreatedCurveSegment(cableCurveCreated, c1xyz, c2xyz));
+                            this.createdCurveSegments.Add(new CreatedCurveSegment(curveCreated, c1xyz, c2xyz));
 
                             HandledItem handledItem = new HandledItem();
                             this.handledItems.Add(guid, handledItem);
-                            handledItem.Id = cableCurveCreated.Id;
+                            handledItem.Id = curveCreated.Id;
                             handledItem.Connectors = impConnectors;
                             t1.Commit();
                             // The first matching mapping item wins; the remaining items for this
@@ -643,19 +643,19 @@ namespace RVTFabExchange.Import
                 {
                     System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                     string idName = this.bXMLReader.GetTextData(idName_xml);
-                    System.IntPtr matrix_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
-                    System.IntPtr matrixData_xml = this.bXMLReader.GetChildByIndex(matrix_xml, 0);
-                    string matrixInts = this.bXMLReader.GetTextData(matrixData_xml);
+                    System.IntPtr services_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
+                    System.IntPtr service_xml = this.bXMLReader.GetChildByIndex(services_xml, 0);
+                    string serviceName = this.bXMLReader.GetTextData(service_xml);
                     // Stays null when the object has no transform. Face-hosted placement then
                     // passes a null origin, and AlignFamily's impTransform.Inverse throws, which
                     // is caught and reported there.
                     XYZ origin = null;
-                    Transform impTranform = null;
+                    Transform impTransform = null;
                     System.IntPtr transform_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_MATRIX);
                     if (transform_xml != IntPtr.Zero)
                     {
-                        impTranform = GetXmlMatrixData(transform_xml);
-                        origin = impTranform.Origin;
+                        impTransform = GetXmlMatrixData(transform_xml);
+                        origin = impTransform.Origin;
                     }
 
                     // read level for imported item
@@ -789,7 +789,7 @@ namespace RVTFabExchange.Import
 
                             Connector connector = RevitUtils.getFirstConnector(familyInstanceCreated.MEPModel.ConnectorManager);
                             bool isCableTray = false;
-                            PartType cableTrayPartType = PartType.Undefined;
+                            PartType fittingPartType = PartType.Undefined;
                             // A family whose first connector is missing or belongs to another
                             // domain, such as electrical, is rolled back. It still advances the
                             // progress bar, so the bar keeps pace with the objects.
@@ -804,7 +804,7 @@ namespace RVTFabExchange.Import
                             if (connector.Domain == Domain.DomainCableTrayConduit)
                             {
                                 isCableTray = true;
-                                cableTrayPartType = RevitUtils.getCableTrayPartType(familyInstanceCreated);
+                                fittingPartType = RevitUtils.getCableTrayPartType(familyInstanceCreated);
                             }
 
                             bool isMechanicalFitting = false;
@@ -857,14 +857,14 @@ namespace RVTFabExchange.Import
                             XYZ correctConnectorLocation1 = null;
                             XYZ correctConnectorOutDir1 = null;
                             List<ElementId> tempCurvesIds = null;
-                            bool useFirsCreatedFamilyInstance = true;
+                            bool useFirstCreatedFamilyInstance = true;
                             ConnectorSet connectors = familyInstanceCreated.MEPModel.ConnectorManager.Connectors;
 
                             bool isFitting = false;
                             if (mechanicalFitting != null)
                             {
                                 isFitting = true;
-                                cableTrayPartType = mechanicalFitting.PartType;
+                                fittingPartType = mechanicalFitting.PartType;
                             }
                             if (isFitting || isCableTray)
                             {
@@ -873,20 +873,20 @@ namespace RVTFabExchange.Import
                                     // Elbows, and all offset fittings, are oriented in place by
                                     // TransformInstance instead of being rebuilt through
                                     // NewElbowFitting. The placed instance is kept
-                                    // (useFirsCreatedFamilyInstance = true) and treated as a
+                                    // (useFirstCreatedFamilyInstance = true) and treated as a
                                     // mechanical fitting, so AlignFamily is not called for it.
-                                    if (useNewFamilyInstanceForElbows && cableTrayPartType == PartType.Elbow)
+                                    if (useNewFamilyInstanceForElbows && fittingPartType == PartType.Elbow)
                                     {
                                         TransformInstance transformInstance = new TransformInstance(familyInstanceCreated, item, impConnectors);
                                         transformInstance.alignElbow();
-                                        useFirsCreatedFamilyInstance = true;
+                                        useFirstCreatedFamilyInstance = true;
                                         isMechanicalFitting = true;
                                     }
-                                    else if (isFitting && PartType.Offset == cableTrayPartType)
+                                    else if (isFitting && PartType.Offset == fittingPartType)
                                     {
                                       TransformInstance transformInstance = new TransformInstance(familyInstanceCreated, item, impConnectors);
                                       transformInstance.alignOffset();
-                                      useFirsCreatedFamilyInstance = true;
+                                      useFirstCreatedFamilyInstance = true;
                                       isMechanicalFitting = true;
                                     }
                                     else
@@ -897,7 +897,7 @@ namespace RVTFabExchange.Import
                                         // again right after.
                                         isMechanicalFitting = this.InsertFitting(
                                           ref familyInstanceCreated,
-                                          ref useFirsCreatedFamilyInstance,
+                                          ref useFirstCreatedFamilyInstance,
                                           ref correctConnectorLocation0,
                                           ref correctConnectorOutDir0,
                                           ref correctConnectorWidthDir0,
@@ -916,12 +916,12 @@ namespace RVTFabExchange.Import
                                 {
                                     ImportCmd.Reports.Add(false, item,
                                       string.Format("Fitting creation failed, using NewFamilyInstance instead: {0}", ex.Message));
-                                    useFirsCreatedFamilyInstance = true;
+                                    useFirstCreatedFamilyInstance = true;
                                 }
                                 
                                 // The instance is dropped only when InsertFitting neither produced
                                 // a fitting nor asked to keep the placed instance.
-                                if (isMechanicalFitting == false && useFirsCreatedFamilyInstance == false)
+                                if (isMechanicalFitting == false && useFirstCreatedFamilyInstance == false)
                                 {
                                     t1.RollBack();
                                     break;
@@ -972,7 +972,7 @@ namespace RVTFabExchange.Import
                                 // AlignFitting is needed only when a rebuilt fitting came from
                                 // InsertFitting. Instances kept as placed were already oriented by
                                 // TransformInstance or need no further move.
-                                if (useFirsCreatedFamilyInstance == false)
+                                if (useFirstCreatedFamilyInstance == false)
                                 {
                                     this.AlignFitting(familyInstanceCreated,
                                     correctConnectorLocation0, correctConnectorOutDir0, correctConnectorWidthDir0,
@@ -981,7 +981,7 @@ namespace RVTFabExchange.Import
                             }
                             else
                             {
-                                AlignFamily(familyInstanceCreated, hostObject, item, impTranform, impConnectors);
+                                AlignFamily(familyInstanceCreated, hostObject, item, impTransform, impConnectors);
                             }
                             this.createdFamilyInstances.Add(familyInstanceCreated);
 
@@ -1769,11 +1769,11 @@ namespace RVTFabExchange.Import
         /// New...Fitting call runs with the stub connectors. Returns true, with the original
         /// deleted, when a replacement was created. Otherwise the original is kept when the stub
         /// count does not match, or dropped when the caller sees false and
-        /// useFirsCreatedFamilyInstance still false.
+        /// useFirstCreatedFamilyInstance still false.
         /// </summary>
         public bool InsertFitting(
           ref FamilyInstance familyInstance,
-          ref bool useFirsCreatedFamilyInstance,
+          ref bool useFirstCreatedFamilyInstance,
           ref XYZ correctConnectorLocation0,
           ref XYZ correctConnectorOutDir0,
           ref XYZ correctConnectorWidthDir0,
@@ -1786,7 +1786,7 @@ namespace RVTFabExchange.Import
           List<ImpConnector> impConnectors,
           ConnectorSet connectors)
         {
-            useFirsCreatedFamilyInstance = false;
+            useFirstCreatedFamilyInstance = false;
             bool alignFamilyAndExitWithTrue = false;
 
             correctConnectorLocation0 = null;
@@ -1933,7 +1933,7 @@ namespace RVTFabExchange.Import
                         familyInstance = ImportCmd.CreationDocument.NewTransitionFitting(
                           createdConnectors[0].RequireConnector(), createdConnectors[1].RequireConnector());
                         alignFamilyAndExitWithTrue = true;
-                        useFirsCreatedFamilyInstance = false;
+                        useFirstCreatedFamilyInstance = false;
                     }
                     else if (partType == PartType.Tee || partType == PartType.LateralTee
                       || partType == PartType.TapInlineBranch || partType == PartType.TapSideBranch)
@@ -1972,7 +1972,7 @@ namespace RVTFabExchange.Import
                 }
                 else
                 {
-                    useFirsCreatedFamilyInstance = true;
+                    useFirstCreatedFamilyInstance = true;
                 }
             }
 
@@ -2506,7 +2506,7 @@ namespace RVTFabExchange.Import
         /// <summary>
         /// Creates a two-foot stub curve, in the domain of the first family connector, that starts
         /// at the file connector (optionally moved away) and runs along its out direction.
-        /// newFirstCconnector is the stub end at the start point. Any failure returns null.
+        /// newFirstConnector is the stub end at the start point. Any failure returns null.
         /// </summary>
         public MEPCurve CreateMEPCurve(
           ImpItem impItem,
@@ -2514,11 +2514,11 @@ namespace RVTFabExchange.Import
           ConnectorSet connectors,
           bool moveAway,
           bool checkHeightWidth,
-          out Connector newFirstCconnector,
+          out Connector newFirstConnector,
           string partTypeName = "")
         {
-            MEPCurve newCable = null;
-            newFirstCconnector = null;
+            MEPCurve newCurve = null;
+            newFirstConnector = null;
 
             try
             {
@@ -2535,7 +2535,7 @@ namespace RVTFabExchange.Import
                     if (firstExistingConnector.Domain == Domain.DomainHvac)
                     {
                         DuctType ductType = this.GetDuctCurveType(impConnector.Shape, false) as DuctType;
-                        newCable = Duct.Create(
+                        newCurve = Duct.Create(
                               ImportCmd.ActiveDocument,
                                 /* systemTypeId */ null,
                                 ductType.Id,
@@ -2546,7 +2546,7 @@ namespace RVTFabExchange.Import
                     else if (firstExistingConnector.Domain == Domain.DomainPiping)
                     {
                         PipeType pipeType = this.GetPipeCurveType(false) as PipeType;
-                        newCable = Pipe.Create(
+                        newCurve = Pipe.Create(
                               ImportCmd.ActiveDocument,
                                 /* systemTypeId */ null,
                                 pipeType.Id,
@@ -2572,7 +2572,7 @@ namespace RVTFabExchange.Import
                         {
                             cableTrayTypeSearched = collectorFamiliyTypes.First(e => e.Name.Equals("Channel Cable Tray"));
                         }
-                        newCable = Autodesk.Revit.DB.Electrical.CableTray.Create(
+                        newCurve = Autodesk.Revit.DB.Electrical.CableTray.Create(
                           ImportCmd.ActiveDocument,
                           cableTrayTypeSearched.Id,
                           newCon0XYZ,
@@ -2580,19 +2580,19 @@ namespace RVTFabExchange.Import
                           ElementId.InvalidElementId);
                     }
 
-                    this.setCurveConnectorParameter(newCable, impItem, impConnector, false);
-                    newFirstCconnector = GetConnector(newCable.ConnectorManager.Connectors, newCon0XYZ);
+                    this.setCurveConnectorParameter(newCurve, impItem, impConnector, false);
+                    newFirstConnector = GetConnector(newCurve.ConnectorManager.Connectors, newCon0XYZ);
 
                     if (firstExistingConnector.Domain == Domain.DomainHvac && checkHeightWidth
                       || firstExistingConnector.Domain == Domain.DomainCableTrayConduit)
                     {
                         // Non-parallel width vectors mean a 90-degree offset, so one quarter turn
                         // about the stub axis lines up the profile. Pipes are never turned.
-                        if (!impConnector.WidthVec.IsParallel(newFirstCconnector.CoordinateSystem.BasisX))
+                        if (!impConnector.WidthVec.IsParallel(newFirstConnector.CoordinateSystem.BasisX))
                         {
-                            Autodesk.Revit.DB.Line axis = Autodesk.Revit.DB.Line.CreateUnbound(newFirstCconnector.Origin, newFirstCconnector.CoordinateSystem.BasisZ);
+                            Autodesk.Revit.DB.Line axis = Autodesk.Revit.DB.Line.CreateUnbound(newFirstConnector.Origin, newFirstConnector.CoordinateSystem.BasisZ);
                                 ElementTransformUtils.RotateElement(
-                                    ImportCmd.ActiveDocument, newCable.Id, axis, Math.PI / 2.0);
+                                    ImportCmd.ActiveDocument, newCurve.Id, axis, Math.PI / 2.0);
                         }
                     }
 
@@ -2603,9 +2603,9 @@ namespace RVTFabExchange.Import
             catch (Exception)
             {
                 // The sub-transaction was rolled back, so the curve is gone.
-                newCable = null;
+                newCurve = null;
             }
-            return newCable;
+            return newCurve;
         }
 
         /// <summary>
@@ -3209,9 +3209,9 @@ namespace RVTFabExchange.Import
                         IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                         string idName = this.bXMLReader.GetTextData(idName_xml);
 
-                        System.IntPtr model_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
-                        System.IntPtr modelData_xml = this.bXMLReader.GetChildByIndex(model_xml, 0);
-                        string fabName = this.bXMLReader.GetTextData(modelData_xml);
+                        System.IntPtr services_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
+                        System.IntPtr service_xml = this.bXMLReader.GetChildByIndex(services_xml, 0);
+                        string fabName = this.bXMLReader.GetTextData(service_xml);
                         ImportCmd.ImpServiceSystem.addFABentry(fabName);
 
                         // ImpFamilyItemMapping is de-duplicated by ImpItem equality. When many
