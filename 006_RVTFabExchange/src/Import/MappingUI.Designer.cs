@@ -28,7 +28,7 @@ namespace RVTFabExchange.Import
         /// </summary>
         private void InitializeComponent()
         {
-            this.saveMappingutton = new System.Windows.Forms.Button();
+            this.saveMappingButton = new System.Windows.Forms.Button();
             this.readMappingButton = new System.Windows.Forms.Button();
             this.clearMappingButton = new System.Windows.Forms.Button();
             this.importedFamilyItemList = new System.Windows.Forms.ListBox();
@@ -97,16 +97,16 @@ namespace RVTFabExchange.Import
             okButton.UseVisualStyleBackColor = true;
             okButton.Click += new System.EventHandler(this.okButton_Click);
             // 
-            // saveMappingutton
+            // saveMappingButton
             // 
-            this.saveMappingutton.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left)));
-            this.saveMappingutton.Location = new System.Drawing.Point(155, 522);
-            this.saveMappingutton.Name = "saveMappingutton";
-            this.saveMappingutton.Size = new System.Drawing.Size(151, 23);
-            this.saveMappingutton.TabIndex = 2;
-            this.saveMappingutton.Text = "&Save Mapping ...";
-            this.saveMappingutton.UseVisualStyleBackColor = true;
-            this.saveMappingutton.Click += new System.EventHandler(this.saveMappingsButton_Click);
+            this.saveMappingButton.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left)));
+            this.saveMappingButton.Location = new System.Drawing.Point(155, 522);
+            this.saveMappingButton.Name = "saveMappingButton";
+            this.saveMappingButton.Size = new System.Drawing.Size(151, 23);
+            this.saveMappingButton.TabIndex = 2;
+            this.saveMappingButton.Text = "&Save Mapping ...";
+            this.saveMappingButton.UseVisualStyleBackColor = true;
+            this.saveMappingButton.Click += new System.EventHandler(this.saveMappingsButton_Click);
             // 
             // readMappingButton
             // 
@@ -476,7 +476,7 @@ namespace RVTFabExchange.Import
             this.Controls.Add(btnSystemMapping);
             this.Controls.Add(this.statusStrip1);
             this.Controls.Add(this.clearMappingButton);
-            this.Controls.Add(this.saveMappingutton);
+            this.Controls.Add(this.saveMappingButton);
             this.Controls.Add(okButton);
             this.Controls.Add(this.readMappingButton);
             this.Controls.Add(cancelButton);
@@ -513,7 +513,7 @@ namespace RVTFabExchange.Import
         private RVTFabExchange.Import.DimMappingDataGridView mappingDimensionsGrid;
         private System.Windows.Forms.SplitContainer splitContainer1;
         private System.Windows.Forms.GroupBox groupBox2;
-        private System.Windows.Forms.Button saveMappingutton;
+        private System.Windows.Forms.Button saveMappingButton;
         private System.Windows.Forms.Button readMappingButton;
         private System.Windows.Forms.Button clearMappingButton;
         private System.Windows.Forms.Button loadNewFamilyButton;

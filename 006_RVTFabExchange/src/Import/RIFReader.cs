@@ -2850,12 +2850,12 @@ namespace RVTFabExchange.Import
         /// short rigid stubs at both ends and connects them with NewFlexDuct or NewFlexPipe, then
         /// deletes the stubs. The sub-transaction is committed only on success.
         /// </summary>
-        public MEPCurve CreateFlexCurve(System.IntPtr object_xml, ImpItem impItem, MEPCurveType cuveType,
+        public MEPCurve CreateFlexCurve(System.IntPtr object_xml, ImpItem impItem, MEPCurveType curveType,
           List<ImpConnector> impConnectors)
         {
             MEPCurve resultCurve = null;
-            Autodesk.Revit.DB.Mechanical.FlexDuctType flexDuctType = cuveType as Autodesk.Revit.DB.Mechanical.FlexDuctType;
-            Autodesk.Revit.DB.Plumbing.FlexPipeType flexPipeType = cuveType as Autodesk.Revit.DB.Plumbing.FlexPipeType;
+            Autodesk.Revit.DB.Mechanical.FlexDuctType flexDuctType = curveType as Autodesk.Revit.DB.Mechanical.FlexDuctType;
+            Autodesk.Revit.DB.Plumbing.FlexPipeType flexPipeType = curveType as Autodesk.Revit.DB.Plumbing.FlexPipeType;
 
             SubTransaction t1 = new SubTransaction(ImportCmd.ActiveDocument);
             t1.Start();

@@ -15,7 +15,7 @@ namespace RVTFabExchange.Import
       XYZ _origin0;
       XYZ _outDir0;
       XYZ _widthDir0;
-      XYZ _heighhDir0;
+      XYZ _heightDir0;
       XYZ _origin1;
       XYZ _outDir1;
       XYZ _widthDir1;
@@ -38,7 +38,7 @@ namespace RVTFabExchange.Import
          _origin0 =  impConnectors[0].Origin;
          _outDir0 = impConnectors[0].OutVec;
          _widthDir0 = impConnectors[0].WidthVec;
-         _heighhDir0 = impConnectors[0].HeightVec;
+         _heightDir0 = impConnectors[0].HeightVec;
 
          _origin1 =  impConnectors[1].Origin;
          _outDir1 = impConnectors[1].OutVec;
@@ -80,7 +80,7 @@ namespace RVTFabExchange.Import
       void alignFirstElbowConnector()
       {
          XYZ connDir = _con0.CoordinateSystem.BasisZ;
-         XYZ aboutDir = _heighhDir0;
+         XYZ aboutDir = _heightDir0;
          // A rotation about an axis parallel to the connector direction cannot turn that
          // direction, so the width direction is used instead.
          if (connDir.IsParallel(aboutDir))
@@ -201,8 +201,8 @@ namespace RVTFabExchange.Import
       /// </summary>
       bool checkElbowLegs()
       {
-         double impLengt0 = (_origin0 - _intersection).GetLength();
-         double impLengt1 = (_origin1 - _intersection).GetLength();
+         double impLength0 = (_origin0 - _intersection).GetLength();
+         double impLength1 = (_origin1 - _intersection).GetLength();
 
          XYZ curveIntersection;
          getInstanceIntersection(out curveIntersection);
@@ -210,16 +210,16 @@ namespace RVTFabExchange.Import
          double curveLength1 = (_con1.Origin - curveIntersection).GetLength();
          if (Geom.IsEqual(curveLength0, curveLength1))
          {
-            ImportCmd.Reports.Add(Geom.IsEqual(impLengt0, impLengt1), _impItem, "Revit elbow legs length are equal, import once not.");
+            ImportCmd.Reports.Add(Geom.IsEqual(impLength0, impLength1), _impItem, "Revit elbow legs length are equal, import once not.");
             return true;
          }
          if (Geom.IsGreaterOrEqual(curveLength0, curveLength1))
          {
-            if (!Geom.IsGreaterOrEqual(impLengt0, impLengt1))
+            if (!Geom.IsGreaterOrEqual(impLength0, impLength1))
                swapElbowLegs();
             return true;
          }
-         if (Geom.IsGreaterOrEqual(impLengt0, impLengt1))
+         if (Geom.IsGreaterOrEqual(impLength0, impLength1))
             swapElbowLegs();
          return true;
       }
@@ -351,8 +351,8 @@ namespace RVTFabExchange.Import
          if (_impItem.Flip)
          {
             XYZ temp = _widthDir0;
-            _widthDir0 = _heighhDir0;
-            _heighhDir0 = temp;
+            _widthDir0 = _heightDir0;
+            _heightDir0 = temp;
          }
          alignFirstOffsetConnector();
          alignOffsetLocation();
