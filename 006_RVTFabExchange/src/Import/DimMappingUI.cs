@@ -232,7 +232,7 @@ namespace RVTFabExchange.Import
                         {
                             TaskDialog.Show("Dimension mapping to 'constant'", "\"" + mappingItem.Formula + "\"\nConvert to double failed.\n" + ex.Message);
                             // On failure the row is left mapped to the literal "n/a".
-                            mappingItem.ImpDimName = "n/a";
+                            mappingItem.ImpDimName = ImpDimension.NotApplicable;
                         }
                     }
                     else // more than 2 dimensions (calculate)
@@ -247,7 +247,7 @@ namespace RVTFabExchange.Import
                         catch (System.Exception ex)
                         {
                             TaskDialog.Show("Dimension mapping to 'calculate'", "\"" + mappingItem.Formula + "\"\nDimension parsing failed.\n" + ex.Message);
-                            mappingItem.ImpDimName = "n/a";
+                            mappingItem.ImpDimName = ImpDimension.NotApplicable;
                         }
                     }
                     // Cleared whether or not conversion worked, so the same input is not processed

@@ -171,7 +171,7 @@ namespace RVTFabExchange.Import
             // a mapping has no family symbol to look up, so the lookup runs only for family
             // mappings whose symbol is still unresolved.
             if (impItem.Family != null && impItem.FamilySymbolName != null &&
-                (impItem.FamilySymbolName != "MEPCurveType") && (impItem.FamilySymbol == null))
+                (impItem.FamilySymbolName != Constants.MEPCurveType) && (impItem.FamilySymbol == null))
             {
                 RevitUtils.lookForFamilySymbol(impItem);
             }
@@ -323,7 +323,7 @@ namespace RVTFabExchange.Import
             Application.SetImportInchValues(importInchValueCheckBox.Checked);
             // Factor that converts imported values to feet. Inches: 24 * (1/12) = 2 ft.
             // Millimetres: 609.6 * (1/304.8) = 2 ft, since one foot is 304.8 mm.
-            ImportCmd.DrawingFeetFactor = importInchValueCheckBox.Checked ? 1.0 / 12.0 : 1.0 / 304.8;
+            ImportCmd.DrawingFeetFactor = importInchValueCheckBox.Checked ? Constants.InchesToFeet : Constants.MillimetersToFeet;
             DialogResult = DialogResult.OK;
             Close();
         }
@@ -702,7 +702,7 @@ namespace RVTFabExchange.Import
             if (treeViewFamilies.Nodes != null && impItem.FamilySymbolName != null)
             {
                 string groupName = null;
-                if (!impItem.FamilySymbolName.Equals("MEPCurveType"))
+                if (!impItem.FamilySymbolName.Equals(Constants.MEPCurveType))
                 {
                     groupName = impItem.Family;
                 }
@@ -725,7 +725,7 @@ namespace RVTFabExchange.Import
                             // looks for the symbol name under its family node. A curve mapping
                             // looks for the type name under its shape node. The first hit is
                             // selected, and the search stops.
-                            groupName = impItem.FamilySymbolName.Equals("MEPCurveType") ? impItem.Family : impItem.FamilySymbolName;
+                            groupName = impItem.FamilySymbolName.Equals(Constants.MEPCurveType) ? impItem.Family : impItem.FamilySymbolName;
 
                             if (searchNode(groupNode, groupName, ref treeNode))
                             {
@@ -935,7 +935,7 @@ namespace RVTFabExchange.Import
             importItem.FamilySymbol = null;
             importItem.HostFaceType = HostFaceType.None;
 
-            MappingDimensions mappingDimensions = RIFFile.MappingFamilyDictionary.DimensionMappings(importItem.Name, curve.Name, "MEPCurveType");
+            MappingDimensions mappingDimensions = RIFFile.MappingFamilyDictionary.DimensionMappings(importItem.Name, curve.Name, Constants.MEPCurveType);
 
             mappingDimensions.Clear();
             UpdateDimensions(curve, ref mappingDimensions, importItem.ItemDimensions);

@@ -349,7 +349,7 @@ namespace RVTFabExchange.Import
         /// </summary>
         public RIFReader(string fileName)
         {
-            this.bXMLReader = new bXMLWrapper(fileName, 36);
+            this.bXMLReader = new bXMLWrapper(fileName, (int)XmlTags.NO_OF_TAGS);
             this.bXMLReader.bXMLFile_ReadBinary();
             bXmlUtils.InitTagArray(this.bXMLReader);
         }
@@ -385,7 +385,7 @@ namespace RVTFabExchange.Import
                         if (progressForm.Canceled == true)
                             return false;
 
-                        if (string.IsNullOrEmpty(impItem.Family) || impItem.FamilySymbolName != "MEPCurveType")
+                        if (string.IsNullOrEmpty(impItem.Family) || impItem.FamilySymbolName != Constants.MEPCurveType)
                             continue;
 
                         List<ImpConnector> impConnectors;
@@ -673,7 +673,7 @@ namespace RVTFabExchange.Import
 
                         if (string.IsNullOrEmpty(item.Family))
                             continue;
-                        if (item.FamilySymbolName == "MEPCurveType")
+                        if (item.FamilySymbolName == Constants.MEPCurveType)
                             continue;
                         if (item.Name != idName)
                             continue;
@@ -1120,7 +1120,7 @@ namespace RVTFabExchange.Import
 
                         if (string.IsNullOrEmpty(item.Family))
                             continue;
-                        if (item.FamilySymbolName == "MEPCurveType" || item.Name != idName)
+                        if (item.FamilySymbolName == Constants.MEPCurveType || item.Name != idName)
                             continue;
 
                         Autodesk.Revit.DB.FamilySymbol familySymbol = this.GetFamilySymbol(item);
@@ -1349,12 +1349,12 @@ namespace RVTFabExchange.Import
         {
             try
             {
-                Parameter param = element.LookupParameter("Insulation Thickness");
+                Parameter param = element.LookupParameter(Constants.ParameterInsulationThickness);
                 if (param != null && !param.IsReadOnly)
                 {
                     param.Set(0.0);
                 }
-                param = element.LookupParameter("Lining Thickness");
+                param = element.LookupParameter(Constants.ParameterLiningThickness);
                 if (param != null && !param.IsReadOnly)
                 {
                     param.Set(0.0);
@@ -1402,7 +1402,7 @@ namespace RVTFabExchange.Import
                     List<MappingDimension> dimsFound = this.MappingFamilyDictionary.DimensionMappings(impItem.Name);
                     foreach (MappingDimension item in dimsFound)
                     {
-                        if (item.ImpDimName != null && !item.ImpDimName.Equals("n/a"))
+                        if (item.ImpDimName != null && !item.ImpDimName.Equals(ImpDimension.NotApplicable))
                         {
                             this.SetParameter(element, impItem, item, true);
                         }
@@ -2371,7 +2371,7 @@ namespace RVTFabExchange.Import
                         switch (tmpParam.Definition.ParameterType)
                         {
                             case ParameterType.Angle:
-                                fact = Convert.ToDouble(Math.PI / 180.0);
+                                fact = Math.PI / 180.0;
                                 break;
                             case ParameterType.Area:
                                 fact = Math.Pow(factor, 2);
@@ -2470,7 +2470,7 @@ namespace RVTFabExchange.Import
                     } catch (Exception exf) {
                         TaskDialog.Show("Dimension mapping to 'calculate'", "Formula: \"" + mapItem.Formula + "\"\nFor parameter: " + mapItem.RevitDimName + " parsing failed.\n" + exf.Message);
                         //mapping will be removed from mappings
-                        mapItem.ImpDimName = "n/a";
+                        mapItem.ImpDimName = ImpDimension.NotApplicable;
                         mapItem.Formula = null;
                     }
                 }
@@ -2494,12 +2494,12 @@ namespace RVTFabExchange.Import
         {
             if (impConnector.Shape == ConnectorProfileType.Round)
             {
-                this.SetParameter(curve, impItem, "Diameter", impConnector.Width, false);
+                this.SetParameter(curve, impItem, Constants.ParameterDiameter, impConnector.Width, false);
             }
             else
             {
-                this.SetParameter(curve, impItem, "Width", swap ? impConnector.Height : impConnector.Width, false);
-                this.SetParameter(curve, impItem, "Height", swap ? impConnector.Width : impConnector.Height, false);
+                this.SetParameter(curve, impItem, Constants.ParameterWidth, swap ? impConnector.Height : impConnector.Width, false);
+                this.SetParameter(curve, impItem, Constants.ParameterHeight, swap ? impConnector.Width : impConnector.Height, false);
             }
         }
 
@@ -3248,7 +3248,7 @@ namespace RVTFabExchange.Import
                             // first in the list, also for an object without dimensions (the
                             // mapping dialog falls back to entry 0). ReadParameters skips any
                             // mapping whose ImpDimName is "n/a".
-                            impItem.ItemDimensions.Insert(0, new ImpDimension("n/a", 0.0));
+                            impItem.ItemDimensions.Insert(0, new ImpDimension(ImpDimension.NotApplicable, 0.0));
                             this.impFamilyItemMapping.Add(impItem);
                         }
                         this.bXMLReader.Unlock(object_xml, false);
