@@ -75,12 +75,12 @@ class CalcClass {
                 try {
                     var myAssembly = compilerResults.CompiledAssembly;
                     var assemblies = myAssembly.GetTypes();
-                    var return_Type = myAssembly.GetType("CalcClass");
-                    if (return_Type != null)
+                    var calcType = myAssembly.GetType("CalcClass");
+                    if (calcType != null)
                     {
-                        var method = return_Type.GetMethod("eval");
-                        var class1 = Activator.CreateInstance(return_Type);
-                        result = (double)method.Invoke(class1, new object[] { });
+                        var method = calcType.GetMethod("eval");
+                        var calcInstance = Activator.CreateInstance(calcType);
+                        result = (double)method.Invoke(calcInstance, new object[] { });
                     }
                 } catch (Exception e) {
                     throw e;
@@ -107,7 +107,7 @@ class CalcClass {
         /// </summary>
         const string splitPattern = @"([\+\-\*\/])"; // http://regextester.com/23
 
-        private delegate double MyDelegate(double a, double b);
+        private delegate double BinaryOperation(double a, double b);
 
         public MathParser(string input, List<ImpDimension> dimensions)
         {
@@ -173,7 +173,7 @@ class CalcClass {
             return true;
         }
 
-        private MyDelegate GetDelegate(string op)
+        private BinaryOperation GetDelegate(string op)
         {
             switch (op)
             {

@@ -1,4 +1,3 @@
-using RVTFabExchange.Import;
 using System;
 using System.IO;
 

@@ -255,9 +255,9 @@ namespace RVTFabExchange.Import
       {
          flattenVector.Normalize();
          removeVector.Normalize();
-         double angle = 0;
-         angle = flattenVector.DotProduct(removeVector);
-         return flattenVector - (removeVector * angle);
+         double component = 0;
+         component = flattenVector.DotProduct(removeVector);
+         return flattenVector - (removeVector * component);
       }
 
       bool AlignFirstElbowEnd()
