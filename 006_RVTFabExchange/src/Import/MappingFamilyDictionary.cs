@@ -57,7 +57,7 @@ namespace RVTFabExchange.Import
         /// Detaches each entry's dimension list before removing the entries, so any MappingFamily
         /// still held elsewhere has a null list afterwards.
         /// </summary>
-        public void Clear()
+        public new void Clear()
         {
             foreach (var item in this)
             {
