@@ -42,26 +42,26 @@ namespace RVTFabExchange.Import
 
             if (NeedsReset)
             {
-                mf.itemDimensionMappings.Clear();
+                mf.ItemDimensionMappings.Clear();
                 mf.HostFaceType = HostFaceType.None;
             }
-            return mf.itemDimensionMappings;
+            return mf.ItemDimensionMappings;
         }
 
         public MappingDimensions DimensionMappings(string itemName)
         {
-            return MappingFamily(itemName).itemDimensionMappings;
+            return MappingFamily(itemName).ItemDimensionMappings;
         }
 
         /// <summary>
         /// Detaches each entry's dimension list before removing the entries, so any MappingFamily
         /// still held elsewhere has a null list afterwards.
         /// </summary>
-        public void Clear()
+        public new void Clear()
         {
             foreach (var item in this)
             {
-                item.Value.itemDimensionMappings = null;
+                item.Value.ItemDimensionMappings = null;
             }
             base.Clear();
         }
@@ -114,14 +114,14 @@ namespace RVTFabExchange.Import
             if (doc != IntPtr.Zero)
             {
                 bXMLReader.Lock(doc);
-                IntPtr trash = bXMLReader.GetChildByTag(doc, (int)XmlTags.SLX_ITEMS);
-                if (trash != IntPtr.Zero)
+                IntPtr items = bXMLReader.GetChildByTag(doc, (int)XmlTags.SLX_ITEMS);
+                if (items != IntPtr.Zero)
                 {
-                    bXMLReader.Lock(trash);
-                    int count = bXMLReader.ChildCount(trash);
+                    bXMLReader.Lock(items);
+                    int count = bXMLReader.ChildCount(items);
                     for (int index = 0; index < count; index++)
                     {
-                        IntPtr item = bXMLReader.GetChildByIndex(trash, index);
+                        IntPtr item = bXMLReader.GetChildByIndex(items, index);
                         bXMLReader.Lock(item);
 
                         string family_Name = bXMLReader.GetTextAttribute(item, (int)XmlTags.SLX_REVITFAMILYNAME);
@@ -157,10 +157,10 @@ namespace RVTFabExchange.Import
                         }
 
                         // Locked nodes are unlocked in the reverse of the order they were locked.
-                        mf.itemDimensionMappings.ReadXml(bXMLReader, item);
+                        mf.ItemDimensionMappings.ReadXml(bXMLReader, item);
                         bXMLReader.Unlock(item, false);
                     }
-                    bXMLReader.Unlock(trash, false);
+                    bXMLReader.Unlock(items, false);
                 }
                 bXMLReader.Unlock(doc, false);
             }
@@ -185,7 +185,7 @@ namespace RVTFabExchange.Import
                     bXMLWriter.SetTextAttribute(item, (int)XmlTags.SLX_REVITFLIP, kvp.Value.Flip ? TrueFalseType.True.ToString() : TrueFalseType.False.ToString());
                     bXMLWriter.SetTextAttribute(item, (int)XmlTags.SLX_REVITHANDORIENTED, kvp.Value.HandOriented? TrueFalseType.True.ToString() : TrueFalseType.False.ToString());
                     bXMLWriter.SetText(item, kvp.Key);
-                    kvp.Value.itemDimensionMappings.WriteXml(bXMLWriter, item);
+                    kvp.Value.ItemDimensionMappings.WriteXml(bXMLWriter, item);
                     // Compresses each item once all of its children are added.
                     bXMLWriter.bXMLElement_Compress(item);
                 }

@@ -117,7 +117,7 @@ namespace RVTFabExchange.Import
                     {
                         itemList.ForEach(delegate (ImpItem x) { x.HostFaceType = kvp.Value.HostFaceType; });
                         itemList.ForEach(delegate (ImpItem x) { x.Flip         = kvp.Value.Flip;         });
-                        itemList.ForEach(delegate (ImpItem x) { x.Handoriented = kvp.Value.HandOriented; });
+                        itemList.ForEach(delegate (ImpItem x) { x.HandOriented = kvp.Value.HandOriented; });
                     }
                 }
             } 
@@ -161,22 +161,22 @@ namespace RVTFabExchange.Import
         /// This method applies search operations to read the selected item information 
         /// from the mapping BIX dictionary and sets the control elements values accordingly.
         /// </summary>
-        /// <param name="ImpItem"></param>
-        private void checkFamilyControlEnablings(ImpItem ImpItem)
+        /// <param name="impItem"></param>
+        private void checkFamilyControlEnablings(ImpItem impItem)
         {
-            flipCheckBox.Checked = ImpItem.Flip;
-            handorientedCheckBox.Checked = ImpItem.Handoriented;
+            flipCheckBox.Checked = impItem.Flip;
+            handorientedCheckBox.Checked = impItem.HandOriented;
 
             // The value "MEPCurveType" in FamilySymbolName marks a duct or pipe type mapping. Such
             // a mapping has no family symbol to look up, so the lookup runs only for family
             // mappings whose symbol is still unresolved.
-            if (ImpItem.Family != null && ImpItem.FamilySymbolName != null &&
-                (ImpItem.FamilySymbolName != "MEPCurveType") && (ImpItem.FamilySymbol == null))
+            if (impItem.Family != null && impItem.FamilySymbolName != null &&
+                (impItem.FamilySymbolName != Constants.MEPCurveType) && (impItem.FamilySymbol == null))
             {
-                RevitUtils.lookForFamilySymbol(ImpItem);
+                RevitUtils.lookForFamilySymbol(impItem);
             }
 
-            bool NeedsHostObject = ImpItem.FamilySymbol != null ? RevitUtils.elementNeedsHostObject(ImpItem.FamilySymbol as FamilySymbol) : false;
+            bool NeedsHostObject = impItem.FamilySymbol != null ? RevitUtils.elementNeedsHostObject(impItem.FamilySymbol as FamilySymbol) : false;
 
             ceilingBasedCheckBox.Enabled = NeedsHostObject;
             wallBasedCheckBox.Enabled = NeedsHostObject;
@@ -187,7 +187,7 @@ namespace RVTFabExchange.Import
             // writes the item's host face from the boxes as they are at that moment.
             if (NeedsHostObject)
             {
-                HostFaceType hostFaceType = ImpItem.HostFaceType;
+                HostFaceType hostFaceType = impItem.HostFaceType;
                 ceilingBasedCheckBox.Checked = hostFaceType == HostFaceType.Ceiling || hostFaceType == HostFaceType.WallOrCeiling;
                 wallBasedCheckBox.Checked    = hostFaceType == HostFaceType.Wall    || hostFaceType == HostFaceType.WallOrCeiling;
                 mepCurveBasedCheckBox.Checked = hostFaceType == HostFaceType.MEPCurve;
@@ -216,7 +216,7 @@ namespace RVTFabExchange.Import
             }
 
             flipCheckBox.Checked = importItem.Flip;
-            handorientedCheckBox.Checked = importItem.Handoriented;
+            handorientedCheckBox.Checked = importItem.HandOriented;
 
         }
 
@@ -323,7 +323,7 @@ namespace RVTFabExchange.Import
             Application.SetImportInchValues(importInchValueCheckBox.Checked);
             // Factor that converts imported values to feet. Inches: 24 * (1/12) = 2 ft.
             // Millimetres: 609.6 * (1/304.8) = 2 ft, since one foot is 304.8 mm.
-            ImportCmd.DrawingFeetFactor = importInchValueCheckBox.Checked ? 1.0 / 12.0 : 1.0 / 304.8;
+            ImportCmd.DrawingFeetFactor = importInchValueCheckBox.Checked ? Constants.InchesToFeet : Constants.MillimetersToFeet;
             DialogResult = DialogResult.OK;
             Close();
         }
@@ -448,10 +448,10 @@ namespace RVTFabExchange.Import
             ImpItem impItem = importedFamilyItemList.SelectedItem as ImpItem;
             // Same guard as for Flip. Setting the box from the item's value does not write back to
             // the dictionary.
-            if (impItem.Handoriented != handorientedCheckBox.Checked)
+            if (impItem.HandOriented != handorientedCheckBox.Checked)
             {
-                impItem.Handoriented = handorientedCheckBox.Checked;
-                RIFFile.MappingFamilyDictionary[impItem.Name].HandOriented = impItem.Handoriented;
+                impItem.HandOriented = handorientedCheckBox.Checked;
+                RIFFile.MappingFamilyDictionary[impItem.Name].HandOriented = impItem.HandOriented;
             }
         }
 
@@ -558,7 +558,7 @@ namespace RVTFabExchange.Import
             findFamilyOrCurve(importItem, out selectedFamily, out family);
             if (selectedFamily != null && family != null)
             {
-                MappingDimensions mappingDimensions = family.itemDimensionMappings;
+                MappingDimensions mappingDimensions = family.ItemDimensionMappings;
                 // The mapping list is passed by reference to the editor. The grid is rebuilt after
                 // the dialog closes, whatever its result.
                 DimMappingUI dm = new DimMappingUI(ref mappingDimensions, importItem.ItemDimensions);
@@ -702,7 +702,7 @@ namespace RVTFabExchange.Import
             if (treeViewFamilies.Nodes != null && impItem.FamilySymbolName != null)
             {
                 string groupName = null;
-                if (!impItem.FamilySymbolName.Equals("MEPCurveType"))
+                if (!impItem.FamilySymbolName.Equals(Constants.MEPCurveType))
                 {
                     groupName = impItem.Family;
                 }
@@ -725,7 +725,7 @@ namespace RVTFabExchange.Import
                             // looks for the symbol name under its family node. A curve mapping
                             // looks for the type name under its shape node. The first hit is
                             // selected, and the search stops.
-                            groupName = impItem.FamilySymbolName.Equals("MEPCurveType") ? impItem.Family : impItem.FamilySymbolName;
+                            groupName = impItem.FamilySymbolName.Equals(Constants.MEPCurveType) ? impItem.Family : impItem.FamilySymbolName;
 
                             if (searchNode(groupNode, groupName, ref treeNode))
                             {
@@ -877,7 +877,7 @@ namespace RVTFabExchange.Import
             {
                 family = RIFFile.MappingFamilyDictionary.MappingFamily(selectedItem.Name);
 
-                MappingDimensions mappingDimensions = family.itemDimensionMappings;
+                MappingDimensions mappingDimensions = family.ItemDimensionMappings;
                 UpdateDimensions(selectedElement, ref mappingDimensions, selectedItem.ItemDimensions);
 
             }
@@ -935,7 +935,7 @@ namespace RVTFabExchange.Import
             importItem.FamilySymbol = null;
             importItem.HostFaceType = HostFaceType.None;
 
-            MappingDimensions mappingDimensions = RIFFile.MappingFamilyDictionary.DimensionMappings(importItem.Name, curve.Name, "MEPCurveType");
+            MappingDimensions mappingDimensions = RIFFile.MappingFamilyDictionary.DimensionMappings(importItem.Name, curve.Name, Constants.MEPCurveType);
 
             mappingDimensions.Clear();
             UpdateDimensions(curve, ref mappingDimensions, importItem.ItemDimensions);

@@ -84,7 +84,7 @@ namespace RVTFabExchange.Import
         /// Returns the connector manager of a curve or a family instance, or null for any other
         /// element type.
         /// </summary>
-        private ConnectorManager GetConnectionManger(ElementId id)
+        private ConnectorManager GetConnectorManager(ElementId id)
         {
             Element element = ImportCmd.ActiveDocument.GetElement(id);
             ConnectorManager connMgr = null;
@@ -149,7 +149,7 @@ namespace RVTFabExchange.Import
         {
             if (impConnector.Connection == null)
                 return;
-            ConnectorManager containerConnMgr = this.GetConnectionManger(kvp.Value.Id);
+            ConnectorManager containerConnMgr = this.GetConnectorManager(kvp.Value.Id);
             if (containerConnMgr == null)
                 return;
             Connector connector = this.FindConnector(containerConnMgr, impConnector);
@@ -163,7 +163,7 @@ namespace RVTFabExchange.Import
                 if (connectedItem.Connectors == null)
                     return;
                 string connectedItemName = RevitUtils.GetElementName(connectedItem.Id);
-                ConnectorManager connectedConnMgr = this.GetConnectionManger(connectedItem.Id);
+                ConnectorManager connectedConnMgr = this.GetConnectorManager(connectedItem.Id);
                 if (connectedConnMgr == null)
                     return;
 
@@ -349,7 +349,7 @@ namespace RVTFabExchange.Import
         /// </summary>
         public RIFReader(string fileName)
         {
-            this.bXMLReader = new bXMLWrapper(fileName, 36);
+            this.bXMLReader = new bXMLWrapper(fileName, (int)XmlTags.NO_OF_TAGS);
             this.bXMLReader.bXMLFile_ReadBinary();
             bXmlUtils.InitTagArray(this.bXMLReader);
         }
@@ -376,16 +376,16 @@ namespace RVTFabExchange.Import
                 {
                     System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                     string idName = this.bXMLReader.GetTextData(idName_xml);
-                    System.IntPtr matrix_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
-                    System.IntPtr matrixData_xml = this.bXMLReader.GetChildByIndex(matrix_xml, 0);
-                    string matrixInts = this.bXMLReader.GetTextData(matrixData_xml);
+                    System.IntPtr services_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
+                    System.IntPtr service_xml = this.bXMLReader.GetChildByIndex(services_xml, 0);
+                    string serviceName = this.bXMLReader.GetTextData(service_xml);
 
                     foreach (ImpItem impItem in this.ImpFamilyItemMapping)
                     {
                         if (progressForm.Canceled == true)
                             return false;
 
-                        if (string.IsNullOrEmpty(impItem.Family) || impItem.FamilySymbolName != "MEPCurveType")
+                        if (string.IsNullOrEmpty(impItem.Family) || impItem.FamilySymbolName != Constants.MEPCurveType)
                             continue;
 
                         List<ImpConnector> impConnectors;
@@ -414,60 +414,60 @@ namespace RVTFabExchange.Import
                             t1.Start();
 
                             bool isFlexCurve = false;
-                            MEPCurve cableCurveCreated = null;
+                            MEPCurve curveCreated = null;
 
                             try
                             {
-                                MEPCurveType cableCurveType;
-                                if (RevitUtils.lookForMepCurveType(impItem, out cableCurveType))
+                                MEPCurveType curveType;
+                                if (RevitUtils.lookForMepCurveType(impItem, out curveType))
                                 {
-                                    if (cableCurveType is DuctType)
+                                    if (curveType is DuctType)
                                     {
-                                        cableCurveCreated = Duct.Create(
+                                        curveCreated = Duct.Create(
                                           ImportCmd.ActiveDocument,
                                           /* systemTypeId */ null,
-                                          cableCurveType.Id,
-                                          cableCurveType.LevelId,
+                                          curveType.Id,
+                                          curveType.LevelId,
                                           c1xyz,
                                           c2xyz);
                                     }
-                                    else if (cableCurveType is FlexDuctType)
+                                    else if (curveType is FlexDuctType)
                                     {
                                         // For flex types the end points are not used directly.
                                         // CreateFlexCurve builds the curve from spline points or
                                         // from temporary stubs, so the moving step below treats
                                         // flex curves differently.
-                                        cableCurveCreated = CreateFlexCurve(
+                                        curveCreated = CreateFlexCurve(
                                           object_xml,
                                           impItem,
-                                          (FlexDuctType)cableCurveType,
+                                          (FlexDuctType)curveType,
                                           impConnectors);
                                         isFlexCurve = true;
                                     }
-                                    else if (cableCurveType is PipeType)
+                                    else if (curveType is PipeType)
                                     {
-                                        cableCurveCreated = Pipe.Create(
+                                        curveCreated = Pipe.Create(
                                           ImportCmd.ActiveDocument,
                                           /* systemTypeId */ null,
-                                          cableCurveType.Id,
-                                          cableCurveType.LevelId,
+                                          curveType.Id,
+                                          curveType.LevelId,
                                           c1xyz,
                                           c2xyz);
                                     }
-                                    else if (cableCurveType is FlexPipeType)
+                                    else if (curveType is FlexPipeType)
                                     {
-                                        cableCurveCreated = CreateFlexCurve(
+                                        curveCreated = CreateFlexCurve(
                                           object_xml,
                                           impItem,
-                                          (FlexPipeType)cableCurveType,
+                                          (FlexPipeType)curveType,
                                           impConnectors);
                                         isFlexCurve = true;
                                     }
-                                    else if (cableCurveType is Autodesk.Revit.DB.Electrical.CableTrayType)
+                                    else if (curveType is Autodesk.Revit.DB.Electrical.CableTrayType)
                                     {
-                                        cableCurveCreated = Autodesk.Revit.DB.Electrical.CableTray.Create(
+                                        curveCreated = Autodesk.Revit.DB.Electrical.CableTray.Create(
                                           ImportCmd.ActiveDocument,
-                                          cableCurveType.Id,
+                                          curveType.Id,
                                           c1xyz,
                                           c2xyz,
                                           ElementId.InvalidElementId);
@@ -476,7 +476,7 @@ namespace RVTFabExchange.Import
                                         // match the file's width vector. Only those vertical trays
                                         // return an id, and only those are collected for
                                         // checkAndRotateConnectedCableTray.
-                                        ElementId cableTrayId = this.checkAndRotateCableTray((Autodesk.Revit.DB.Electrical.CableTray)cableCurveCreated, impConnectors);
+                                        ElementId cableTrayId = this.checkAndRotateCableTray((Autodesk.Revit.DB.Electrical.CableTray)curveCreated, impConnectors);
                                         if (cableTrayId != null)
                                         {
                                             if (this.lstCableTrayCheck == null)
@@ -496,21 +496,21 @@ namespace RVTFabExchange.Import
                             {
                                 ImportCmd.Reports.AddError(false, impItem,
                                   string.Format("MEPCurve creation failed, exception: {0}", ex.Message));
-                                cableCurveCreated = null;
+                                curveCreated = null;
                             }
                             finally
                             {
-                                // Runs even when creation failed, so cableCurveCreated may be null
+                                // Runs even when creation failed, so curveCreated may be null
                                 // here. Every object therefore still reaches the service-system
-                                // mapping with its matrix text.
-                                ImportCmd.ImpServiceSystem.addElementToFinalMapping(cableCurveCreated, matrixInts);
+                                // mapping with its service name.
+                                ImportCmd.ImpServiceSystem.addElementToFinalMapping(curveCreated, serviceName);
                             }
 
-                            if (cableCurveCreated == null)
+                            if (curveCreated == null)
                             {
                                 // The condition is always false inside this branch, so the error
                                 // is always reported before the rollback.
-                                ImportCmd.Reports.AddError(cableCurveCreated != null, impItem, "MEPCurve creation failed");
+                                ImportCmd.Reports.AddError(curveCreated != null, impItem, "MEPCurve creation failed");
                                 t1.RollBack();
                                 continue;
                             }
@@ -520,7 +520,7 @@ namespace RVTFabExchange.Import
                             // Width and height are then swapped when set, so the section comes out
                             // the same.
                             bool swap = false;
-                            foreach (Connector connector in cableCurveCreated.ConnectorManager.Connectors)
+                            foreach (Connector connector in curveCreated.ConnectorManager.Connectors)
                             {
                                 if (connector.CoordinateSystem.BasisZ.IsCodirectionalTo(impConnectors[0].OutVec))
                                 {
@@ -528,7 +528,7 @@ namespace RVTFabExchange.Import
                                     break;
                                 }
                             }
-                            this.setCurveConnectorParameter(cableCurveCreated, impItem, impConnectors[0], swap);
+                            this.setCurveConnectorParameter(curveCreated, impItem, impConnectors[0], swap);
 
                             try
                             {
@@ -537,7 +537,7 @@ namespace RVTFabExchange.Import
                                 // decides a single move toward the nearer requested point. Once
                                 // moveVector is non-zero it is not recomputed for rigid curves.
                                 XYZ moveVector = XYZ.Zero;
-                                foreach (Connector connector in cableCurveCreated.ConnectorManager.Connectors)
+                                foreach (Connector connector in curveCreated.ConnectorManager.Connectors)
                                 {
                                     if (isFlexCurve)
                                     {
@@ -582,7 +582,7 @@ namespace RVTFabExchange.Import
                                 {
                                     ElementTransformUtils.MoveElement(
                                       ImportCmd.ActiveDocument,
-                                      cableCurveCreated.Id,
+                                      curveCreated.Id,
                                       moveVector);
                                 }
                             }
@@ -594,11 +594,11 @@ namespace RVTFabExchange.Import
                             // Keeps the requested end points, not the possibly moved curve.
                             // GetVirtualPOrigin and take-off placement search against these
                             // segments.
-                            this.createdCurveSegments.Add(new CreatedCurveSegment(cableCurveCreated, c1xyz, c2xyz));
+                            this.createdCurveSegments.Add(new CreatedCurveSegment(curveCreated, c1xyz, c2xyz));
 
                             HandledItem handledItem = new HandledItem();
                             this.handledItems.Add(guid, handledItem);
-                            handledItem.Id = cableCurveCreated.Id;
+                            handledItem.Id = curveCreated.Id;
                             handledItem.Connectors = impConnectors;
                             t1.Commit();
                             // The first matching mapping item wins; the remaining items for this
@@ -643,19 +643,19 @@ namespace RVTFabExchange.Import
                 {
                     System.IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                     string idName = this.bXMLReader.GetTextData(idName_xml);
-                    System.IntPtr matrix_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
-                    System.IntPtr matrixData_xml = this.bXMLReader.GetChildByIndex(matrix_xml, 0);
-                    string matrixInts = this.bXMLReader.GetTextData(matrixData_xml);
+                    System.IntPtr services_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
+                    System.IntPtr service_xml = this.bXMLReader.GetChildByIndex(services_xml, 0);
+                    string serviceName = this.bXMLReader.GetTextData(service_xml);
                     // Stays null when the object has no transform. Face-hosted placement then
                     // passes a null origin, and AlignFamily's impTransform.Inverse throws, which
                     // is caught and reported there.
                     XYZ origin = null;
-                    Transform impTranform = null;
+                    Transform impTransform = null;
                     System.IntPtr transform_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_MATRIX);
                     if (transform_xml != IntPtr.Zero)
                     {
-                        impTranform = GetXmlMatrixData(transform_xml);
-                        origin = impTranform.Origin;
+                        impTransform = GetXmlMatrixData(transform_xml);
+                        origin = impTransform.Origin;
                     }
 
                     // read level for imported item
@@ -673,7 +673,7 @@ namespace RVTFabExchange.Import
 
                         if (string.IsNullOrEmpty(item.Family))
                             continue;
-                        if (item.FamilySymbolName == "MEPCurveType")
+                        if (item.FamilySymbolName == Constants.MEPCurveType)
                             continue;
                         if (item.Name != idName)
                             continue;
@@ -789,7 +789,7 @@ namespace RVTFabExchange.Import
 
                             Connector connector = RevitUtils.getFirstConnector(familyInstanceCreated.MEPModel.ConnectorManager);
                             bool isCableTray = false;
-                            PartType cableTrayPartType = PartType.Undefined;
+                            PartType fittingPartType = PartType.Undefined;
                             // A family whose first connector is missing or belongs to another
                             // domain, such as electrical, is rolled back. It still advances the
                             // progress bar, so the bar keeps pace with the objects.
@@ -804,7 +804,7 @@ namespace RVTFabExchange.Import
                             if (connector.Domain == Domain.DomainCableTrayConduit)
                             {
                                 isCableTray = true;
-                                cableTrayPartType = RevitUtils.getCableTrayPartType(familyInstanceCreated);
+                                fittingPartType = RevitUtils.getCableTrayPartType(familyInstanceCreated);
                             }
 
                             bool isMechanicalFitting = false;
@@ -857,14 +857,14 @@ namespace RVTFabExchange.Import
                             XYZ correctConnectorLocation1 = null;
                             XYZ correctConnectorOutDir1 = null;
                             List<ElementId> tempCurvesIds = null;
-                            bool useFirsCreatedFamilyInstance = true;
+                            bool useFirstCreatedFamilyInstance = true;
                             ConnectorSet connectors = familyInstanceCreated.MEPModel.ConnectorManager.Connectors;
 
                             bool isFitting = false;
                             if (mechanicalFitting != null)
                             {
                                 isFitting = true;
-                                cableTrayPartType = mechanicalFitting.PartType;
+                                fittingPartType = mechanicalFitting.PartType;
                             }
                             if (isFitting || isCableTray)
                             {
@@ -873,20 +873,20 @@ namespace RVTFabExchange.Import
                                     // Elbows, and all offset fittings, are oriented in place by
                                     // TransformInstance instead of being rebuilt through
                                     // NewElbowFitting. The placed instance is kept
-                                    // (useFirsCreatedFamilyInstance = true) and treated as a
+                                    // (useFirstCreatedFamilyInstance = true) and treated as a
                                     // mechanical fitting, so AlignFamily is not called for it.
-                                    if (useNewFamilyInstanceForElbows && cableTrayPartType == PartType.Elbow)
+                                    if (useNewFamilyInstanceForElbows && fittingPartType == PartType.Elbow)
                                     {
                                         TransformInstance transformInstance = new TransformInstance(familyInstanceCreated, item, impConnectors);
                                         transformInstance.alignElbow();
-                                        useFirsCreatedFamilyInstance = true;
+                                        useFirstCreatedFamilyInstance = true;
                                         isMechanicalFitting = true;
                                     }
-                                    else if (isFitting && PartType.Offset == cableTrayPartType)
+                                    else if (isFitting && PartType.Offset == fittingPartType)
                                     {
                                       TransformInstance transformInstance = new TransformInstance(familyInstanceCreated, item, impConnectors);
                                       transformInstance.alignOffset();
-                                      useFirsCreatedFamilyInstance = true;
+                                      useFirstCreatedFamilyInstance = true;
                                       isMechanicalFitting = true;
                                     }
                                     else
@@ -897,7 +897,7 @@ namespace RVTFabExchange.Import
                                         // again right after.
                                         isMechanicalFitting = this.InsertFitting(
                                           ref familyInstanceCreated,
-                                          ref useFirsCreatedFamilyInstance,
+                                          ref useFirstCreatedFamilyInstance,
                                           ref correctConnectorLocation0,
                                           ref correctConnectorOutDir0,
                                           ref correctConnectorWidthDir0,
@@ -916,12 +916,12 @@ namespace RVTFabExchange.Import
                                 {
                                     ImportCmd.Reports.Add(false, item,
                                       string.Format("Fitting creation failed, using NewFamilyInstance instead: {0}", ex.Message));
-                                    useFirsCreatedFamilyInstance = true;
+                                    useFirstCreatedFamilyInstance = true;
                                 }
                                 
                                 // The instance is dropped only when InsertFitting neither produced
                                 // a fitting nor asked to keep the placed instance.
-                                if (isMechanicalFitting == false && useFirsCreatedFamilyInstance == false)
+                                if (isMechanicalFitting == false && useFirstCreatedFamilyInstance == false)
                                 {
                                     t1.RollBack();
                                     break;
@@ -972,7 +972,7 @@ namespace RVTFabExchange.Import
                                 // AlignFitting is needed only when a rebuilt fitting came from
                                 // InsertFitting. Instances kept as placed were already oriented by
                                 // TransformInstance or need no further move.
-                                if (useFirsCreatedFamilyInstance == false)
+                                if (useFirstCreatedFamilyInstance == false)
                                 {
                                     this.AlignFitting(familyInstanceCreated,
                                     correctConnectorLocation0, correctConnectorOutDir0, correctConnectorWidthDir0,
@@ -981,7 +981,7 @@ namespace RVTFabExchange.Import
                             }
                             else
                             {
-                                AlignFamily(familyInstanceCreated, hostObject, item, impTranform, impConnectors);
+                                AlignFamily(familyInstanceCreated, hostObject, item, impTransform, impConnectors);
                             }
                             this.createdFamilyInstances.Add(familyInstanceCreated);
 
@@ -1031,7 +1031,7 @@ namespace RVTFabExchange.Import
                                 // connections.
                                 if (isFitting == false
                                   && foundImpConnector != null
-                                  && foundImpConnector.MEPSytemName != null)
+                                  && foundImpConnector.MEPSystemName != null)
                                 {
                                     if (connector2.Domain == Domain.DomainHvac
                                       || connector2.Domain == Domain.DomainPiping)
@@ -1045,7 +1045,7 @@ namespace RVTFabExchange.Import
                                                 // name, and duct or pipe system type. The same name
                                                 // with a different system type makes a separate
                                                 // candidate.
-                                                if (impSystemCandidate.Domain == connector2.Domain && impSystemCandidate.Name.Equals(foundImpConnector.MEPSytemName, StringComparison.OrdinalIgnoreCase))
+                                                if (impSystemCandidate.Domain == connector2.Domain && impSystemCandidate.Name.Equals(foundImpConnector.MEPSystemName, StringComparison.OrdinalIgnoreCase))
                                                 {
                                                     if ((impSystemCandidate.Domain == Domain.DomainHvac && impSystemCandidate.DuctSystemType == connector2.DuctSystemType)
                                                       || (impSystemCandidate.Domain == Domain.DomainPiping && impSystemCandidate.PipeSystemType == connector2.PipeSystemType))
@@ -1057,7 +1057,7 @@ namespace RVTFabExchange.Import
                                             }
                                             if (systemCandidate == null)
                                             {
-                                                systemCandidate = new ImpSystemCandidate(foundImpConnector.MEPSytemName, connector2);
+                                                systemCandidate = new ImpSystemCandidate(foundImpConnector.MEPSystemName, connector2);
                                                 this.impSystemCandidates.Add(systemCandidate);
                                             }
                                             systemCandidate.AddConnector(connector2);
@@ -1120,7 +1120,7 @@ namespace RVTFabExchange.Import
 
                         if (string.IsNullOrEmpty(item.Family))
                             continue;
-                        if (item.FamilySymbolName == "MEPCurveType" || item.Name != idName)
+                        if (item.FamilySymbolName == Constants.MEPCurveType || item.Name != idName)
                             continue;
 
                         Autodesk.Revit.DB.FamilySymbol familySymbol = this.GetFamilySymbol(item);
@@ -1349,12 +1349,12 @@ namespace RVTFabExchange.Import
         {
             try
             {
-                Parameter param = element.LookupParameter("Insulation Thickness");
+                Parameter param = element.LookupParameter(Constants.ParameterInsulationThickness);
                 if (param != null && !param.IsReadOnly)
                 {
                     param.Set(0.0);
                 }
-                param = element.LookupParameter("Lining Thickness");
+                param = element.LookupParameter(Constants.ParameterLiningThickness);
                 if (param != null && !param.IsReadOnly)
                 {
                     param.Set(0.0);
@@ -1402,7 +1402,7 @@ namespace RVTFabExchange.Import
                     List<MappingDimension> dimsFound = this.MappingFamilyDictionary.DimensionMappings(impItem.Name);
                     foreach (MappingDimension item in dimsFound)
                     {
-                        if (item.ImpDimName != null && !item.ImpDimName.Equals("n/a"))
+                        if (item.ImpDimName != null && !item.ImpDimName.Equals(ImpDimension.NotApplicable))
                         {
                             this.SetParameter(element, impItem, item, true);
                         }
@@ -1484,7 +1484,7 @@ namespace RVTFabExchange.Import
                 System.IntPtr sys_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_SERVICE);
                 if (sys_xml != System.IntPtr.Zero)
                 {
-                    impConnector.MEPSytemName = this.bXMLReader.GetTextData(sys_xml);
+                    impConnector.MEPSystemName = this.bXMLReader.GetTextData(sys_xml);
                 }
 
                 System.IntPtr conn_xml = this.bXMLReader.GetChildByTag(connector_xml, (int)XmlTags.SLX_CONNECTION);
@@ -1769,11 +1769,11 @@ namespace RVTFabExchange.Import
         /// New...Fitting call runs with the stub connectors. Returns true, with the original
         /// deleted, when a replacement was created. Otherwise the original is kept when the stub
         /// count does not match, or dropped when the caller sees false and
-        /// useFirsCreatedFamilyInstance still false.
+        /// useFirstCreatedFamilyInstance still false.
         /// </summary>
         public bool InsertFitting(
           ref FamilyInstance familyInstance,
-          ref bool useFirsCreatedFamilyInstance,
+          ref bool useFirstCreatedFamilyInstance,
           ref XYZ correctConnectorLocation0,
           ref XYZ correctConnectorOutDir0,
           ref XYZ correctConnectorWidthDir0,
@@ -1786,7 +1786,7 @@ namespace RVTFabExchange.Import
           List<ImpConnector> impConnectors,
           ConnectorSet connectors)
         {
-            useFirsCreatedFamilyInstance = false;
+            useFirstCreatedFamilyInstance = false;
             bool alignFamilyAndExitWithTrue = false;
 
             correctConnectorLocation0 = null;
@@ -1933,7 +1933,7 @@ namespace RVTFabExchange.Import
                         familyInstance = ImportCmd.CreationDocument.NewTransitionFitting(
                           createdConnectors[0].RequireConnector(), createdConnectors[1].RequireConnector());
                         alignFamilyAndExitWithTrue = true;
-                        useFirsCreatedFamilyInstance = false;
+                        useFirstCreatedFamilyInstance = false;
                     }
                     else if (partType == PartType.Tee || partType == PartType.LateralTee
                       || partType == PartType.TapInlineBranch || partType == PartType.TapSideBranch)
@@ -1972,7 +1972,7 @@ namespace RVTFabExchange.Import
                 }
                 else
                 {
-                    useFirsCreatedFamilyInstance = true;
+                    useFirstCreatedFamilyInstance = true;
                 }
             }
 
@@ -2177,7 +2177,7 @@ namespace RVTFabExchange.Import
                 this.alignToConnector(familyInstance, hostObject, alignConnector.Value, alignConnector.Key);
                 if (alignConnectors.Count == 1)
                 {
-                    if (impItem.Handoriented)
+                    if (impItem.HandOriented)
                     {
                         this.alignToFamilyHandOrientation(familyInstance, alignConnectors.First().Key, impTransform);
                     }
@@ -2371,7 +2371,7 @@ namespace RVTFabExchange.Import
                         switch (tmpParam.Definition.ParameterType)
                         {
                             case ParameterType.Angle:
-                                fact = Convert.ToDouble(Math.PI / 180.0);
+                                fact = Math.PI / 180.0;
                                 break;
                             case ParameterType.Area:
                                 fact = Math.Pow(factor, 2);
@@ -2470,7 +2470,7 @@ namespace RVTFabExchange.Import
                     } catch (Exception exf) {
                         TaskDialog.Show("Dimension mapping to 'calculate'", "Formula: \"" + mapItem.Formula + "\"\nFor parameter: " + mapItem.RevitDimName + " parsing failed.\n" + exf.Message);
                         //mapping will be removed from mappings
-                        mapItem.ImpDimName = "n/a";
+                        mapItem.ImpDimName = ImpDimension.NotApplicable;
                         mapItem.Formula = null;
                     }
                 }
@@ -2494,19 +2494,19 @@ namespace RVTFabExchange.Import
         {
             if (impConnector.Shape == ConnectorProfileType.Round)
             {
-                this.SetParameter(curve, impItem, "Diameter", impConnector.Width, false);
+                this.SetParameter(curve, impItem, Constants.ParameterDiameter, impConnector.Width, false);
             }
             else
             {
-                this.SetParameter(curve, impItem, "Width", swap ? impConnector.Height : impConnector.Width, false);
-                this.SetParameter(curve, impItem, "Height", swap ? impConnector.Width : impConnector.Height, false);
+                this.SetParameter(curve, impItem, Constants.ParameterWidth, swap ? impConnector.Height : impConnector.Width, false);
+                this.SetParameter(curve, impItem, Constants.ParameterHeight, swap ? impConnector.Width : impConnector.Height, false);
             }
         }
 
         /// <summary>
         /// Creates a two-foot stub curve, in the domain of the first family connector, that starts
         /// at the file connector (optionally moved away) and runs along its out direction.
-        /// newFirstCconnector is the stub end at the start point. Any failure returns null.
+        /// newFirstConnector is the stub end at the start point. Any failure returns null.
         /// </summary>
         public MEPCurve CreateMEPCurve(
           ImpItem impItem,
@@ -2514,11 +2514,11 @@ namespace RVTFabExchange.Import
           ConnectorSet connectors,
           bool moveAway,
           bool checkHeightWidth,
-          out Connector newFirstCconnector,
+          out Connector newFirstConnector,
           string partTypeName = "")
         {
-            MEPCurve newCable = null;
-            newFirstCconnector = null;
+            MEPCurve newCurve = null;
+            newFirstConnector = null;
 
             try
             {
@@ -2535,7 +2535,7 @@ namespace RVTFabExchange.Import
                     if (firstExistingConnector.Domain == Domain.DomainHvac)
                     {
                         DuctType ductType = this.GetDuctCurveType(impConnector.Shape, false) as DuctType;
-                        newCable = Duct.Create(
+                        newCurve = Duct.Create(
                               ImportCmd.ActiveDocument,
                                 /* systemTypeId */ null,
                                 ductType.Id,
@@ -2546,7 +2546,7 @@ namespace RVTFabExchange.Import
                     else if (firstExistingConnector.Domain == Domain.DomainPiping)
                     {
                         PipeType pipeType = this.GetPipeCurveType(false) as PipeType;
-                        newCable = Pipe.Create(
+                        newCurve = Pipe.Create(
                               ImportCmd.ActiveDocument,
                                 /* systemTypeId */ null,
                                 pipeType.Id,
@@ -2572,7 +2572,7 @@ namespace RVTFabExchange.Import
                         {
                             cableTrayTypeSearched = collectorFamiliyTypes.First(e => e.Name.Equals("Channel Cable Tray"));
                         }
-                        newCable = Autodesk.Revit.DB.Electrical.CableTray.Create(
+                        newCurve = Autodesk.Revit.DB.Electrical.CableTray.Create(
                           ImportCmd.ActiveDocument,
                           cableTrayTypeSearched.Id,
                           newCon0XYZ,
@@ -2580,19 +2580,19 @@ namespace RVTFabExchange.Import
                           ElementId.InvalidElementId);
                     }
 
-                    this.setCurveConnectorParameter(newCable, impItem, impConnector, false);
-                    newFirstCconnector = GetConnector(newCable.ConnectorManager.Connectors, newCon0XYZ);
+                    this.setCurveConnectorParameter(newCurve, impItem, impConnector, false);
+                    newFirstConnector = GetConnector(newCurve.ConnectorManager.Connectors, newCon0XYZ);
 
                     if (firstExistingConnector.Domain == Domain.DomainHvac && checkHeightWidth
                       || firstExistingConnector.Domain == Domain.DomainCableTrayConduit)
                     {
                         // Non-parallel width vectors mean a 90-degree offset, so one quarter turn
                         // about the stub axis lines up the profile. Pipes are never turned.
-                        if (!impConnector.WidthVec.IsParallel(newFirstCconnector.CoordinateSystem.BasisX))
+                        if (!impConnector.WidthVec.IsParallel(newFirstConnector.CoordinateSystem.BasisX))
                         {
-                            Autodesk.Revit.DB.Line axis = Autodesk.Revit.DB.Line.CreateUnbound(newFirstCconnector.Origin, newFirstCconnector.CoordinateSystem.BasisZ);
+                            Autodesk.Revit.DB.Line axis = Autodesk.Revit.DB.Line.CreateUnbound(newFirstConnector.Origin, newFirstConnector.CoordinateSystem.BasisZ);
                                 ElementTransformUtils.RotateElement(
-                                    ImportCmd.ActiveDocument, newCable.Id, axis, Math.PI / 2.0);
+                                    ImportCmd.ActiveDocument, newCurve.Id, axis, Math.PI / 2.0);
                         }
                     }
 
@@ -2603,9 +2603,9 @@ namespace RVTFabExchange.Import
             catch (Exception)
             {
                 // The sub-transaction was rolled back, so the curve is gone.
-                newCable = null;
+                newCurve = null;
             }
-            return newCable;
+            return newCurve;
         }
 
         /// <summary>
@@ -2850,12 +2850,12 @@ namespace RVTFabExchange.Import
         /// short rigid stubs at both ends and connects them with NewFlexDuct or NewFlexPipe, then
         /// deletes the stubs. The sub-transaction is committed only on success.
         /// </summary>
-        public MEPCurve CreateFlexCurve(System.IntPtr object_xml, ImpItem impItem, MEPCurveType cuveType,
+        public MEPCurve CreateFlexCurve(System.IntPtr object_xml, ImpItem impItem, MEPCurveType curveType,
           List<ImpConnector> impConnectors)
         {
             MEPCurve resultCurve = null;
-            Autodesk.Revit.DB.Mechanical.FlexDuctType flexDuctType = cuveType as Autodesk.Revit.DB.Mechanical.FlexDuctType;
-            Autodesk.Revit.DB.Plumbing.FlexPipeType flexPipeType = cuveType as Autodesk.Revit.DB.Plumbing.FlexPipeType;
+            Autodesk.Revit.DB.Mechanical.FlexDuctType flexDuctType = curveType as Autodesk.Revit.DB.Mechanical.FlexDuctType;
+            Autodesk.Revit.DB.Plumbing.FlexPipeType flexPipeType = curveType as Autodesk.Revit.DB.Plumbing.FlexPipeType;
 
             SubTransaction t1 = new SubTransaction(ImportCmd.ActiveDocument);
             t1.Start();
@@ -3209,9 +3209,9 @@ namespace RVTFabExchange.Import
                         IntPtr idName_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_NAME);
                         string idName = this.bXMLReader.GetTextData(idName_xml);
 
-                        System.IntPtr model_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
-                        System.IntPtr modelData_xml = this.bXMLReader.GetChildByIndex(model_xml, 0);
-                        string fabName = this.bXMLReader.GetTextData(modelData_xml);
+                        System.IntPtr services_xml = this.bXMLReader.GetChildByTag(object_xml, (int)XmlTags.SLX_SERVICES);
+                        System.IntPtr service_xml = this.bXMLReader.GetChildByIndex(services_xml, 0);
+                        string fabName = this.bXMLReader.GetTextData(service_xml);
                         ImportCmd.ImpServiceSystem.addFABentry(fabName);
 
                         // ImpFamilyItemMapping is de-duplicated by ImpItem equality. When many
@@ -3248,7 +3248,7 @@ namespace RVTFabExchange.Import
                             // first in the list, also for an object without dimensions (the
                             // mapping dialog falls back to entry 0). ReadParameters skips any
                             // mapping whose ImpDimName is "n/a".
-                            impItem.ItemDimensions.Insert(0, new ImpDimension("n/a", 0.0));
+                            impItem.ItemDimensions.Insert(0, new ImpDimension(ImpDimension.NotApplicable, 0.0));
                             this.impFamilyItemMapping.Add(impItem);
                         }
                         this.bXMLReader.Unlock(object_xml, false);
