@@ -291,7 +291,8 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static void OpenRun()
 	{
-		if (Module1.GotLicense() != 0)
+		bool flag = Module1.GotLicense() != 0;
+		if (flag)
 		{
 			Module1.OpenRun(0L, 0L, -1);
 		}
@@ -460,7 +461,8 @@ internal partial class Module1
 	/// </summary>
 	internal static void PolyFill()
 	{
-		if (Module1.GotLicense() != 0)
+		bool flag = Module1.GotLicense() != 0;
+		if (flag)
 		{
 			Module1.PlyFill(0);
 		}
@@ -468,7 +470,8 @@ internal partial class Module1
 
 	internal static void ESTFill()
 	{
-		if (Module1.GotLicense() != 0)
+		bool flag = Module1.GotLicense() != 0;
+		if (flag)
 		{
 			Module1.PlyFill(1);
 		}
